@@ -1,0 +1,91 @@
+Imports System.IO
+Imports System.Threading
+Imports NUnit.Framework
+
+''' <summary>What the job tests share: the suite's folders, its databases, and running a program
+''' with the README's start command and answering it from outside (xdotool) as a person would.</summary>
+Public Module Suite
+    Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(TestContext.CurrentContext.TestDirectory, "..", ".."))
+    Public ReadOnly Bin As String = Path.Combine(Root, "bin")
+
+    ''' <summary>A new empty folder for one test's data.</summary>
+    Public Function NewDir(name As String) As String
+        Dim d = Path.Combine(Path.GetTempPath(), "suite-tests", name)
+        If Directory.Exists(d) Then Directory.Delete(d, True)
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    ''' <summary>Runs a command and returns what it printed; fails the test on a non-zero exit.</summary>
+    Public Function Run(file As String, args As String, Optional input As String = Nothing) As String
+        Dim psi As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True,
+            .RedirectStandardError = True, .RedirectStandardInput = input IsNot Nothing}
+        Using p = Process.Start(psi)
+            If input IsNot Nothing Then p.StandardInput.Write(input) : p.StandardInput.Close()
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim out = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            If p.ExitCode <> 0 Then Assert.Fail(file & " " & args & ": " & err.Result & out)
+            Return out
+        End Using
+    End Function
+
+    ''' <summary>Makes the empty database Name.mdb (stubs/db/Name.sql) in dir and fills it with sql.</summary>
+    Public Function MakeDb(dir As String, name As String, Optional sql As String = "") As String
+        Run(Path.Combine(Root, "stubs", "db", "makedb.sh"), """" & dir & """ " & name)
+        Dim file = Path.Combine(dir, name & ".mdb")
+        If sql <> "" Then Query(file, sql)
+        Return file
+    End Function
+
+    ''' <summary>Runs SQL on an SQLite database and returns its rows, one a line, columns joined by |.</summary>
+    Public Function Query(file As String, sql As String) As String
+        Return Run("sqlite3", """" & file & """", sql).Replace(vbCr, "").Trim()
+    End Function
+
+    ''' <summary>Starts a program with the README's start command.</summary>
+    Public Function Start(name As String, Optional args As String = "") As Process
+        Dim psi As New ProcessStartInfo(Path.Combine(Root, "start.sh"), name & " " & args) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Dim p = Process.Start(psi)
+        p.BeginOutputReadLine() : p.BeginErrorReadLine()
+        Return p
+    End Function
+
+    ''' <summary>Waits for a window whose title matches (xdotool search --name) and returns its id.</summary>
+    Public Function WaitWindow(title As String, Optional seconds As Integer = 60) As String
+        Dim until = Now.AddSeconds(seconds)
+        Do
+            Dim psi As New ProcessStartInfo("xdotool", "search --onlyvisible --name """ & title & """") With {
+                .UseShellExecute = False, .RedirectStandardOutput = True}
+            Using p = Process.Start(psi)
+                Dim ids = p.StandardOutput.ReadToEnd().Trim()
+                p.WaitForExit()
+                If ids <> "" Then Return ids.Split(ControlChars.Lf).Last()
+            End Using
+            If Now > until Then Assert.Fail("no window """ & title & """")
+            Thread.Sleep(300)
+        Loop
+    End Function
+
+    ''' <summary>Gives a window the focus and types keys (xdotool key names, e.g. "Return").</summary>
+    Public Sub Keys(window As String, ParamArray keyNames() As String)
+        Run("xdotool", "windowactivate --sync " & window)
+        Run("xdotool", "key --window " & window & " --delay 100 " & String.Join(" ", keyNames))
+    End Sub
+
+    ''' <summary>Types text into the focused field of a window.</summary>
+    Public Sub TypeText(window As String, text As String)
+        Run("xdotool", "windowactivate --sync " & window)
+        Run("xdotool", "type --window " & window & " --delay 50 """ & text & """")
+    End Sub
+
+    ''' <summary>Waits for a started program to end and returns its exit code; kills it on time-out.</summary>
+    Public Function WaitExit(p As Process, Optional seconds As Integer = 60) As Integer
+        If Not p.WaitForExit(seconds * 1000) Then
+            Try : p.Kill() : Catch : End Try
+            Assert.Fail("the program did not end")
+        End If
+        Return p.ExitCode
+    End Function
+End Module

@@ -1,0 +1,8 @@
+#!/bin/sh
+# Builds the whole suite, then runs every test under Xvfb with NUnit's console runner on Mono.
+set -e
+cd "$(dirname "$0")/.."
+./build.sh
+dotnet build tests/Tests.vbproj -nologo -v q -clp:ErrorsOnly
+runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)
+MONO_IOMAP=all xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/bin/Tests.dll --noresult --work=tests/bin "$@"
