@@ -1,9 +1,10 @@
 /* Stand-in for the ODBC driver "Microsoft Access Driver (*.mdb)" (not to be had on Linux).
    It registers under that name (odbcinst.ini, made by build.sh) and hands every call on to
    Debian's SQLite ODBC driver, which this library is linked against: the driver manager finds
-   each SQL* function there, except the two connect calls below, which rewrite the Access
+   each SQL* function there, except the connect call below, which rewrites the Access
    connection string: DBQ=<path> becomes Database=<path> with '\' as '/', and NoCreat=1 is
-   added so that a missing .mdb file fails as it does in Access. Each .mdb is an SQLite file. */
+   added so that a missing .mdb file fails as it does in Access. Each .mdb is an SQLite file.
+   The SQLite driver has no wide (W) calls: the driver manager turns wide calls into these. */
 #include <dlfcn.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -47,8 +48,6 @@ static void *real(const char *name)
 
 typedef SQLRETURN (*connect_a)(SQLHDBC, SQLHWND, SQLCHAR *, SQLSMALLINT, SQLCHAR *, SQLSMALLINT,
                                SQLSMALLINT *, SQLUSMALLINT);
-typedef SQLRETURN (*connect_w)(SQLHDBC, SQLHWND, SQLWCHAR *, SQLSMALLINT, SQLWCHAR *, SQLSMALLINT,
-                               SQLSMALLINT *, SQLUSMALLINT);
 
 SQLRETURN SQL_API SQLDriverConnect(SQLHDBC dbc, SQLHWND hwnd, SQLCHAR *in, SQLSMALLINT inLen,
                                    SQLCHAR *out, SQLSMALLINT outMax, SQLSMALLINT *outLen,
@@ -59,23 +58,5 @@ SQLRETURN SQL_API SQLDriverConnect(SQLHDBC dbc, SQLHWND hwnd, SQLCHAR *in, SQLSM
     SQLRETURN r = ((connect_a)real("SQLDriverConnect"))(dbc, hwnd, (SQLCHAR *)conn, SQL_NTS, out,
                                                          outMax, outLen, SQL_DRIVER_NOPROMPT);
     free(s); free(conn);
-    return r;
-}
-
-SQLRETURN SQL_API SQLDriverConnectW(SQLHDBC dbc, SQLHWND hwnd, SQLWCHAR *in, SQLSMALLINT inLen,
-                                    SQLWCHAR *out, SQLSMALLINT outMax, SQLSMALLINT *outLen,
-                                    SQLUSMALLINT completion)
-{
-    int n = 0, i;
-    if (inLen == SQL_NTS) while (in[n]) n++; else n = inLen;
-    char *s = calloc(1, n + 1);
-    for (i = 0; i < n; i++) s[i] = (char)in[i];
-    char *conn = rewrite(s);
-    int m = strlen(conn);
-    SQLWCHAR *w = calloc(m + 1, sizeof(SQLWCHAR));
-    for (i = 0; i < m; i++) w[i] = (unsigned char)conn[i];
-    SQLRETURN r = ((connect_w)real("SQLDriverConnectW"))(dbc, hwnd, w, SQL_NTS, out, outMax, outLen,
-                                                          SQL_DRIVER_NOPROMPT);
-    free(s); free(conn); free(w);
     return r;
 }
