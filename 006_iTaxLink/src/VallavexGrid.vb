@@ -16,7 +16,8 @@ Public Class VallavexGrid
         Grd.RowCount = RowCount
     End Sub
     ''' <summary>Sets the grid up afresh: Cols columns under one header row, no rows, whole rows
-    ''' selected one at a time, no row headers.</summary>
+    ''' selected one at a time, no row headers. RowHeight is left to the grid: Mono's grid
+    ''' draws no text in rows once RowTemplate has been touched.</summary>
     Public Sub New(ByVal Grid As DataGridView, ByVal Cols As Integer, ByVal HeaderRows As Integer, ByVal FullRowSelect As Boolean, ByVal SingleSelect As Boolean, ByVal HideRowHeaders As Boolean, Optional ByVal RowHeight As Integer = 0)
         Grd = Grid
         Grd.AllowUserToAddRows = False
@@ -26,7 +27,6 @@ Public Class VallavexGrid
         If FullRowSelect Then Grd.SelectionMode = DataGridViewSelectionMode.FullRowSelect
         Grd.MultiSelect = Not SingleSelect
         Grd.RowHeadersVisible = Not HideRowHeaders
-        If RowHeight > 0 Then Grd.RowTemplate.Height = RowHeight
     End Sub
     ''' <summary>Row -1 sets the column's header. Width 0 hides the column, a width above 0 sets it.</summary>
     Public Sub SetText(ByVal Text As Object, ByVal Col As Integer, Optional ByVal Row As Integer = -1, Optional ByVal Width As Integer = -1)

@@ -506,6 +506,7 @@ skip:
     Private Sub FillGrid_Link(ByVal iTaxID As String, ByVal iTaxName As String)
         SetGrid_Link()
         Me.lbliTax.Text = iTaxName
+        Me.PLink.Tag = iTaxID
         Dim str() As String
         Dim TGrid As VallavexGrid
         Dim itGrid As VallavexGrid
@@ -536,7 +537,7 @@ skip:
         Next
 
         If f = True Then
-            Call SetCenter(Me.Panel2, Me.PLink)
+            Call SetCenter(Me, Me.PLink)
             Me.Panel2.Enabled = False
             Me.PLink.Enabled = True
             Me.PLink.Visible = True
@@ -608,7 +609,7 @@ skip:
             ExecuteSQL(GLDelS & " from misc_items where amt1=" & Val(SpInc) & " and name2='" & Trim(Link.GetText(2, Link.RowIndex())) & "' and Am4=" & Val(Trim(atag.GetText(0, atag.RowIndex()))) & " and name1='" & Trim(Glcode) & "' and Type='" & Trim(SchType) & "'", CnnComp)
             FillGrid(Me.Tag)
             GetBSDetails(Me.Tag)
-            FillGrid_Link(Trim(atag.GetText(0, atag.RowIndex())), Trim(atag.GetText(1, atag.RowIndex())))
+            FillGrid_Link(Me.PLink.Tag, Me.lbliTax.Text)
         End If
     End Sub
     Private Function GetAM_Value(ByVal AMID As String, ByVal Atype As String) As String
