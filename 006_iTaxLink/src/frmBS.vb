@@ -694,7 +694,7 @@ skip:
         End If
     End Function
     Private Sub CmdAssessee_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdAssessee.Click
-        Me.Dispose()
+        Me.Hide()
         My.Forms.frmAss.ShowDialog()
     End Sub
 
