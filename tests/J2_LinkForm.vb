@@ -1,0 +1,38 @@
+Imports System.IO
+Imports NUnit.Framework
+
+''' <summary>frmBS (BAL and PL runs): link a vertical-form line to an iTax item with "&lt;=&gt;", save, show
+''' the links of a line on double-click, delete one, and Import the amounts into JALRIVIAGeneral.</summary>
+<TestFixture, Category("J2")>
+Public Class J2_LinkForm
+    <TearDown> Public Sub TearDown()
+        Restore()
+    End Sub
+
+    <Test> Public Sub BalanceSheetLinksSaveShowDeleteAndImport()
+        Dim d = Prepare("J2bal", "BAL")
+        Dim p = Start("iTaxLink"), w = WaitWindow("Vertical Form")
+        Click(w, 67, 92) : Click(w, 417, 70) : Click(WaitWindow("<=>"), 10, 5)    ' Capital Account <=> Proprietor's capital
+        Click(w, 67, 202) : Click(w, 417, 114) : Click(WaitWindow("<=>"), 10, 5)  ' Cash in Hand <=> Cash-in-hand
+        Click(WaitWindow("Save"), 10, 4)
+        Assert.AreEqual("AMLNK|1|7|0.0|" & vbLf & "BSLNK|C7|Liabilities|1.0|2.0" & vbLf & "BSLNK|C7|Assets|3.0|3.0", Links(d))
+        Click(w, 67, 92, 2)
+        Click(WaitWindow("Delete", 10), 10, 5)
+        Assert.AreEqual("AMLNK|1|7|0.0|" & vbLf & "BSLNK|C7|Assets|3.0|3.0", Links(d))
+        Click(w, 447, 344)                                                         ' the link panel's Back
+        Click(WaitWindow("Import"), 10, 4)
+        Assert.AreEqual(0, WaitExit(p))
+        Assert.AreEqual("NEWBAL|3.0|25000", Stored(d))
+        StringAssert.DoesNotContain("Temp_Account", Query(Path.Combine(d, "am", "balancesheet.mdb"), ".tables"))
+    End Sub
+
+    <Test> Public Sub ProfitAndLossImportsTheGroupTotal()
+        Dim d = Prepare("J2pl", "PL")
+        Dim p = Start("iTaxLink"), w = WaitWindow("Vertical Form")
+        Click(w, 67, 70) : Click(w, 417, 70) : Click(WaitWindow("<=>"), 10, 5)    ' Revenue <=> Sales
+        Click(WaitWindow("Save"), 10, 4)
+        Click(WaitWindow("Import"), 10, 4)
+        Assert.AreEqual(0, WaitExit(p))
+        Assert.AreEqual("NEWPL|1.0|52000", Stored(d))
+    End Sub
+End Class
