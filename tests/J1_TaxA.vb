@@ -49,7 +49,7 @@ INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'In
 
     ''' <summary>Rows of JALRIVIAGeneral (type|amt1|name8) and misc_items (type|name1|name2|Am3|Am4).</summary>
     Public Function Stored(d As String) As String
-        Return Query(Path.Combine(d, "itax", "Balance.mdb"), "SELECT type,amt1,name8 FROM JALRIVIAGeneral ORDER BY type,amt1;")
+        Return Query(Path.Combine(d, "itax", "Balance.mdb"), "SELECT type,amt1,name8 FROM JALRIVIAGeneral ORDER BY type,amt1,name1;")
     End Function
     Public Function Links(d As String) As String
         Return Query(Path.Combine(d, "itax", "Company.mdb"), "SELECT type,name1,name2,Am3,Am4 FROM misc_items ORDER BY type,Am4;")

@@ -115,6 +115,8 @@ Public Class frmAss
                 Else
                     MsgBox("No Data to Import.", MsgBoxStyle.Information, GLMDATitle & ":- Information")
                 End If
+                Call Drop_TempAccount()
+                End
             End If
         Else
             Call Drop_TempAccount()
