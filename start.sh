@@ -5,4 +5,16 @@
 here=$(cd "$(dirname "$0")" && pwd)
 export MONO_IOMAP=all ODBCSYSINI="$here/bin/odbc"
 name=$1; shift
+# 002's Form2 (shown by WindowsApplication1 and by ITR6) opens the tax site's challan pages: Mono's
+# WebBrowser gets the engine stand-in (bin/mono-webkit.dll), which fetches the site's fixed address from
+# the site stand-in (bin/TanSite.exe) on this machine; the site ends when the program ends.
+tansite() {
+  port=${TANSITE_PORT:-8281}
+  export MONO_BROWSER_ENGINE=webkit
+  export WEBENGINE_MAP="https://onlineservices.tin.nsdl.com/etaxnew/=http://127.0.0.1:$port/etaxnew/"
+  mono "$here/bin/TanSite.exe" "$port" "${TANSITE_RECORDS:-$here/stubs/tansite/records.txt}" $$ &
+}
+case "$name" in
+  WindowsApplication1|ITR6) tansite ;;
+esac
 exec mono "$here/bin/$name.exe" "$@"
