@@ -10,14 +10,14 @@ Public Module Suite
 
     ''' <summary>A new empty folder for one test's data.</summary>
     Public Function NewDir(name As String) As String
-        Dim d = Path.Combine(Path.GetTempPath(), "suite-tests", name)
+        Dim d = Path.Combine(Path.GetTempPath(), "suite-tests", name.ToLower()) ' typed into dialogs: xdotool types no capitals
         If Directory.Exists(d) Then Directory.Delete(d, True)
         Directory.CreateDirectory(d)
         Return d
     End Function
 
-    ''' <summary>Runs a command and returns what it printed; fails the test on a non-zero exit.</summary>
-    Public Function Run(file As String, args As String, Optional input As String = Nothing) As String
+    ''' <summary>Runs a command and returns what it printed; fails the test on a non-zero exit unless check is False.</summary>
+    Public Function Run(file As String, args As String, Optional input As String = Nothing, Optional check As Boolean = True) As String
         Dim psi As New ProcessStartInfo(file, args) With {.UseShellExecute = False, .RedirectStandardOutput = True,
             .RedirectStandardError = True, .RedirectStandardInput = input IsNot Nothing}
         Using p = Process.Start(psi)
@@ -25,7 +25,7 @@ Public Module Suite
             Dim err = p.StandardError.ReadToEndAsync()
             Dim out = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
-            If p.ExitCode <> 0 Then Assert.Fail(file & " " & args & ": " & err.Result & out)
+            If check AndAlso p.ExitCode <> 0 Then Assert.Fail(file & " " & args & ": " & err.Result & out)
             Return out
         End Using
     End Function
@@ -61,23 +61,45 @@ Public Module Suite
             Using p = Process.Start(psi)
                 Dim ids = p.StandardOutput.ReadToEnd().Trim()
                 p.WaitForExit()
-                If ids <> "" Then Return ids.Split(ControlChars.Lf).Last()
+                If ids <> "" Then Return ids.Split(ControlChars.Lf).First()
             End Using
             If Now > until Then Assert.Fail("no window """ & title & """")
             Thread.Sleep(300)
         Loop
     End Function
 
-    ''' <summary>Gives a window the focus and types keys (xdotool key names, e.g. "Return").</summary>
+    ''' <summary>Sends keys to a window (xdotool key names, e.g. "Return"). There is no window manager
+    ''' under Xvfb, so windows are not activated: the keys go to the window's focused control.</summary>
     Public Sub Keys(window As String, ParamArray keyNames() As String)
-        Run("xdotool", "windowactivate --sync " & window)
         Run("xdotool", "key --window " & window & " --delay 100 " & String.Join(" ", keyNames))
     End Sub
 
     ''' <summary>Types text into the focused field of a window.</summary>
     Public Sub TypeText(window As String, text As String)
-        Run("xdotool", "windowactivate --sync " & window)
-        Run("xdotool", "type --window " & window & " --delay 50 """ & text & """")
+        Run("xdotool", "type --window " & window & " --delay 30 """ & text & """")
+    End Sub
+
+    ''' <summary>Clicks at x,y inside a window, as a person would with the mouse.</summary>
+    Public Sub Click(window As String, x As Integer, y As Integer)
+        Run("xdotool", "mousemove --window " & window & " " & x & " " & y & " click 1")
+        Thread.Sleep(300)
+    End Sub
+
+    ''' <summary>Clicks into a text field at x,y, selects all of it, copies it and returns the text.</summary>
+    Public Function ReadText(window As String, x As Integer, y As Integer) As String
+        Click(window, x, y)
+        Keys(window, "ctrl+a", "ctrl+c")
+        Thread.Sleep(300)
+        Return Run("xclip", "-o -selection clipboard")
+    End Function
+
+    ''' <summary>Answers Mono's Open/Save file dialog with a path.</summary>
+    Public Sub AnswerFileDialog(title As String, file As String)
+        Dim d = WaitWindow("^" & title & "$")
+        Thread.Sleep(500)
+        TypeText(d, file)
+        Run("xdotool", "key --window " & d & " Return", check:=False)   ' the dialog is gone before the key is let go
+        Thread.Sleep(500)
     End Sub
 
     ''' <summary>Waits for a started program to end and returns its exit code; kills it on time-out.</summary>

@@ -46,9 +46,9 @@ Public Class frmValidation
 
         reader = New XmlTextReader(filename)
         vreader = New XmlValidatingReader(reader)
-        ' With no resolver, schemas come only from the collection and nothing outside it is
-        ' fetched.
-        vreader.XmlResolver = Nothing
+        ' Schemas come from the collection, and only local files are read: nothing outside is
+        ' fetched. (Mono's reader ignores its schemas when it has no resolver at all.)
+        vreader.XmlResolver = New LocalResolver
 
         'Add schema collection to the reader.
         vreader.Schemas.Add(xsc)
@@ -64,6 +64,15 @@ Public Class frmValidation
         vreader.Close()
     End Sub
 
+
+    ''' <summary>Resolves local files only; any other address is refused.</summary>
+    Private Class LocalResolver
+        Inherits XmlUrlResolver
+        Public Overrides Function GetEntity(ByVal absoluteUri As Uri, ByVal role As String, ByVal ofObjectToReturn As Type) As Object
+            If absoluteUri.IsFile Then Return MyBase.GetEntity(absoluteUri, role, ofObjectToReturn)
+            Throw New XmlException("Not fetched: " & absoluteUri.ToString())
+        End Function
+    End Class
 
     Private Sub cmdBrowse1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBrowse1.Click
         OFD.Filter = "XML Schema File(*.xsd)|*.xsd"
