@@ -41,12 +41,12 @@ Module TanSite
                     "<tr><td><a id=""281"" href=""challan281.jsp"">CHALLAN NO./ITNS 281</a></td><td>Tax deducted or collected at source</td></tr>" &
                     "<tr><td><a id=""282"" href=""challan282.jsp"">CHALLAN NO./ITNS 282</a></td><td>Gift, wealth and other direct taxes</td></tr></table>")
             Case "challan281.jsp"
-                Return ChallanForm("")
+                Return ChallanForm("", fields)
             Case "challan281_submit.jsp"
                 Dim code As String = Nothing
                 If Not captchas.TryGetValue(Value(fields, "captchaId"), code) OrElse Not String.Equals(code, Value(fields, "captcha").Trim(), StringComparison.OrdinalIgnoreCase) Then
                     Console.WriteLine("wrong captcha")
-                    Return ChallanForm("<p>Please enter the characters shown in the image.</p>")
+                    Return ChallanForm("<p>Please enter the characters shown in the image.</p>", fields)
                 End If
                 captchas.Remove(Value(fields, "captchaId"))
                 Dim tan As String = Value(fields, "TAN").Trim()
@@ -65,7 +65,8 @@ Module TanSite
         Return Page("Not available", "<p>This page is not available.</p>")
     End Function
 
-    Private Function ChallanForm(ByVal message As String) As String
+    ''' <summary>The challan 281 form with a new captcha; the fields keep the values sent with it.</summary>
+    Private Function ChallanForm(ByVal message As String, ByVal fields As Dictionary(Of String, String)) As String
         Dim id As String = Guid.NewGuid().ToString("N")
         Dim code As String = ""
         For i As Integer = 1 To 5
@@ -75,26 +76,35 @@ Module TanSite
         Console.WriteLine("captcha " & code)
         Return Page("Challan 281", message &
             "<form name=""challan"" action=""challan281_submit.jsp"" method=""post""><input type=""hidden"" name=""captchaId"" value=""" & id & """/><table>" &
-            "<tr><td>Tax Applicable</td><td><input type=""radio"" name=""MajorHead"" value=""0020""/>(0020) Company Deductees <input type=""radio"" name=""MajorHead"" value=""0021""/>(0021) Non-Company Deductees</td></tr>" &
-            "<tr><td>Type of Payment</td><td><input type=""radio"" name=""MinorHead"" value=""200""/>(200) Payable by Taxpayer <input type=""radio"" name=""MinorHead"" value=""400""/>(400) Regular Assessment</td></tr>" &
-            "<tr><td>TAN</td><td><input type=""text"" name=""TAN""/></td></tr>" &
-            "<tr><td>Name</td><td><input type=""text"" name=""Name""/></td></tr>" &
-            "<tr><td>Town/City/District</td><td><input type=""text"" name=""Add_Line5""/></td></tr>" &
-            "<tr><td>State</td><td>" & List("Add_State", "Select", "Andhra Pradesh", "Bihar", "Delhi", "Gujarat", "Karnataka", "Maharashtra", "Tamil Nadu") & "</td></tr>" &
-            "<tr><td>PIN</td><td><input type=""text"" name=""Add_PIN""/></td></tr>" &
-            "<tr><td>Assessment Year</td><td>" & List("AssessYear", "Select", "2008-09", "2009-10", "2010-11") & "</td></tr>" &
-            "<tr><td>Nature of Payment</td><td>" & List("NaturePayment", "Select", "192 Salary", "193 Interest on securities", "194A Interest other than on securities", "194C Contractors", "194J Professional fees") & "</td></tr>" &
-            "<tr><td>Bank</td><td>" & List("BankName_c", "Select", "Allahabad Bank", "Andhra Bank", "Bank of Baroda", "Bank of India", "Canara Bank", "Corporation Bank") & "</td></tr></table>" &
+            "<tr><td>Tax Applicable</td><td>" & Radio(fields, "MajorHead", "0020") & "(0020) Company Deductees " & Radio(fields, "MajorHead", "0021") & "(0021) Non-Company Deductees</td></tr>" &
+            "<tr><td>Type of Payment</td><td>" & Radio(fields, "MinorHead", "200") & "(200) Payable by Taxpayer " & Radio(fields, "MinorHead", "400") & "(400) Regular Assessment</td></tr>" &
+            "<tr><td>TAN</td><td>" & Input(fields, "TAN") & "</td></tr>" &
+            "<tr><td>Name</td><td>" & Input(fields, "Name") & "</td></tr>" &
+            "<tr><td>Town/City/District</td><td>" & Input(fields, "Add_Line5") & "</td></tr>" &
+            "<tr><td>State</td><td>" & List(fields, "Add_State", "Select", "Andhra Pradesh", "Bihar", "Delhi", "Gujarat", "Karnataka", "Maharashtra", "Tamil Nadu") & "</td></tr>" &
+            "<tr><td>PIN</td><td>" & Input(fields, "Add_PIN") & "</td></tr>" &
+            "<tr><td>Assessment Year</td><td>" & List(fields, "AssessYear", "Select", "2008-09", "2009-10", "2010-11") & "</td></tr>" &
+            "<tr><td>Nature of Payment</td><td>" & List(fields, "NaturePayment", "Select", "192 Salary", "193 Interest on securities", "194A Interest other than on securities", "194C Contractors", "194J Professional fees") & "</td></tr>" &
+            "<tr><td>Bank</td><td>" & List(fields, "BankName_c", "Select", "Allahabad Bank", "Andhra Bank", "Bank of Baroda", "Bank of India", "Canara Bank", "Corporation Bank") & "</td></tr></table>" &
             "<div style=""position:absolute;left:11px;top:950px;width:142px;height:44px;font-size:26px"">" & code & "</div>" &
             "<input type=""text"" name=""captcha"" autofocus=""autofocus"" style=""position:absolute;left:11px;top:1005px;width:142px;height:24px""/>" &
             "<input type=""submit"" value=""Proceed""/></form>")
     End Function
 
+    Private Function Input(ByVal fields As Dictionary(Of String, String), ByVal name As String) As String
+        Return "<input type=""text"" name=""" & name & """ value=""" & Escape(Value(fields, name)) & """/>"
+    End Function
+
+    Private Function Radio(ByVal fields As Dictionary(Of String, String), ByVal name As String, ByVal choice As String) As String
+        Return "<input type=""radio"" name=""" & name & """ value=""" & choice & """" & If(Value(fields, name) = choice, " checked=""checked""", "") & "/>"
+    End Function
+
     ''' <summary>A select whose first option has the value "" and the others their text.</summary>
-    Private Function List(ByVal name As String, ByVal ParamArray options() As String) As String
+    Private Function List(ByVal fields As Dictionary(Of String, String), ByVal name As String, ByVal ParamArray options() As String) As String
         Dim html As String = "<select name=""" & name & """>"
         For i As Integer = 0 To options.Length - 1
-            html &= "<option value=""" & If(i = 0, "", Escape(options(i))) & """>" & Escape(options(i)) & "</option>"
+            Dim choice As String = If(i = 0, "", options(i))
+            html &= "<option value=""" & Escape(choice) & """" & If(i > 0 AndAlso Value(fields, name) = choice, " selected=""selected""", "") & ">" & Escape(options(i)) & "</option>"
         Next
         Return html & "</select>"
     End Function

@@ -1,0 +1,52 @@
+Imports System.Collections.Concurrent
+Imports System.IO
+Imports System.Threading
+Imports NUnit.Framework
+
+''' <summary>J4: Form2 takes the TAN from itaxsite.ini (folder named by Drive.txt) to the tax site's challan
+''' 281 form (the site stand-in), the user types the captcha and presses Enter, and the name the site holds
+''' for that TAN is shown; then the program ends.</summary>
+<TestFixture, Category("J4")>
+Public Class J4_TanCheck
+    <Test>
+    Public Sub TheNameOnRecordForTheIniTanIsShown()
+        Dim dir = NewDir("J4")
+        File.WriteAllText(Path.Combine(dir, "itaxsite.ini"), "[CHALLAN]" & vbCrLf & "TAN=PNEX54321K" & vbCrLf)
+        Dim records = Path.Combine(dir, "records.txt")
+        File.WriteAllText(records, "DELS12345A|OTHER TRADERS LIMITED" & vbLf & "PNEX54321K|TEST BROTHERS" & vbLf)
+        Dim drive = Path.Combine(Bin, "Drive.txt")
+        Dim before = If(File.Exists(drive), File.ReadAllText(drive), Nothing)
+        File.WriteAllText(drive, "C:\old" & vbCrLf & dir)     ' the last line names the folder
+        Environment.SetEnvironmentVariable("TANSITE_RECORDS", records)
+        ' The site stand-in writes to the start command's output what it serves: the test reads the
+        ' captcha there, where a person reads it in the form's window.
+        Dim served As New BlockingCollection(Of String)
+        Dim p = Start("WindowsApplication1")
+        AddHandler p.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then served.Add(e.Data)
+        Try
+            Dim w = WaitWindow("Check TAN")
+            Dim captcha = NextLine(served, "captcha ")
+            TypeText(w, "WRONG") : Keys(w, "Return")       ' the site asks again; Form2 waits
+            Assert.AreEqual("wrong captcha", NextLine(served, "wrong"))
+            captcha = NextLine(served, "captcha ")
+            TypeText(w, captcha) : Keys(w, "Return")
+            Assert.AreEqual("TAN PNEX54321K: TEST BROTHERS", NextLine(served, "TAN "))
+            ' OK ends the program (End) before the key is let go, so xdotool may find the window gone.
+            Run("xdotool", "key --window " & WaitWindow("Northwind TAN Verification") & " Return", check:=False)
+            Assert.AreEqual(0, WaitExit(p))
+        Finally
+            If Not p.HasExited Then p.Kill()
+            Environment.SetEnvironmentVariable("TANSITE_RECORDS", Nothing)
+            If before Is Nothing Then File.Delete(drive) Else File.WriteAllText(drive, before)
+        End Try
+    End Sub
+
+    ''' <summary>The next line the program's output gives that starts with start (a captcha: what follows).</summary>
+    Private Shared Function NextLine(lines As BlockingCollection(Of String), start As String) As String
+        Dim line As String = Nothing
+        Do
+            If Not lines.TryTake(line, 30000) Then Assert.Fail("no """ & start & """ in the output")
+        Loop Until line.StartsWith(start)
+        Return If(start = "captcha ", line.Substring(start.Length), line)
+    End Function
+End Class
