@@ -182,7 +182,7 @@ Partial Public Class frmxmlform1
         fs = New FileStream(ClientPath, FileMode.Open)
         ' CreateNew below throws if the temp file already exists, so any leftover copy from an
         ' earlier run is removed first.
-        Dim fscheck As FileInfo = New FileInfo(Me.ClientPath & "_dup")
+        Dim fscheck As FileInfo = New FileInfo(Me.ClientPath & "_Dup")
         If fscheck.Exists = True Then
             fscheck.Delete()
         End If
@@ -553,9 +553,8 @@ Partial Public Class frmxmlform1
         sr.Close()
         sw.Close()
 
-        ' Windows file names ignore case, so "_dup" refers to the same file the other steps wrote
-        ' as "_Dup".
-        Dim fs2 As New FileInfo(Me.ClientPath & "_dup")
+        ' "_Dup" is the side file the other steps wrote.
+        Dim fs2 As New FileInfo(Me.ClientPath & "_Dup")
         Dim fs3 As FileInfo
         ' Overwrites the source with the reduced copy. The reader has already closed the source
         ' stream, so it is no longer held open.

@@ -30,7 +30,7 @@ Partial Public Class frmxmlform1
         Loop
         objr.Close()
         objw.Close()
-        fff1 = New FileInfo(ClientPath + "_dup")
+        fff1 = New FileInfo(ClientPath + "_Dup")
         ff11 = fff1.CopyTo(ClientPath, True)
         fff1.Delete()
     End Sub
@@ -42,10 +42,9 @@ Partial Public Class frmxmlform1
     Private Sub RemoveRows_Xml()
         Dim objf1 As FileStream = New FileStream(ClientPath, FileMode.Open)
         Dim ff1 As FileInfo
-        ff1 = New FileInfo(ClientPath + "_dup")
+        ff1 = New FileInfo(ClientPath + "_Dup")
         Dim dbret As Boolean = True
-        ' Windows file names ignore case, so "_dup" and "_Dup" are the same file. It must be
-        ' deleted here because CreateNew throws if the file already exists.
+        ' A leftover side file must be deleted here because CreateNew throws if it already exists.
         If ff1.Exists Then
             ff1.Delete()
         End If
@@ -100,9 +99,9 @@ Partial Public Class frmxmlform1
                     dedtcurloss_count = dedtcurloss_count + 1
                 ElseIf (incomefromhousedetails_flag = True And incomefromhousedetails_cnt <= 10) Then
                     incomefromhousedetails_cnt = incomefromhousedetails_cnt + 1
-                ElseIf (capitalgain_flag = True And capitalgain_cnt <= 21) Then
+                ElseIf (capitalgain_flag = True And capitalgain_cnt <= 2) Then
                     capitalgain_cnt = capitalgain_cnt + 1
-                ElseIf (dep3_flag = True And dep3_cnt <= 12) Then
+                ElseIf (dep3_flag = True And dep3_cnt <= 10) Then
                     dep3_cnt = dep3_cnt + 1
                 Else
                     ' A closing tag counts only when it falls outside a drop window. It and the

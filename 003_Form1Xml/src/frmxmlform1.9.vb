@@ -84,13 +84,13 @@ Partial Public Class frmxmlform1
                     ' The code comes from the last three characters of the field name. For
                     ' example, "Fig_262" gives 262. A name whose tail is not numeric gives 0,
                     ' which is not in the list.
-                    code = Val(Right(a.Fields(i).Name, 3))
+                    code = Val(VB.Right(a.Fields(i).Name, 3))
                     ' Only these codes are copied. Any other non-zero field is ignored.
                     If code = 262 OrElse code = 235 OrElse code = 236 OrElse code = 237 OrElse code = 240 OrElse code = 239 OrElse code = 242 OrElse code = 243 OrElse code = 248 OrElse code = 292 OrElse code = 295 OrElse code = 256 OrElse code = 257 OrElse code = 275 OrElse code = 282 OrElse code = 283 Then
                         Dim TR As DataRow
                         TR = maindt.NewRow
 
-                        TR("viacode") = Val(Right(a.Fields(i).Name, 3))
+                        TR("viacode") = Val(VB.Right(a.Fields(i).Name, 3))
                         TR("viacodeamount") = Val(a.Fields(i).Value & "")
                         ' The value 10 matches the parent row's viadeductions_Id and links each
                         ' child to it.
