@@ -72,9 +72,9 @@ Partial Public Class frmxmlform1
 
                     ' For the first house row added, j is 1, so Mid takes up to 25 characters from
                     ' position 1 of each address line. The next row starts reading at position 26.
-                    Row("prop_address1") = Mid(Trim(rs.Fields("Add_H1").Value & ""), j, j + 24)
-                    Row("prop_address2") = Mid(Trim(rs.Fields("Add_H2").Value & ""), j, j + 24)
-                    Row("prop_address3") = Mid(Trim(rs.Fields("Add_H3").Value & ""), j, j + 24)
+                    Row("prop_address1") = Mid(Trim(rs.Fields("Add_H1").Value & ""), j, 25)
+                    Row("prop_address2") = Mid(Trim(rs.Fields("Add_H2").Value & ""), j, 25)
+                    Row("prop_address3") = Mid(Trim(rs.Fields("Add_H3").Value & ""), j, 25)
 
 
                     ' A house is written only when its Q2 value is nonzero. Null or empty fields
