@@ -677,8 +677,7 @@ Public Class Form1
     ''' </summary>
     Private Sub RemoveRows_Xml()
         Dim filestr As New FileStream(ClientPath, FileMode.Open)
-        ' "_dup" and "_Dup" name the same file, because Windows paths are case-insensitive.
-        Dim fl2 As New FileInfo(ClientPath & "_dup")
+        Dim fl2 As New FileInfo(ClientPath & "_Dup")
         Dim str As String
         Dim filestr2 As FileStream
         If fl2.Exists = True Then fl2.Delete()
@@ -724,7 +723,7 @@ Public Class Form1
     ''' </summary>
     Private Sub EditXmlFile()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim fl2 As New FileInfo(ClientPath & "_dup")
+        Dim fl2 As New FileInfo(ClientPath & "_Dup")
         Dim str As String
         Dim filestr2 As FileStream
         Dim sw As StreamWriter
@@ -775,7 +774,7 @@ Public Class Form1
         strmr.Close()
         sw.Close()
 
-        Dim fl2 As New FileInfo(ClientPath & "_dup")
+        Dim fl2 As New FileInfo(ClientPath & "_Dup")
         Dim fl3 As FileInfo = fl2.CopyTo(ClientPath, True)
         fl2.Delete()
     End Sub
@@ -854,7 +853,7 @@ Public Class Form1
         ' deletes it. Every earlier call leaves ClientPath as WriteXml and RemoveRows_Xml left it,
         ' so each slice is cut from the same source.
         If SearchStr1 = "</cashflowstatement>" And SearchStr2 = "</formpatterns>" Then
-            Dim fl2 As New FileInfo(ClientPath & "_dup")
+            Dim fl2 As New FileInfo(ClientPath & "_Dup")
             Dim fl3 As FileInfo = fl2.CopyTo(ClientPath, True)
             fl2.Delete()
         End If

@@ -43,12 +43,7 @@ Public Class Connection
     Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal UserID As String = "", Optional ByVal Password As String = "", Optional ByVal Options As Integer = -1)
         If cn IsNot Nothing Then Throw New InvalidOperationException("Operation is not allowed when the object is open.")
         If ConnectionString <> "" Then Me.ConnectionString = ConnectionString
-        Dim source As String = ""
-        For Each part As String In Me.ConnectionString.Split(";"c)
-            Dim i As Integer = part.IndexOf("="c)
-            If i > 0 AndAlso String.Equals(part.Substring(0, i).Trim(), "Data Source", StringComparison.OrdinalIgnoreCase) Then source = part.Substring(i + 1).Trim()
-        Next
-        Dim c As New OdbcConnection("Driver={Microsoft Access Driver (*.mdb)};DBQ=" & source)
+        Dim c As New OdbcConnection(JetStandIn.JetSql.OdbcConnectionString(Me.ConnectionString))
         c.Open()
         cn = c
     End Sub

@@ -1,4 +1,5 @@
-' Part of the database stand-ins (stubs/ADODB, stubs/OleDb): the Jet SQL that the parts' given
+' Part of the database stand-ins (stubs/ADODB, stubs/OleDb), shared by both: the ODBC connection
+' string for the Access driver stand-in made from a Jet one, and the Jet SQL that the parts' given
 ' queries use and SQLite lacks, turned into SQLite's form before the statement is run:
 ' Val(x) -> CAST(ifnull(x,'') AS REAL), & joining text -> ||, "delete * from" -> "delete from".
 ' Text in quotes is left as it is.
@@ -6,6 +7,16 @@ Imports System.Text
 
 Namespace Global.JetStandIn
     Friend Module JetSql
+        ' "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=<path>;" -> the Access driver and DBQ=<path>.
+        Friend Function OdbcConnectionString(ByVal jet As String) As String
+            Dim source As String = ""
+            For Each part As String In jet.Split(";"c)
+                Dim i As Integer = part.IndexOf("="c)
+                If i > 0 AndAlso String.Equals(part.Substring(0, i).Trim(), "Data Source", StringComparison.OrdinalIgnoreCase) Then source = part.Substring(i + 1).Trim()
+            Next
+            Return "Driver={Microsoft Access Driver (*.mdb)};DBQ=" & source
+        End Function
+
         Friend Function ToSQLite(ByVal sql As String) As String
             sql = Text.RegularExpressions.Regex.Replace(sql, "^\s*delete\s+\*\s+from\b", "delete from", Text.RegularExpressions.RegexOptions.IgnoreCase)
             Dim sb As New StringBuilder
