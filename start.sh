@@ -9,7 +9,7 @@ name=$1; shift
 # WebBrowser gets the engine stand-in (bin/mono-webkit.dll), which fetches the site's fixed address from
 # the site stand-in (bin/TanSite.exe) on this machine; the site ends when the program ends.
 tansite() {
-  port=${TANSITE_PORT:-8281}
+  port=${TANSITE_PORT:-$((20000 + $$ % 10000))}   # one port a run, so that runs side by side keep apart
   export MONO_BROWSER_ENGINE=webkit
   export WEBENGINE_MAP="https://onlineservices.tin.nsdl.com/etaxnew/=http://127.0.0.1:$port/etaxnew/"
   mono "$here/bin/TanSite.exe" "$port" "${TANSITE_RECORDS:-$here/stubs/tansite/records.txt}" $$ &
