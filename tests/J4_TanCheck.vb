@@ -25,10 +25,10 @@ Public Class J4_TanCheck
         AddHandler p.OutputDataReceived, Sub(s, e) If e.Data IsNot Nothing Then served.Add(e.Data)
         Try
             Dim w = WaitWindow("Check TAN")
-            Dim captcha = NextLine(served, "captcha ")
-            TypeText(w, "WRONG") : Keys(w, "Return")       ' the site asks again; Form2 waits
+            NextLine(served, "captcha ") : Thread.Sleep(1500)          ' the form is filled and shown
+            TypeText(w, "WRONG") : Keys(w, "Return")                    ' the site asks again; Form2 waits
             Assert.AreEqual("wrong captcha", NextLine(served, "wrong"))
-            captcha = NextLine(served, "captcha ")
+            Dim captcha = NextLine(served, "captcha ") : Thread.Sleep(1500)
             TypeText(w, captcha) : Keys(w, "Return")
             Assert.AreEqual("TAN PNEX54321K: TEST BROTHERS", NextLine(served, "TAN "))
             ' OK ends the program (End) before the key is let go, so xdotool may find the window gone.
