@@ -28,7 +28,7 @@ Partial Public Class frmForm2
         ' Closing the reader releases the original file so the copy below can overwrite it.
         Sr.Close()
         Sw_copy.Close()
-        path_info = New FileInfo(ClientPath & "_dup")
+        path_info = New FileInfo(ClientPath & "_Dup")
         ' The corrected duplicate replaces the original; overwrite must be true because the
         ' original still exists.
         newpath_info = path_info.CopyTo(ClientPath, True)
@@ -45,7 +45,7 @@ Partial Public Class frmForm2
 					myYear = "2000"
 				ElseIf Val(Mid(TempDate, 7)) > 30 Then 
 					myYear = "19" & Mid(TempDate, 7)
-				ElseIf Val(Mid(TempDate, 7)) > 0 And Val(Mid(TempDate, 7)) < 30 Then 
+				ElseIf Val(Mid(TempDate, 7)) > 0 And Val(Mid(TempDate, 7)) <= 30 Then 
 					myYear = "20" & Mid(TempDate, 7)
 				End If
 			Else

@@ -114,7 +114,7 @@ Partial Public Class frmForm2
 
 #Region "Button Click Events"
 
-    Private Sub cmdBrowse2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdBrowse2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBrowse2.Click
         SFD.Filter = "Xml Files(*.xml)|*.xml"
         SFD.DefaultExt = ".Xml"
         SFD.FileName = "Form2.xml"
@@ -132,7 +132,7 @@ Partial Public Class frmForm2
     ''' Tag holds the animation step: the icons cycle 1, 2, 3, 4 and back to 1. Any other Tag value,
     ''' including none, restarts at icon1.
     ''' </summary>
-    Private Sub tmr_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub tmr_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmr.Tick
         If Me.Tag = "1" Then
             Me.Icon = icon2
             Me.Tag = "2"
@@ -153,7 +153,7 @@ Partial Public Class frmForm2
 
 #Region "Form Push Button Event"
 
-    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Me.Close()
     End Sub
 
@@ -165,7 +165,7 @@ Partial Public Class frmForm2
     ''' Every key press is discarded, so the box cannot be typed into and its text comes from the
     ''' save dialog that also sets ClientPath.
     ''' </summary>
-    Private Sub txtXML_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub txtXML_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtXML.KeyPress
         e.Handled = True
     End Sub
 
@@ -178,7 +178,7 @@ Partial Public Class frmForm2
     ''' trims it in place, EditXmlFile starts a new _Dup with the head, and each edfun pass appends
     ''' one section of the cleaned file to _Dup.
     ''' </summary>
-    Private Sub cmdGenerate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub cmdGenerate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGenerate.Click
         If Trim(txtXML.Text) = "" Then
             MsgBox("Please select the XML File Path", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "XML Generator")
             txtXML.Focus()
@@ -223,10 +223,8 @@ Partial Public Class frmForm2
         fltds216AAEnd, flBf_losstoyerEnd, flincometravEnd, flcpasset23End, flcpasset4End, _
         flndncomededEnd As Double
         Dim fsOut As New FileStream(Me.ClientPath, FileMode.Open)
-        ' "_dup" here and "_Dup" below name the same file, because Windows paths are
-        ' case-insensitive. Deleting it first keeps FileMode.CreateNew from failing on a leftover
-        ' copy.
-        Dim fic As New FileInfo(Me.ClientPath & "_dup")
+        ' Deleting a leftover _Dup first keeps FileMode.CreateNew from failing on it.
+        Dim fic As New FileInfo(Me.ClientPath & "_Dup")
         If fic.Exists Then
             fic.Delete()
         End If
@@ -506,7 +504,7 @@ Partial Public Class frmForm2
     ''' </summary>
     Private Sub EditXmlFile()
         Me.fs = New FileStream(Me.ClientPath, FileMode.Open)
-        Dim tib As New FileInfo(Me.ClientPath & "_dup")
+        Dim tib As New FileInfo(Me.ClientPath & "_Dup")
         If tib.Exists Then
             tib.Delete()
         End If
@@ -644,9 +642,8 @@ Partial Public Class frmForm2
             End If
             flg = 1
         End While
-        ' Closes the <other_info> opened in edfun2. It is written even when no line was copied
-        ' above.
-        streame.WriteLine("</other_info>")
+        ' Closes the <other_info> opened in edfun2, only when there was one to close.
+        If flg = 1 Then streame.WriteLine("</other_info>")
         read1.Close()
         streame.Close()
 
@@ -710,8 +707,7 @@ Partial Public Class frmForm2
 
         sw.Close()
         swcopy.Close()
-        ' "_dup" and "_Dup" name the same file on Windows.
-        fic = New FileInfo(Me.ClientPath & "_dup")
+        fic = New FileInfo(Me.ClientPath & "_Dup")
         Dim teq As FileInfo = fic.CopyTo(Me.ClientPath, True)
         fic.Delete()
     End Sub
