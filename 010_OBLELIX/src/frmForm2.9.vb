@@ -298,7 +298,7 @@ Partial Public Class frmForm2
 
                         flincometrav = flincometrav + 1
 
-                    ElseIf flgCapgaiAsset23 = True And flcpasset23 <= 18 Then
+                    ElseIf flgCapgaiAsset23 = True And flcpasset23 <= 2 Then
 
                         flcpasset23 = flcpasset23 + 1
 
@@ -306,7 +306,7 @@ Partial Public Class frmForm2
 
                         flcpasset4 = flcpasset4 + 1
 
-                    ElseIf flgDeducSec80 = True And flndncomeded <= 12 Then
+                    ElseIf flgDeducSec80 = True And flndncomeded <= 10 Then
 
                         flndncomeded = flndncomeded + 1
 
