@@ -5,7 +5,7 @@ Imports NUnit.Framework
 ''' <summary>J10: the Form 2 generator writes one client's return as Form 2 XML (Browse, Generate).</summary>
 <TestFixture, Category("J10")>
 Public Class J10_Form2
-    ' Client C010 (the one itax.net names) and another client whose figures must stay out.
+    ' Client C010 with most schedules, and C011 with no tax audit and no FBT; each run must leave the other out.
     Const Data As String =
         "INSERT INTO ret_1 (code,Ass_name,PAN,DOB,Add1,Status,R_Sec,Ori_Rev,Bank_No,Bank_Type,Bank_ECS,Bank) VALUES " &
         "('C010','Ravi Kumar','ABCPK1234F','05/03/68','12 MG Road','1','139','1','00123456','SAVING','1','State Bank')," &
@@ -14,7 +14,7 @@ Public Class J10_Form2
         "INSERT INTO ret_Comp (code,Fig_701,Fig_703,Fig_744,Fig_896) VALUES ('C010',250000,480000,742000,1500),('C011',1,1,1,1);" &
         "INSERT INTO ret_BS (code,Fig_9001,Fig_9390) VALUES ('C010',500000,120000);" &
         "INSERT INTO Ret_TaxAudit (code,Fig_9515,Fig_9795,Fig_9800) VALUES ('C010',1,777,12.5);" &
-        "INSERT INTO Ret_Sal (code,Name,Fig_201,Fig_220) VALUES ('C010','Acme Ltd',300000,250000);" &
+        "INSERT INTO Ret_Sal (code,Name,Fig_201,Fig_220) VALUES ('C010','Acme Ltd',300000,250000),('C011','Beta',1,1);" &
         "INSERT INTO Ret_CGain (code,Fig_3390,Fig_3400,Fig_607,Fig_657) VALUES ('C010',9000,15000,20000,30000);" &
         "INSERT INTO Ret_Dep (code,GRP,Rate,Fig_4,Fig_12,Fig_8650) VALUES ('C010','Buildings',10,100000,10000,90000)," &
         "('C010','Machinery & Plant',15,20000,3000,NULL);" &
@@ -22,10 +22,10 @@ Public Class J10_Form2
         "('C010','ADVTAX',1,'SBI',10000,'15/09/2005','0001234','11');" &
         "INSERT INTO Ret_TaxDed (code,Rec,Add1,Fig_3,Fig_4,Fig_5,Fig_10) VALUES ('C010',1,'Acme Ltd','W1','PNEA11111A',300000,25000);"
 
-    <Test>
-    Public Sub BrowseAndGenerateWriteTheClientsForm2()
+    ''' <summary>Runs the generator for the client that itax.net names (Browse, Generate) and loads its XML.</summary>
+    Private Function Generate(client As String) As XmlDocument
         Dim dir = NewDir("j10")
-        File.WriteAllText(Path.Combine(dir, "itax.net"), "C011" & vbLf & "C010" & vbLf)   ' the last line is the client
+        File.WriteAllText(Path.Combine(dir, "itax.net"), "C000" & vbLf & client & vbLf)   ' the last line is the client
         File.WriteAllText(Path.Combine(Bin, "Drive.txt"), dir)
         MakeDb(Path.Combine(Bin, "Data"), "JALRIVIATempN", Data)
         Dim xml = Path.Combine(dir, "form2.xml")
@@ -41,9 +41,15 @@ Public Class J10_Form2
             If Not p.HasExited Then p.Kill()
             File.Delete(Path.Combine(Bin, "Drive.txt"))
         End Try
-
+        Assert.False(File.Exists(xml & "_Dup"))
         Dim doc As New XmlDocument
         doc.Load(xml)                                             ' well-formed after all the text passes
+        Return doc
+    End Function
+
+    <Test>
+    Public Sub BrowseAndGenerateWriteTheClientsForm2()
+        Dim doc = Generate("C010")
         Dim f = doc.SelectSingleNode("/formpatterns/formno2")
         Dim v = Function(x As String) f.SelectSingleNode(x).InnerText
         Assert.AreEqual("Ravi Kumar", v("name"))
@@ -67,6 +73,13 @@ Public Class J10_Form2
         Assert.AreEqual("25000", v("tdsdetails216/TOT_TDS_SCHD_8870"))
         Assert.AreEqual(1, f.SelectNodes("tdsdetails216").Count)
         StringAssert.DoesNotContain("ZZZPZ9999Z", doc.OuterXml)
-        Assert.False(File.Exists(xml & "_Dup"))
+    End Sub
+
+    <Test>
+    Public Sub ReturnWithoutTaxAuditIsWellFormed()
+        Dim f = Generate("C011").SelectSingleNode("/formpatterns/formno2")   ' no other_info to close
+        Assert.AreEqual("Other Person", f.SelectSingleNode("name").InnerText)
+        Assert.IsNull(f.SelectSingleNode("other_info"))
+        StringAssert.DoesNotContain("ABCPK1234F", f.OuterXml)
     End Sub
 End Class
