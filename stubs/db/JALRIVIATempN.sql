@@ -1,6 +1,7 @@
 -- 010 Form 2: the tables frmForm2 reads, each "where code = ...". Figures are REAL, the rest text (dates dd/mm/yyyy),
 -- in the order the positional reads need: ret_PGBP fields 1..Count-45 fill businessincome (33 columns),
 -- Ret_CFLoss fields 2..Count-1 are scanned, every ret_Misc field is matched by the last 3 characters of its name.
+-- ret_BS is in the order 003 reads it by position: balance sheet (19), profit and loss (29), then the "no books" ones.
 CREATE TABLE ret_1 (
   code TEXT COLLATE NOCASE, Ass_name TEXT COLLATE NOCASE, PAN TEXT COLLATE NOCASE, DOB TEXT COLLATE NOCASE,
   Add1 TEXT COLLATE NOCASE, Add2 TEXT COLLATE NOCASE, Add3 TEXT COLLATE NOCASE, Add4 TEXT COLLATE NOCASE,
@@ -43,11 +44,11 @@ CREATE TABLE ret_BS (
   code TEXT COLLATE NOCASE, Fig_9001 REAL, Fig_9005 REAL, Fig_9010 REAL, Fig_9015 REAL, Fig_9020 REAL,
   Fig_9025 REAL, Fig_9030 REAL, Fig_9035 REAL, Fig_9040 REAL, Fig_9045 REAL, Fig_9050 REAL, Fig_9055 REAL,
   Fig_9060 REAL, Fig_9065 REAL, Fig_9070 REAL, Fig_9075 REAL, Fig_9080 REAL, Fig_9085 REAL, Fig_9090 REAL,
-  Fig_9091 REAL, Fig_9092 REAL, Fig_9093 REAL, Fig_9094 REAL, Fig_9250 REAL, Fig_9255 REAL, Fig_9260 REAL,
-  Fig_9265 REAL, Fig_9270 REAL, Fig_9275 REAL, Fig_9280 REAL, Fig_9285 REAL, Fig_9290 REAL, Fig_9295 REAL,
-  Fig_9300 REAL, Fig_9305 REAL, Fig_9310 REAL, Fig_9315 REAL, Fig_9320 REAL, Fig_9325 REAL, Fig_9330 REAL,
-  Fig_9335 REAL, Fig_9340 REAL, Fig_9345 REAL, Fig_9350 REAL, Fig_9355 REAL, Fig_9360 REAL, Fig_9365 REAL,
-  Fig_9370 REAL, Fig_9375 REAL, Fig_9380 REAL, Fig_9385 REAL, Fig_9390 REAL, Fig_9391 REAL, Fig_9392 REAL,
+  Fig_9250 REAL, Fig_9255 REAL, Fig_9260 REAL, Fig_9265 REAL, Fig_9270 REAL, Fig_9275 REAL, Fig_9280 REAL,
+  Fig_9285 REAL, Fig_9290 REAL, Fig_9295 REAL, Fig_9300 REAL, Fig_9305 REAL, Fig_9310 REAL, Fig_9315 REAL,
+  Fig_9320 REAL, Fig_9325 REAL, Fig_9330 REAL, Fig_9335 REAL, Fig_9340 REAL, Fig_9345 REAL, Fig_9350 REAL,
+  Fig_9355 REAL, Fig_9360 REAL, Fig_9365 REAL, Fig_9370 REAL, Fig_9375 REAL, Fig_9380 REAL, Fig_9385 REAL,
+  Fig_9390 REAL, Fig_9091 REAL, Fig_9092 REAL, Fig_9093 REAL, Fig_9094 REAL, Fig_9391 REAL, Fig_9392 REAL,
   Fig_9393 REAL, Fig_9394 REAL
 );
 CREATE TABLE Ret_TaxAudit (
