@@ -55,14 +55,9 @@ INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'In
         Return Query(Path.Combine(d, "itax", "Company.mdb"), "SELECT type,name1,name2,Am3,Am4 FROM misc_items ORDER BY type,Am4;")
     End Function
 
-    ''' <summary>Presses a key in a window (no window manager here to activate it first).</summary>
-    Public Sub Press(window As String, key As String)
-        Run("xdotool", "key --window " & window & " " & key)
-    End Sub
-
-    ''' <summary>Clicks at x,y inside a window (twice for a double-click).</summary>
-    Public Sub Click(window As String, x As Integer, y As Integer, Optional times As Integer = 1)
-        Run("xdotool", "mousemove --window " & window & " " & x & " " & y & " click --repeat " & times & " --delay 120 1")
+    ''' <summary>Double-clicks at x,y inside a window.</summary>
+    Public Sub DoubleClick(window As String, x As Integer, y As Integer)
+        Run("xdotool", "mousemove --window " & window & " " & x & " " & y & " click --repeat 2 --delay 120 1")
         Threading.Thread.Sleep(700)
     End Sub
 End Module
@@ -83,7 +78,7 @@ Public Class J1_TaxA
     <Test> Public Sub WrongAmPathShowsTheConnectionMessageAndEnds()
         Dim d = Prepare("J1bad", "TAXA", amPath:="/nowhere")
         Dim p = Start("iTaxLink")
-        Press(WaitWindow("Information"), "Return")
+        Run("xdotool", "key --window " & WaitWindow("Information") & " Return", check:=False)   ' the window is gone before the key is let go
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("", Stored(d))
     End Sub

@@ -16,7 +16,7 @@ Public Class J2_LinkForm
         Click(w, 67, 202) : Click(w, 417, 114) : Click(WaitWindow("<=>"), 10, 5)  ' Cash in Hand <=> Cash-in-hand
         Click(WaitWindow("Save"), 10, 4)
         Assert.AreEqual("AMLNK|1|7|0.0|" & vbLf & "BSLNK|C7|Liabilities|1.0|2.0" & vbLf & "BSLNK|C7|Assets|3.0|3.0", Links(d))
-        Click(w, 67, 92, 2)
+        DoubleClick(w, 67, 92)
         Click(WaitWindow("Delete", 10), 10, 5)
         Assert.AreEqual("AMLNK|1|7|0.0|" & vbLf & "BSLNK|C7|Assets|3.0|3.0", Links(d))
         Click(w, 447, 344)                                                         ' the link panel's Back

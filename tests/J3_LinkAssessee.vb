@@ -15,7 +15,7 @@ Public Class J3_LinkAssessee
         Click(WaitWindow("Link Assessee"), 10, 4)
         Click(WaitWindow("Audit Manager Assessee"), 65, 87)                        ' Beta Industries
         Click(WaitWindow("Save"), 10, 4)
-        Press(WaitWindow("iTaxLink"), "Return")                                     ' the company code shown
+        Run("xdotool", "key --window " & WaitWindow("iTaxLink") & " Return", check:=False)   ' the company code shown
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("AMLNK|2|7|0.0|", Links(d))
         Assert.AreEqual("BAL|1.0|9000" & vbLf & "BAL|3.0|9000", Stored(d))
@@ -26,7 +26,7 @@ Public Class J3_LinkAssessee
         Query(Path.Combine(d, "am", "balancesheet.mdb"), "INSERT INTO U_fassets_IT(code,t_type,f_name,f_deprate,f_clbal) VALUES('2','I','Furniture',10,900);")
         Dim p = Start("iTaxLink")
         Click(WaitWindow("Link Assessee"), 10, 4)
-        Click(WaitWindow("Audit Manager Assessee"), 65, 87, 2)                     ' double-click Beta Industries
+        DoubleClick(WaitWindow("Audit Manager Assessee"), 65, 87)                     ' double-click Beta Industries
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("IT|1.0|900" & vbLf & "IT|1.0|10" & vbLf & "IT|1.0|Furniture" & vbLf & "PL|1.0|3000" & vbLf & "PL|3.0|1000", Stored(d))
     End Sub
