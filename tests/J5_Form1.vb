@@ -14,10 +14,10 @@ INSERT INTO ret_MD_BE VALUES ('C001','SUB','Kaveri Yarns Ltd','1 Yarn St','','',
  ('C001','BE','P Rao','5 Hill Rd','','','ABCPR5555E','','60'),('C001','BE','M Iyer','6 Bay Rd','','','ABCPI6666F','','40');
 INSERT INTO Ret_eRET (code,C_TYPE,Txt1,Txt2,Txt3,Txt4) VALUES ('C001','GEN','CHE','W','2','1');
 INSERT INTO Ret_eRET (code,C_TYPE,Txt2,Txt3,Txt4,Txt5,Txt6,Txt7) VALUES ('C001','VALLAVEX_C2','Cotton yarn','1','500','2000','300','2200');
-INSERT INTO Ret_TaxAudit VALUES ('C001',1,1,1,1,7777,12.5,8.25,30,55);
+INSERT INTO Ret_TaxAudit (code,Fig_9515,Fig_9630,Fig_9635,Fig_9640,Fig_9795,Fig_9890,Fig_9895,Fig_9900,Fig_9905) VALUES ('C001',1,1,1,1,7777,12.5,8.25,30,55);
 INSERT INTO ret_Comp (code,Fig_702,Fig_703,Fig_760) VALUES ('C001',48000,1500000,1680000);
 INSERT INTO ret_FBT (code,Fig_8551,Fig_8551_a,Fig_8552,Fig_8552_a,Fig_8573,Num_8574) VALUES ('C001',10000,2000,40000,2000,4000,1);
-INSERT INTO ret_BS VALUES ('C001',1000000,200000,300000,50000,0,1550000,900000,300000,600000,0,250000,400000,150000,80000,90000,60000,20000,150000,1550000,5000000,40000,5040000,4800000,240000,160000,0,0,0,0,0,0,0,0);
+INSERT INTO ret_BS (code,Fig_9001,Fig_9005,Fig_9010,Fig_9020,Fig_9090,Fig_9250,Fig_9255,Fig_9265,Fig_9385,Fig_9390) VALUES ('C001',1000000,200000,350000,1550000,1550000,5000000,40000,5040000,4880000,160000);
 INSERT INTO ret_PGBP (code,Fig_1,Fig_33) VALUES ('C001',240000,1500000);
 INSERT INTO Ret_CGain (code,Fig_3390,Fig_3400,Fig_607,Fig_657) VALUES ('C001',70000,95000,50000,200000),('C001',70000,95000,15000,60000);
 INSERT INTO Ret_Dep (code,GRP,Rate,Fig_4,Fig_12,Fig_8650) VALUES ('C001','Buildings','10',100000,12000,900000),('C001','Buildings','10','50000',5000,900000),('C001','Machinery & Plant','15',400000,69000,900000);
@@ -74,7 +74,7 @@ INSERT INTO ret_taxes (code,D_Type,Srno,Date_Dep,Bank_Amt,BSR_Bank,SNO_Chal,Name
         Assert.That(f1.Element("balance_sheet").Elements().Count(), [Is].EqualTo(20))
         Assert.That(f1.Element("profit_loss_account").Elements().Last().Value, [Is].EqualTo("160000"))
         Dim other = f1.Element("other_info")
-        Assert.That(other.Elements().Select(Function(e) e.Name.LocalName).Skip(5).First(), [Is].EqualTo("principalitemdet"))
+        Assert.That(other.Elements().Select(Function(e) e.Name.LocalName).Skip(38).First(), [Is].EqualTo("principalitemdet"))
         Assert.That(other.Element("othinfo_material_consumption_perct").Value, [Is].EqualTo("55"))
         ' capitalgain and depreciation_Sch3: the two rows merged into one, the children first.
         Dim cg = f1.Element("capitalgain")
