@@ -1,0 +1,126 @@
+Imports System.IO
+Imports System.Threading
+Imports System.Xml
+Imports NUnit.Framework
+
+''' <summary>J9: the XML Generator (JALRIVIA2FXML) writes the Form 2F XML of the client named in itax.net,
+''' from Data\mdatemp.mdb, answered from outside as a person would (Browse, the save dialog, Generate).</summary>
+<TestFixture, Category("J9")>
+Public Class J9_Form2F
+    Private drive As String
+    Private output As String
+    Private p As Process
+
+    <SetUp>
+    Public Sub MakeData()
+        drive = NewDir("j9")
+        output = Path.Combine(drive, "form2f.xml")
+        MakeDb(Path.Combine(Bin, "Data"), "mdatemp",
+            "insert into ITS2f (Code,Name,PAN,Status,DOB,Add1,Fig_21,Fig_31,Fig_32,bank_code,bank_no,Bank_type,Bank) values " &
+            "('C001','Ravi Kumar','ABCDE1234F','1','15/08/1965','Pune','250000','12875','11000','123456','00012345','1','State Bank')," &
+            "('C002','Sita Devi','PQRSX9876Z','1','01/04/70','Kolkata','310000','18952','17000','654321','998877','2','Bank of India');" &
+            "insert into ITS2f_1 (Code,Type_F,Fig_5501,Fig_3001,Fig_5030) values ('C001','TOTAL','1500','8000','45000'),('C002','TOTAL','2000','4000','65000');" &
+            "insert into ITS2f_1 (Code,Type_F,Add1,Fig_307,Fig_312,Fig_313,Fig_2001) values " &
+            "('C002','SAL','Govt Office','KOL W 5','CALG01234A','310000','17000'),('C001','SAL','Acme Ltd','PNE W 3','PNEA01234A','250000','11000');")
+        File.WriteAllText(Path.Combine(Bin, "Drive.txt"), drive & vbLf)
+        File.WriteAllText(Path.Combine(drive, "itax.net"), "C001" & vbLf & "C002" & vbLf)
+    End Sub
+
+    <TearDown>
+    Public Sub StopProgram()
+        If Not p.HasExited Then p.Kill()
+    End Sub
+
+    <Test>
+    Public Sub WritesTheClientsForm2F()
+        p = Start("JALRIVIA2FXML")
+        Dim form = WaitWindow("XML Generator")
+        SaveAs(output)
+        Click(WaitWindow("Generate"))
+        Key(NewMessage(form), "Return")
+        Assert.AreEqual(0, WaitExit(p))
+
+        Dim x As New XmlDocument
+        x.Load(output)
+        Dim f = x.SelectSingleNode("/formpatterns/formno2f")
+        Assert.AreEqual("Sita Devi", f("name").InnerText)
+        Assert.AreEqual("1970-04-01", f("dob").InnerText)
+        Assert.AreEqual("310000", f("salaryincome").InnerText)
+        Assert.AreEqual("17000", f("tds").InnerText)
+        Assert.AreEqual("998877", f.SelectSingleNode("bankaccounts/bankaccount/accountnumber").InnerText)
+        Assert.AreEqual("CALG01234A", f.SelectSingleNode("tdsdetails216/tdsdetail2/tan").InnerText)
+        Assert.AreEqual("2000", f.SelectSingleNode("exemptincomes2f/interest").InnerText)
+        Assert.AreEqual("65000", f.SelectSingleNode("cashflowstatement/netbalance").InnerText)
+        Assert.IsFalse(File.Exists(output & "_Dup"))
+    End Sub
+
+    <Test>
+    Public Sub WithoutItaxNetTellsAndStays()
+        File.Delete(Path.Combine(drive, "itax.net"))
+        p = Start("JALRIVIA2FXML")
+        Dim form = WaitWindow("XML Generator")
+        SaveAs(output)
+        Click(WaitWindow("Generate"))
+        Key(NewMessage(form), "Return")
+        Thread.Sleep(1000)
+        Assert.IsFalse(p.HasExited)
+        Assert.IsFalse(File.Exists(output))
+        Click(WaitWindow("Back"))
+        WaitExit(p)
+    End Sub
+
+    ' Browse, then the save dialog answered with the path (a first click may only give the focus).
+    Private Shared Sub SaveAs(file As String)
+        Dim browse = WaitWindow("Browse")
+        Dim dialog As String = Nothing
+        For i = 0 To 59
+            If i Mod 20 = 0 Then Click(browse)
+            dialog = Windows("Save As").FirstOrDefault()
+            If dialog IsNot Nothing Then Exit For
+            Thread.Sleep(500)
+        Next
+        Key(dialog, "ctrl+a")
+        Xdo("type --window " & dialog & " --delay 30 """ & file & """")
+        Key(dialog, "Return")
+        While Windows("Save As").Contains(dialog)
+            Thread.Sleep(300)
+        End While
+        Thread.Sleep(500)
+    End Sub
+
+    ' Without a window manager xdotool cannot activate a window: keys and clicks go to it directly.
+    ' A window that closes on the key it gets makes xdotool complain, so its exit code is not checked.
+    Private Shared Function Xdo(args As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim out = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return out.Trim()
+        End Using
+    End Function
+
+    Private Shared Sub Key(window As String, name As String)
+        Xdo("key --window " & window & " " & name)
+    End Sub
+
+    Private Shared Sub Click(window As String)
+        Xdo("mousemove --window " & window & " 20 8")
+        Xdo("click 1")
+    End Sub
+
+    Private Shared Function Windows(title As String) As String()
+        Return Xdo("search --onlyvisible --name """ & title & """").Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
+    ' The message box: a second window with the program's title.
+    Private Shared Function NewMessage(form As String) As String
+        For i = 1 To 200
+            Dim box = Windows("XML Generator").FirstOrDefault(Function(w) w <> form)
+            If box IsNot Nothing Then Return box
+            Thread.Sleep(300)
+        Next
+        Assert.Fail("no message")
+        Return Nothing
+    End Function
+End Class
