@@ -36,8 +36,8 @@ Public Class J9_Form2F
         p = Start("JALRIVIA2FXML")
         Dim form = WaitWindow("XML Generator")
         SaveAs(output)
-        Click(WaitWindow("Generate"))
-        Key(NewMessage(form), "Return")
+        Click(WaitWindow("Generate"), 20, 8)
+        AnswerMessage(form)
         Assert.AreEqual(0, WaitExit(p))
 
         Dim x As New XmlDocument
@@ -60,67 +60,32 @@ Public Class J9_Form2F
         p = Start("JALRIVIA2FXML")
         Dim form = WaitWindow("XML Generator")
         SaveAs(output)
-        Click(WaitWindow("Generate"))
-        Key(NewMessage(form), "Return")
+        Click(WaitWindow("Generate"), 20, 8)
+        AnswerMessage(form)
         Thread.Sleep(1000)
         Assert.IsFalse(p.HasExited)
         Assert.IsFalse(File.Exists(output))
-        Click(WaitWindow("Back"))
+        Click(WaitWindow("Back"), 20, 8)
         WaitExit(p)
     End Sub
 
-    ' Browse, then the save dialog answered with the path (a first click may only give the focus).
+    ' Browse, then the save dialog answered with the path.
     Private Shared Sub SaveAs(file As String)
-        Dim browse = WaitWindow("Browse")
-        Dim dialog As String = Nothing
-        For i = 0 To 59
-            If i Mod 20 = 0 Then Click(browse)
-            dialog = Windows("Save As").FirstOrDefault()
-            If dialog IsNot Nothing Then Exit For
-            Thread.Sleep(500)
-        Next
-        Key(dialog, "ctrl+a")
-        Xdo("type --window " & dialog & " --delay 30 """ & file & """")
-        Key(dialog, "Return")
-        While Windows("Save As").Contains(dialog)
-            Thread.Sleep(300)
-        End While
-        Thread.Sleep(500)
+        Click(WaitWindow("Browse"), 20, 8)
+        AnswerFileDialog("Save As", file)
     End Sub
 
-    ' Without a window manager xdotool cannot activate a window: keys and clicks go to it directly.
-    ' A window that closes on the key it gets makes xdotool complain, so its exit code is not checked.
-    Private Shared Function Xdo(args As String) As String
-        Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Using p = Process.Start(psi)
-            Dim err = p.StandardError.ReadToEndAsync()
-            Dim out = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return out.Trim()
-        End Using
-    End Function
-
-    Private Shared Sub Key(window As String, name As String)
-        Xdo("key --window " & window & " " & name)
-    End Sub
-
-    Private Shared Sub Click(window As String)
-        Xdo("mousemove --window " & window & " 20 8")
-        Xdo("click 1")
-    End Sub
-
-    Private Shared Function Windows(title As String) As String()
-        Return Xdo("search --onlyvisible --name """ & title & """").Split(New Char() {ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
-    End Function
-
-    ' The message box: a second window with the program's title.
-    Private Shared Function NewMessage(form As String) As String
+    ' The message box (a second window with the program's title) answered with Return.
+    Private Shared Sub AnswerMessage(form As String)
         For i = 1 To 200
-            Dim box = Windows("XML Generator").FirstOrDefault(Function(w) w <> form)
-            If box IsNot Nothing Then Return box
+            Dim box = Run("xdotool", "search --onlyvisible --name ""XML Generator""", check:=False).Split(ControlChars.Lf).
+                Select(Function(w) w.Trim()).FirstOrDefault(Function(w) w <> "" AndAlso w <> form)
+            If box IsNot Nothing Then
+                Run("xdotool", "key --window " & box & " Return", check:=False)
+                Return
+            End If
             Thread.Sleep(300)
         Next
         Assert.Fail("no message")
-        Return Nothing
-    End Function
+    End Sub
 End Class
