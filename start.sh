@@ -16,5 +16,6 @@ tansite() {
 }
 case "$name" in
   WindowsApplication1|ITR6) tansite ;;
+  JALRIVIA2FXML) export FONTCONFIG_FILE="$here/stubs/fonts/fonts.conf" ;;   # button captions (stubs/fonts)
 esac
 exec mono "$here/bin/$name.exe" "$@"
