@@ -887,7 +887,7 @@ Public Class Form1
     ''' <summary>
     ''' Turns a dd/mm/yy or dd/mm/yyyy string into yyyy-mm-dd by character position: day at 1-2,
     ''' month at 4-5, year from 7 on. A two-digit year of "00" maps to 2000, one above 30 maps to
-    ''' 19xx, and 1 to 29 map to 20xx. For example, "15/08/47" gives "1947-08-15", "01/04/05" gives
+    ''' 19xx, and 1 to 30 map to 20xx. For example, "15/08/47" gives "1947-08-15", "01/04/05" gives
     ''' "2005-04-01", and "01/04/2005" gives "2005-04-01". An empty string returns Nothing.
     ''' </summary>
     Private Function JalriviaDate(ByVal TempDate As String) As String
@@ -900,7 +900,7 @@ Public Class Form1
                 TYear = "2000"
             ElseIf Val(Mid(TempDate, 7)) > 30 Then
                 TYear = "19" & Mid(TempDate, 7)
-            ElseIf Val(Mid(TempDate, 7)) > 0 And Val(Mid(TempDate, 7)) < 30 Then
+            ElseIf Val(Mid(TempDate, 7)) > 0 And Val(Mid(TempDate, 7)) <= 30 Then
                 TYear = "20" & Mid(TempDate, 7)
             End If
         Else
