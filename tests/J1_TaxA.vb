@@ -1,8 +1,8 @@
 Imports System.IO
 Imports NUnit.Framework
 
-''' <summary>The iTax link program's data: two Audit-Manager companies (1 with a vertical form, accounts
-''' and 3CD answers; 2 with the older U_AMLink links), iTax's assessee 7 and its tax-audit items, and
+''' <summary>The iTax link program's data: two Audit-Manager companies (1 with a vertical form, accounts,
+''' fixed assets and 3CD answers; 2 with the older U_AMLink links), iTax's assessee 7 and its tax-audit items, and
 ''' AMitax.ini beside the exe (put back after each test).</summary>
 Public Module LinkData
     Private ReadOnly Ini As String = Path.Combine(Bin, "AMitax.ini")
@@ -17,7 +17,7 @@ Public Module LinkData
 INSERT INTO A3CD VALUES('1',1,'Yes'),('1',2,''),('1',3,'Cash basis'),('1',4,'X'),('2',1,'No');
 INSERT INTO M_Vertical_Form(v_id,v_type,v_name,v_TempCode,V_Descr) VALUES (1,'BAL','SOURCES OF FUNDS','',''),
  (2,'BAL','Capital','CAP','Capital Account'),(3,'BAL','Current Liabilities','CL','Current Liabilities'),(4,'BAL','CAP+CL','TOT1','Total'),
- (5,'BAL','APPLICATION OF FUNDS','',''),(6,'BAL','Current Assets','CA','Current Assets'),(7,'BAL','CA','TOT2','Total'),
+ (5,'BAL','APPLICATION OF FUNDS','',''),(6,'BAL','Current Assets','CA','Current Assets'),(6.5,'BAL','Fixed Assets','FA','Fixed Assets'),(7,'BAL','CA+FA','TOT2','Total'),
  (1,'PL','Income','INC','Revenue'),(2,'PL','Expenditure','EXP','Expenses'),(3,'PL','INC-EXP','TOT3','Net Profit');
 INSERT INTO u_Account(Id,Code,A_Id,A_Name,A_Key,A_pKey,A_Type,A_TempCode,A_Group,A_Bal,A_pBal,A_Exp,A_Order,a_deb) VALUES
  (1,'1',2,'Capital Account','1','','Liabilities','CAP',1,0,0,0,1,0),(2,'1',3,'Proprietor''s Capital','1.1','1','Liabilities','',0,12000,10000,1,1,0),
@@ -28,7 +28,9 @@ INSERT INTO u_Account(Id,Code,A_Id,A_Name,A_Key,A_pKey,A_Type,A_TempCode,A_Group
  (11,'1',2,'Expenses','5','','Expenditure','EXP',1,0,0,1,1,1),(12,'1',3,'Purchases','5.1','5','Expenditure','',0,30000,25000,1,1,1),
  (13,'1',4,'Salaries','5.2','5','Expenditure','',0,8000,6000,1,2,1),(14,'2',3,'Capital','1.1','1','Liabilities','CAP',0,7000,0,1,1,0),
  (15,'2',3,'Cash','2.1','2','Assets','CA',0,9000,0,1,1,1),(16,'2',3,'Sales','4.1','4','Income','INC',0,3000,0,1,1,0),
- (17,'2',3,'Rent','5.1','5','Expenditure','EXP',0,1000,0,1,1,1);
+ (17,'2',3,'Rent','5.1','5','Expenditure','EXP',0,1000,0,1,1,1),(18,'1',1,'Fixed Assets','3','','Assets','FA',1,0,0,0,3,1),
+ (19,'1',7,'Furniture','3.1','3','Assets','',0,45000,0,1,1,1);
+INSERT INTO U_ComAssets(code,f_name,f_gross,f_dep,f_net,f_pgross,f_pdep,f_pnet) VALUES('1','Furniture',50000,5000,45000,0,0,0);
 INSERT INTO u_misc VALUES('1','TRANSFER',3,'Liabilities'),('2','TRANSFER',3,'Liabilities');
 INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'Income',1),('2',3,'Expenditure',3);")
         MakeDb(itax, "Company", "INSERT INTO assessee VALUES(7,'Gupta and Sons');" &
@@ -36,6 +38,7 @@ INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'In
         MakeDb(itax, "Balance")
         MakeDb(itax, "tax", "INSERT INTO TaxAudit VALUES('BS_4',1,1,'Proprietor''s capital','','',''),('BS_4',2,2,'','Sundry creditors','',''),
  ('BS_4',3,3,'','','Cash-in-hand',''),('BS_4',4,4,'','','','Bank balance'),('PL_4',1,1,'Sales','','',''),('PL_4',2,2,'Other income','','',''),
+ ('BS_4',5,5,'Fixed assets','','',''),('BS_4',6,6,'','Gross block','',''),('BS_4',7,7,'','Depreciation','',''),('BS_4',8,8,'','Net block','',''),
  ('PL_4',3,3,'Purchases','','',''),('PL_4',4,4,'Salaries','','','');")
         If Shipped Is Nothing Then Shipped = File.ReadAllText(Ini)
         File.WriteAllText(Ini, "[AM]" & vbLf & "AMCODE=1" & vbLf & "AMPATH=" & If(amPath, am) & vbLf &

@@ -649,6 +649,7 @@ skip:
             ExecuteSQL("DELETE from JALRIVIAGeneral where code='" & Trim(Glcode) & "' and type='" & Trim(stype) & "' and amt2=" & Val(SpInc), CnnBal)
             For k As Integer = 0 To Me.lstLink.Items.Count - 1
                 str = Split(Me.lstLink.Items(k), "#")
+                AMValue = ""
                 If Val(Trim(str(0))) = 1 And Trim(str(1)) = "Assets" Then ' Fixed Assets
                     Dim FassetTot() As String = Split(GetAM_Value(str(0), str(1)), "#")
 
