@@ -55,7 +55,7 @@ INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'In
         Return Query(Path.Combine(d, "itax", "Balance.mdb"), "SELECT type,amt1,name8 FROM JALRIVIAGeneral ORDER BY type,amt1,name1;")
     End Function
     Public Function Links(d As String) As String
-        Return Query(Path.Combine(d, "itax", "Company.mdb"), "SELECT type,name1,name2,Am3,Am4 FROM misc_items ORDER BY type,Am4;")
+        Return Query(Path.Combine(d, "itax", "Company.mdb"), "SELECT type,name1,name2,Am3,Am4 FROM misc_items ORDER BY type,Am4,name2;")
     End Function
 
     ''' <summary>Double-clicks at x,y inside a window.</summary>

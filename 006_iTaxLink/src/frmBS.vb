@@ -555,7 +555,7 @@ skip:
         amt = New VallavexGrid(Grid)
 
         If Trim(amt.GetText(1, amt.RowIndex())) <> "" And amt.RowIndex() >= 0 Then
-            atag = GetiTaxID(Trim(Trim(amt.GetText(14, amt.RowIndex()))))
+            atag = GetiTaxID(Trim(Trim(amt.GetText(14, amt.RowIndex()))), Trim(amt.GetText(6, amt.RowIndex())))
             If atag <> "" Then
                 aID = GetiTaxName(atag)
                 FillGrid_Link(atag, Trim(aID))
@@ -563,13 +563,13 @@ skip:
         End If
 
     End Sub
-    Private Function GetiTaxID(ByVal AMID As String) As String
+    Private Function GetiTaxID(ByVal AMID As String, ByVal AType As String) As String
         Dim str() As String
         Dim i As Integer
         If Me.lstLink.Items.Count > 0 Then
             For i = 0 To Me.lstLink.Items.Count - 1
                 str = Split(Me.lstLink.Items(i), "#")
-                If Val(Trim(str(0))) = Val(AMID) Then
+                If Val(Trim(str(0))) = Val(AMID) And Trim(str(1)) = AType Then
                     Return Trim(str(2))
                 End If
             Next
