@@ -4,6 +4,7 @@
 #                      JALRIVIA2FXML, OBLELIX)
 here=$(cd "$(dirname "$0")" && pwd)
 export MONO_IOMAP=all ODBCSYSINI="$here/bin/odbc"
+export FONTCONFIG_FILE="$here/stubs/fonts/fonts.conf"   # the forms' font (stubs/fonts): button captions
 name=$1; shift
 # 002's Form2 (shown by WindowsApplication1 and by ITR6) opens the tax site's challan pages: Mono's
 # WebBrowser gets the engine stand-in (bin/mono-webkit.dll), which fetches the site's fixed address from
@@ -16,6 +17,5 @@ tansite() {
 }
 case "$name" in
   WindowsApplication1|ITR6) tansite ;;
-  JALRIVIA2FXML) export FONTCONFIG_FILE="$here/stubs/fonts/fonts.conf" ;;   # button captions (stubs/fonts)
 esac
 exec mono "$here/bin/$name.exe" "$@"

@@ -31,9 +31,9 @@ Public Class J10_Form2
         Dim xml = Path.Combine(dir, "form2.xml")
         Dim p = Start("OBLELIX")
         Try
-            Dim w = WaitWindow("Xml Generator: Form 2")
-            Click(w, 591, 27) : AnswerFileDialog("Save", xml)    ' Browse
-            Click(w, 504, 59)                                     ' Generate
+            WaitWindow("Xml Generator: Form 2")
+            ClickButton("Browse") : AnswerFileDialog("Save", xml)
+            ClickButton("Generate")
             ' "XMl File has been created at ...": OK ends the program (End) before the key is let go.
             Run("xdotool", "key --window " & WaitWindow("^XML Generator$") & " Return", check:=False)
             Assert.AreEqual(0, WaitExit(p))

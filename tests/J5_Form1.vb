@@ -40,23 +40,19 @@ INSERT INTO ret_taxes (code,D_Type,Srno,Date_Dep,Bank_Amt,BSR_Bank,SNO_Chal,Name
         Dim xml = Path.Combine(dir, "Form1.xml")
         Dim p = Start("Form1Xml")
         WaitWindow("Xml Generator: Form 1")
-        Click(WaitWindow("^Browse$"))
+        ClickButton("Browse")
         Dim dialog = WaitWindow("^Save As$")
         Thread.Sleep(500)
         Run("xdotool", "type --window " & dialog & " --delay 20 """ & xml & """")
         Run("xdotool", "key --window " & dialog & " Return")
         Thread.Sleep(1000)
-        Click(WaitWindow("^Generate$"))
+        ClickButton("Generate")
         Dim msg = WaitWindow("^XML Generator$")
         Thread.Sleep(500)
         Run("xdotool", "key --window " & msg & " Return")
         Assert.That(WaitExit(p), [Is].EqualTo(0))
         Return xml
     End Function
-
-    Private Sub Click(window As String)
-        Run("xdotool", "mousemove --window " & window & " 5 5 click 1")
-    End Sub
 
     <Test>
     Public Sub WritesTheClientsForm1()

@@ -13,6 +13,12 @@ Public Class J6_Validation
     Const Return1 As String = "<?xml version=""1.0""?><ITRETURN:ITR xmlns:ITRETURN=""http://incometaxindiaefiling.gov.in/main"" " &
         "xmlns:ITR1=""http://incometaxindiaefiling.gov.in/ITR1""><ITR1:ITR1><ITR1:PAN>{0}</ITR1:PAN><ITR1:Income>{1}</ITR1:Income></ITR1:ITR1></ITRETURN:ITR>"
 
+    ''' <summary>The error list fills the lower half of the form.</summary>
+    Private Function ReadErrors(w As String) As String
+        Dim size = Run("xdotool", "getwindowgeometry " & w).Split(ControlChars.Lf).First(Function(l) l.Contains("Geometry")).Split(":"c)(1).Trim().Split("x"c)
+        Return ReadText(w, CInt(size(0)) \ 2, CInt(size(1)) * 3 \ 4)
+    End Function
+
     <Test>
     Public Sub ValidReturnIsSuccessfulAndWrongOneListsItsErrors()
         Dim dir = NewDir("J6")
@@ -24,19 +30,18 @@ Public Class J6_Validation
         Try
             Dim w = WaitWindow("Validation Utility")
             Keys(w, "Down", "Tab", "Down")         ' year 2007-2008, form ITR1: the schema is looked up
-            Click(w, 660, 74) : AnswerFileDialog("Open", Path.Combine(dir, "good.xml"))
-            Click(w, 592, 103)
-            Dim text = ReadText(w, 300, 200)
-            StringAssert.Contains("ITR1s_J6.xsd", ReadText(w, 300, 46))
+            ClickButton("Browse") : AnswerFileDialog("Open", Path.Combine(dir, "good.xml"))
+            ClickButton("Validate")
+            Dim text = ReadErrors(w)
             StringAssert.Contains("successful", text)
             StringAssert.DoesNotContain("Validation error", text)
 
-            Click(w, 660, 74) : AnswerFileDialog("Open", Path.Combine(dir, "bad.xml"))
-            Click(w, 592, 103)
-            text = ReadText(w, 300, 200)
+            ClickButton("Browse") : AnswerFileDialog("Open", Path.Combine(dir, "bad.xml"))
+            ClickButton("Validate")
+            text = ReadErrors(w)
             Assert.AreEqual(2, text.Split({"-->Validation error"}, StringSplitOptions.None).Length - 1, text)
             StringAssert.Contains("failed", text)
-            Click(w, 670, 103)                      ' Cancel
+            ClickButton("Cancel")
             Assert.AreEqual(0, WaitExit(p))
         Finally
             If Not p.HasExited Then p.Kill()

@@ -36,7 +36,7 @@ Public Class J9_Form2F
         p = Start("JALRIVIA2FXML")
         Dim form = WaitWindow("XML Generator")
         SaveAs(output)
-        Click(WaitWindow("Generate"), 20, 8)
+        ClickButton("Generate")
         AnswerMessage(form)
         Assert.AreEqual(0, WaitExit(p))
 
@@ -60,18 +60,18 @@ Public Class J9_Form2F
         p = Start("JALRIVIA2FXML")
         Dim form = WaitWindow("XML Generator")
         SaveAs(output)
-        Click(WaitWindow("Generate"), 20, 8)
+        ClickButton("Generate")
         AnswerMessage(form)
         Thread.Sleep(1000)
         Assert.IsFalse(p.HasExited)
         Assert.IsFalse(File.Exists(output))
-        Click(WaitWindow("Back"), 20, 8)
+        ClickButton("Back")
         WaitExit(p)
     End Sub
 
     ' Browse, then the save dialog answered with the path.
     Private Shared Sub SaveAs(file As String)
-        Click(WaitWindow("Browse"), 20, 8)
+        ClickButton("Browse")
         AnswerFileDialog("Save As", file)
     End Sub
 

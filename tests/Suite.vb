@@ -85,6 +85,11 @@ Public Module Suite
         Thread.Sleep(300)
     End Sub
 
+    ''' <summary>Clicks the visible button with this caption (Mono gives each control an X window named by its text).</summary>
+    Public Sub ClickButton(caption As String)
+        Click(WaitWindow("^" & caption & "$"), 8, 8)
+    End Sub
+
     ''' <summary>Clicks into a text field at x,y, selects all of it, copies it and returns the text.</summary>
     Public Function ReadText(window As String, x As Integer, y As Integer) As String
         Click(window, x, y)
