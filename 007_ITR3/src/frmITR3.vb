@@ -160,15 +160,15 @@ Public Class frmITR3
     ''' </summary>
     Private Sub CreateForm2Xml()
         If Glyear = "2007-08" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s.xsd")
         ElseIf Glyear = "2008-09" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s08.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s08.xsd")
         ElseIf Glyear = "2009-10" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s09.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s09.xsd")
         ElseIf Glyear = "2010-11" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s10.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s10.xsd")
         Else
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s11.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR3s11.xsd")
         End If
         FormITR3 = ds.Tables("ITR3")
         ' The single ITR3 root row, with id 1, is added before the section fillers run.
@@ -444,7 +444,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -480,7 +480,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -510,7 +510,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -542,7 +542,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -573,7 +573,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -603,7 +603,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -617,8 +617,7 @@ Public Class frmITR3
     Private Sub RemoveRows_Xml()
 
         Dim inStream As New FileStream(ClientPath, FileMode.Open)
-        ' "_dup" and "_Dup" name the same file because Windows file names are not case-sensitive.
-        Dim p As New FileInfo(ClientPath & "_dup")
+        Dim p As New FileInfo(ClientPath & "_Dup")
         If p.Exists = True Then
             p.Delete()
         End If
@@ -687,7 +686,7 @@ Public Class frmITR3
         sr.Close()
         sw.Close()
 
-        Dim FileC As New FileInfo(ClientPath & "_dup")
+        Dim FileC As New FileInfo(ClientPath & "_Dup")
         Dim NewFile As FileInfo
         NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -701,7 +700,7 @@ Public Class frmITR3
     ''' </summary>
     Private Sub EditXmlFile()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim p As New FileInfo(ClientPath & "_dup")
+        Dim p As New FileInfo(ClientPath & "_Dup")
         If p.Exists = True Then
             p.Delete()
         End If
@@ -772,7 +771,7 @@ Line2:
         sw.Close()
 
         If flg = True Then
-            Dim FileC As New FileInfo(ClientPath & "_dup")
+            Dim FileC As New FileInfo(ClientPath & "_Dup")
             Dim NewFile As FileInfo
             NewFile = FileC.CopyTo(ClientPath, True)
 
@@ -1421,7 +1420,7 @@ Line1:
                 sr.Close()
                 sw.Close()
 
-                Dim FileC As New FileInfo(ClientPath & "_dup")
+                Dim FileC As New FileInfo(ClientPath & "_Dup")
                 Dim NewFile As FileInfo
                 NewFile = FileC.CopyTo(ClientPath, True)
 
