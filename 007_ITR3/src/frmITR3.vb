@@ -1344,8 +1344,8 @@ Last1:
 
     End Sub
     ''' <summary>
-    ''' Copies the first Salaries block, from a line containing StartStr but not EndStr through the
-    ''' first line containing EndStr. Empty "&lt;PANofEmployer /&gt;" lines are left out. The
+    ''' Copies every Salaries block (one for each employer), each from a line containing StartStr
+    ''' but not EndStr through the next line containing EndStr. Empty "&lt;PANofEmployer /&gt;" lines are left out. The
     ''' leading spaces in both markers tie the match to that nesting depth.
     ''' </summary>
     Private Sub edfunGeneral_S(ByVal StartStr As String, ByVal EndStr As String)
@@ -1372,7 +1372,7 @@ Last1:
             Else
                 sw.WriteLine(DirectData)
                 If InStr(DirectData, EndStr, CompareMethod.Text) Then
-                    GoTo Line1
+                    EndValue = 0
                 Else
                     EndValue = 1
                 End If
