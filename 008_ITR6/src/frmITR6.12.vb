@@ -99,7 +99,7 @@ Partial Public Class frmITR6
 		sw.Close()
 		
 		If flg = True Then
-			Dim fileSample As FileInfo = New FileInfo(ClientPath & "_dup")
+			Dim fileSample As FileInfo = New FileInfo(ClientPath & "_Dup")
 			Dim fileCopy As FileInfo = fileSample.CopyTo(ClientPath, True)
 			fileSample.Delete()
 		End If

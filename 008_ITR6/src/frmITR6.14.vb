@@ -280,4 +280,51 @@ Partial Public Class frmITR6
         ' reached, the buffered lines may never reach the file.
         BSInsAS.Close()
     End Sub
+
+    ''' <summary>
+    ''' Appends the PARTA_PLIndAS profit and loss section with every amount fixed at 0, for a
+    ''' client with no INDPL rows; the counterpart of edfunGeneral_BSInsAS.
+    ''' </summary>
+    Private Sub edfunGeneral_PLIndAS()
+        Dim PLIndAS As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        PLIndAS.WriteLine("<PARTA_PLIndAS>")
+        PLIndAS.WriteLine("<CreditsToPL>")
+        PLIndAS.WriteLine("<RevenueFromOperations>")
+        PLIndAS.WriteLine("<SaleOfGoods>0</SaleOfGoods>")
+        PLIndAS.WriteLine("<SaleOfServices>0</SaleOfServices>")
+        PLIndAS.WriteLine("<OtherOperatingRevenues>0</OtherOperatingRevenues>")
+        PLIndAS.WriteLine("<TotRevenueFrmOperations>0</TotRevenueFrmOperations>")
+        PLIndAS.WriteLine("</RevenueFromOperations>")
+        PLIndAS.WriteLine("<OtherIncome>0</OtherIncome>")
+        PLIndAS.WriteLine("<TotalCreditsToPL>0</TotalCreditsToPL>")
+        PLIndAS.WriteLine("</CreditsToPL>")
+        PLIndAS.WriteLine("<DebitsToPL>")
+        PLIndAS.WriteLine("<CostOfMaterialConsumed>0</CostOfMaterialConsumed>")
+        PLIndAS.WriteLine("<PurchaseStockInTrade>0</PurchaseStockInTrade>")
+        PLIndAS.WriteLine("<ChangeInInventories>0</ChangeInInventories>")
+        PLIndAS.WriteLine("<EmployeeBenefitExpense>0</EmployeeBenefitExpense>")
+        PLIndAS.WriteLine("<FinanceCosts>0</FinanceCosts>")
+        PLIndAS.WriteLine("<DepreciationAmortisation>0</DepreciationAmortisation>")
+        PLIndAS.WriteLine("<OtherExpenses>0</OtherExpenses>")
+        PLIndAS.WriteLine("<TotalExpenses>0</TotalExpenses>")
+        PLIndAS.WriteLine("</DebitsToPL>")
+        PLIndAS.WriteLine("<ExceptionalItems>0</ExceptionalItems>")
+        PLIndAS.WriteLine("<ProfitBeforeTax>0</ProfitBeforeTax>")
+        PLIndAS.WriteLine("<TaxExpense>")
+        PLIndAS.WriteLine("<CurrentTax>0</CurrentTax>")
+        PLIndAS.WriteLine("<DeferredTax>0</DeferredTax>")
+        PLIndAS.WriteLine("<TotalTaxExpense>0</TotalTaxExpense>")
+        PLIndAS.WriteLine("</TaxExpense>")
+        PLIndAS.WriteLine("<ProfitAfterTax>0</ProfitAfterTax>")
+        PLIndAS.WriteLine("<OthComprehensiveInc>0</OthComprehensiveInc>")
+        PLIndAS.WriteLine("<TotalComprehensiveInc>0</TotalComprehensiveInc>")
+        PLIndAS.WriteLine("<NoBooksOfAccPL>")
+        PLIndAS.WriteLine("<GrossReceipt>0</GrossReceipt>")
+        PLIndAS.WriteLine("<GrossProfit>0</GrossProfit>")
+        PLIndAS.WriteLine("<Expenses>0</Expenses>")
+        PLIndAS.WriteLine("<NetProfit>0</NetProfit>")
+        PLIndAS.WriteLine("</NoBooksOfAccPL>")
+        PLIndAS.WriteLine("</PARTA_PLIndAS>")
+        PLIndAS.Close()
+    End Sub
 End Class

@@ -109,6 +109,60 @@ Partial Public Class frmITR6
 	End Sub
 	
 	''' <summary>
+	''' Copies each KeyPersons block. The name and designation lines stay first; the lines after
+	''' them are held and written after the address block, so Start, N, D, P, I, <Addr>…</Addr>
+	''' becomes Start, N, D, <Addr>…</Addr>, P, I. Scanning stops where edfunGeneral_Share stops.
+	''' </summary>
+	Private Sub edfunGeneral_Key(ByVal StartStr As String, ByVal EndStr As String)
+		Dim ts As StreamReader
+		Dim myWriter As StreamWriter
+		Dim Temp1 As String
+		Dim Held As New List(Of String)
+		Dim tAddress As String = "AddressDetail>"
+		
+		If Val(Mid(GlYear, 1, 4)) >= 2017 Then tAddress = "AddressDetailWithZipCode>"
+		fs = New FileStream(ClientPath, FileMode.Open)
+		myWriter = New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+		ts = New StreamReader(fs)
+		
+		Do While ts.Peek() > -1
+			Temp1 = ts.ReadLine
+			If Temp1 = "    </PartA_GEN2For6>" Then Exit Do
+			If InStr(Temp1, StartStr, CompareMethod.Text) And InStr(Temp1, Trim(EndStr), CompareMethod.Text) = 0 Then
+				myWriter.WriteLine(Temp1)
+				myWriter.WriteLine(ts.ReadLine)
+				myWriter.WriteLine(ts.ReadLine)
+				Held.Clear()
+				Temp1 = ts.ReadLine
+				Do While Temp1 IsNot Nothing AndAlso Trim(Temp1) <> "<" & tAddress And InStr(Temp1, EndStr, CompareMethod.Text) = 0
+					Held.Add(Temp1)
+					Temp1 = ts.ReadLine
+				Loop
+				If Trim(Temp1) = "<" & tAddress Then
+					Do While Temp1 IsNot Nothing AndAlso InStr(Temp1, "</" & tAddress, CompareMethod.Text) = 0
+						myWriter.WriteLine(Temp1)
+						Temp1 = ts.ReadLine
+					Loop
+					myWriter.WriteLine(Temp1)
+					Temp1 = ts.ReadLine
+				End If
+				For Each Temp As String In Held
+					myWriter.WriteLine(Temp)
+				Next
+				Do While Temp1 IsNot Nothing AndAlso InStr(Temp1, EndStr, CompareMethod.Text) = 0
+					myWriter.WriteLine(Temp1)
+					Temp1 = ts.ReadLine
+				Loop
+				If Temp1 IsNot Nothing Then myWriter.WriteLine(Temp1)
+			End If
+		Loop 
+		
+		ts.Close()
+		myWriter.Close()
+		
+	End Sub
+	
+	''' <summary>
 	''' In each StartStr block, the first child moves after the slump-sale block. Each asset block
 	''' has its cost tags renamed and its three leading lines moved after its body. Children two to
 	''' four move to the end, followed by the two LTCG totals.

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.String
 
 Partial Public Class frmITR6
     Inherits System.Windows.Forms.Form
@@ -368,12 +367,12 @@ Partial Public Class frmITR6
         edfunGeneral_2("<ScheduleBA >", "</ScheduleBA>")
         If Val(Mid(GlYear, 1, 4)) < 2012 Then
             edfunGeneral_1("<ScheduleHP >")
-            edfunGeneral_H("<PropertyDetails>", "</PropertyDetails>")
+            edfunGeneral_H_2015("<PropertyDetails>", "</PropertyDetails>")
             edfunGeneral_2("<RentOfEarlierYrSec25AandAA>", "</TotalIncomeChargeableUnHP>")
             edfunGeneral_1("</ScheduleHP>")
         ElseIf Val(Mid(GlYear, 1, 4)) >= 2012 And Val(Mid(GlYear, 1, 4)) < 2015 Then
             edfunGeneral_1("<ScheduleHP >")
-            edfunGeneral_H_2012("<PropertyDetails>", "</PropertyDetails>")
+            edfunGeneral_H_2015("<PropertyDetails>", "</PropertyDetails>")
             edfunGeneral_2("<RentOfEarlierYrSec25AandAA>", "</TotalIncomeChargeableUnHP>")
             edfunGeneral_1("</ScheduleHP>")
         ElseIf Val(Mid(GlYear, 1, 4)) >= 2015 And Val(Mid(GlYear, 1, 4)) < 2017 Then
@@ -449,7 +448,7 @@ Partial Public Class frmITR6
         edfunGeneral_1("</SummaryFromDeprSch>")
         edfunGeneral_1("</ScheduleDEP>")
 
-        edfunGeneral_D("<ScheduleDCG >", "</ScheduleDCG>")
+        edfunGeneral_2("<ScheduleDCG >", "</ScheduleDCG>")
 
         edfunGeneral_2("<ScheduleESR >", "</ScheduleESR>")
 
@@ -559,14 +558,14 @@ Partial Public Class frmITR6
 
         If Val(Mid(GlYear, 1, 4)) < 2012 Then
             edfunGeneral_1("<Schedule80G >")
-            edfunGeneral_80("<Don100Percent>", "</Don100Percent>")
+            edfunGeneral_80_2019("<Don100Percent>", "</Don100Percent>")
             If FLG_NO_50 = True Then
-                edfunGeneral_80("<Don50PercentNoApprReqd>", "</Don50PercentNoApprReqd>")
+                edfunGeneral_80_2019("<Don50PercentNoApprReqd>", "</Don50PercentNoApprReqd>")
             Else
                 edfunGeneral_2("<Don50PercentNoApprReqd>", "</Don50PercentNoApprReqd>")
             End If
             If FLG_50 = True Then
-                edfunGeneral_80_2("<Don50PercentApprReqd>", "</Don50PercentApprReqd>")
+                edfunGeneral_80_2019("<Don50PercentApprReqd>", "</Don50PercentApprReqd>")
             Else
                 edfunGeneral_2("<Don50PercentApprReqd>", "</Don50PercentApprReqd>")
             End If
@@ -574,10 +573,10 @@ Partial Public Class frmITR6
             edfunGeneral_1("</Schedule80G>")
         Else
             edfunGeneral_1("<Schedule80G")
-            edfunGeneral_80_2012("<Don100Percent>", "</Don100Percent>")
-            edfunGeneral_80_2012("<Don50PercentNoApprReqd>", "</Don50PercentNoApprReqd>")
-            edfunGeneral_80_2012("<Don100PercentApprReqd>", "</Don100PercentApprReqd>")
-            edfunGeneral_80_2012("<Don50PercentApprReqd>", "</Don50PercentApprReqd>")
+            edfunGeneral_80_2019("<Don100Percent>", "</Don100Percent>")
+            edfunGeneral_80_2019("<Don50PercentNoApprReqd>", "</Don50PercentNoApprReqd>")
+            edfunGeneral_80_2019("<Don100PercentApprReqd>", "</Don100PercentApprReqd>")
+            edfunGeneral_80_2019("<Don50PercentApprReqd>", "</Don50PercentApprReqd>")
             edfunGeneral_1("<TotalDonationsUs80G>")
             edfunGeneral_1("<TotalEligibleDonationsUs80G>")
             edfunGeneral_1("</Schedule80G>")
@@ -849,8 +848,7 @@ Partial Public Class frmITR6
                 ' flushed, before CopyTo overwrites ClientPath.
                 oRead_1.Close()
                 Wrt.Close()
-                ' Windows file names ignore case, so "_dup" opens the "_Dup" file written above.
-                Dt = New FileInfo(ClientPath & "_dup")
+                Dt = New FileInfo(ClientPath & "_Dup")
                 ' The copy with the digest replaces the return, then the temporary file is
                 ' removed.
                 CopyDt = Dt.CopyTo(ClientPath, True)

@@ -156,4 +156,76 @@ next1:
         rsEmp = Nothing
     End Sub
 
+    ''' <summary>
+    ''' From 2014: appends ScheduleFSI, one ScheduleFSIDtls for each country held as a ret_taxes
+    ''' REB90 row (as ScheduleFSI reads them, with bank_amt the tax paid outside India and
+    ''' last_amt the relief); nothing without rows. The DataSet is not read.
+    ''' </summary>
+    Public Sub ScheduleFSI_2014_Details(ByVal ds As DataSet)
+        Dim sw As StreamWriter = New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rsEmp As New ADODB.Recordset
+        Dim Heads() As String = {"IncFromHP", "IncFromBusiness", "IncCapGain", "IncOthSrc"}
+        Dim Cols() As String = {"nat_payment", "fig_tot1", "fig_tot2", "circle"}
+        rsEmp.CursorLocation = 3
+        rsEmp.Open(NewSqlCommand(con, "Select * from Ret_Taxes where code = ? and d_type = 'REB90' and name_bank <>''", Trim(Glcode)), , 3, 3)
+        If rsEmp.RecordCount > 0 Then
+            sw.WriteLine(" <ScheduleFSI>")
+            Do While Not rsEmp.EOF
+                sw.WriteLine("   <ScheduleFSIDtls>")
+                sw.WriteLine("     <CountryCodeExcludingIndia>" & rsEmp("add_bank1").Value & "" & "</CountryCodeExcludingIndia>")
+                sw.WriteLine("     <TaxIdentificationNo>" & rsEmp("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                For i As Integer = 0 To 3
+                    sw.WriteLine("     <" & Heads(i) & "><IncFromOutsideIndia>" & Val(rsEmp(Cols(i)).Value & "") & "</IncFromOutsideIndia></" & Heads(i) & ">")
+                Next
+                sw.WriteLine("     <TotalCountryWise>")
+                sw.WriteLine("       <IncFromOutsideIndia>" & Val(rsEmp("amt_recd").Value & "") & "</IncFromOutsideIndia>")
+                sw.WriteLine("       <TaxPaidOutsideIndia>" & Val(rsEmp("bank_amt").Value & "") & "</TaxPaidOutsideIndia>")
+                sw.WriteLine("       <TaxReliefinIndia>" & Val(rsEmp("last_amt").Value & "") & "</TaxReliefinIndia>")
+                sw.WriteLine("     </TotalCountryWise>")
+                sw.WriteLine("     <DTAAReliefUs90or90A>" & IIf(Val(rsEmp("PIN").Value & "") = 1, "90", "91") & "</DTAAReliefUs90or90A>")
+                sw.WriteLine("   </ScheduleFSIDtls>")
+                rsEmp.MoveNext()
+            Loop
+            sw.WriteLine(" </ScheduleFSI>")
+        End If
+        sw.Close()
+        rsEmp.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Before 2014: appends ITRScheduleTR, the relief for taxes paid outside India, from the same
+    ''' REB90 rows: bank_amt the tax paid, last_amt the relief, PIN 1 a relief under section 90.
+    ''' </summary>
+    Public Sub ScheduleTR()
+        Dim sw As StreamWriter = New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rsEmp As New ADODB.Recordset
+        Dim totpaid As Double = 0, totrelief As Double = 0, totdtaa As Double = 0
+        rsEmp.CursorLocation = 3
+        rsEmp.Open(NewSqlCommand(con, "Select * from Ret_Taxes where code = ? and d_type = 'REB90' and name_bank <>''", Trim(Glcode)), , 3, 3)
+        If rsEmp.RecordCount > 0 Then
+            sw.WriteLine(" <ITRScheduleTR>")
+            Do While Not rsEmp.EOF
+                sw.WriteLine("   <ScheduleTR>")
+                sw.WriteLine("     <CountryName>" & rsEmp("name_bank").Value & "" & "</CountryName>")
+                sw.WriteLine("     <CountryCode>" & rsEmp("add_bank1").Value & "" & "</CountryCode>")
+                sw.WriteLine("     <TaxIdentificationNo>" & rsEmp("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <TaxPaidOutsideIndia>" & Val(rsEmp("bank_amt").Value & "") & "</TaxPaidOutsideIndia>")
+                sw.WriteLine("     <TaxReliefAvailable>" & Val(rsEmp("last_amt").Value & "") & "</TaxReliefAvailable>")
+                sw.WriteLine("     <ReliefClaimedUsSection>" & IIf(Val(rsEmp("PIN").Value & "") = 1, "90", "91") & "</ReliefClaimedUsSection>")
+                sw.WriteLine("   </ScheduleTR>")
+                totpaid = totpaid + Val(rsEmp("bank_amt").Value & "")
+                totrelief = totrelief + Val(rsEmp("last_amt").Value & "")
+                If Val(rsEmp("PIN").Value & "") = 1 Then totdtaa = totdtaa + Val(rsEmp("last_amt").Value & "")
+                rsEmp.MoveNext()
+            Loop
+            sw.WriteLine("   <TotalTaxPaidOutsideIndia>" & totpaid & "</TotalTaxPaidOutsideIndia>")
+            sw.WriteLine("   <TotalTaxReliefOutsideIndia>" & totrelief & "</TotalTaxReliefOutsideIndia>")
+            sw.WriteLine("   <TaxReliefOutsideIndiaDTAA>" & totdtaa & "</TaxReliefOutsideIndiaDTAA>")
+            sw.WriteLine("   <TaxReliefOutsideIndiaNotDTAA>" & totrelief - totdtaa & "</TaxReliefOutsideIndiaNotDTAA>")
+            sw.WriteLine(" </ITRScheduleTR>")
+        End If
+        sw.Close()
+        rsEmp.Close()
+    End Sub
+
 End Class

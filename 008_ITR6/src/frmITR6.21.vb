@@ -117,4 +117,25 @@ Partial Public Class frmITR6
 
         swEFile.Close()
     End Sub
+
+    ''' <summary>
+    ''' From 2019: appends, after PLUs44sChapXIIGOthrUs115B, the profit of a life insurance business
+    ''' under section 115B and the profit from activities under rules 7A, 7B and 8, from the client's
+    ''' ret_PGBP figures FIG_4B and FIG_4C (0 without a row).
+    ''' </summary>
+    Private Sub Fill_Bus_2019()
+        Dim Rs As New ADODB.Recordset
+        Dim Fig4b, Fig4c As Double
+        Rs.CursorLocation = CursorLocationEnum.adUseClient
+        Rs.Open(NewSqlCommand(con, "select * from ret_PGBP where code = ?", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If Rs.RecordCount > 0 Then
+            Fig4b = Val(Rs.Fields("FIG_4B").Value & "")
+            Fig4c = Val(Rs.Fields("FIG_4C").Value & "")
+        End If
+        Rs.Close()
+        Dim swEFile As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        swEFile.WriteLine("<PLUs115BLifeInsBus>" & Fig4b & "</PLUs115BLifeInsBus>")
+        swEFile.WriteLine("<PLFrmActRule7A7B8>" & Fig4c & "</PLFrmActRule7A7B8>")
+        swEFile.Close()
+    End Sub
 End Class

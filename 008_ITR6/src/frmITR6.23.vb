@@ -150,4 +150,50 @@ Partial Public Class frmITR6
         DupSW.WriteLine("</ShortTermCapitalGain>")
         DupSW.Close()
     End Sub
+    ''' <summary>
+    ''' From 2018: appends the expenditure in respect of entities registered or not registered
+    ''' under GST, from the EXPGST efile row (num1 to num6); nothing without that row.
+    ''' </summary>
+    Private Sub edfunGeneral_EXPGST()
+        Dim DupSW As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rs3 As New ADODB.Recordset
+        Dim Tags() As String = {"ExpRegGSTExemptSupply", "ExpRegGSTCompScheme", "ExpRegGSTOthers", "TotPaymentRegGST", "ExpUnregGST", "TotalExpenditure"}
+        rs3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs3.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'EXPGST'", Trim(Glcode)), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        If rs3.RecordCount > 0 Then
+            DupSW.WriteLine("<ExpIndntfdGST>")
+            For i As Integer = 0 To 5
+                DupSW.WriteLine("<" & Tags(i) & ">" & Val(rs3.Fields("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
+            Next
+            DupSW.WriteLine("</ExpIndntfdGST>")
+        End If
+        rs3.Close()
+        DupSW.Close()
+    End Sub
+    ''' <summary>
+    ''' From 2018: appends ScheduleGST, the turnover reported for GST, one GSTINDtls for each PRGST
+    ''' efile row (txt1 the GSTIN, num1 the turnover) and their total; nothing without rows.
+    ''' </summary>
+    Private Sub edfunGeneral_PRGST()
+        Dim DupSW As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rs3 As New ADODB.Recordset
+        Dim Tot As Double = 0
+        rs3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs3.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'PRGST'", Trim(Glcode)), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        If rs3.RecordCount > 0 Then
+            DupSW.WriteLine("<ScheduleGST>")
+            Do While Not rs3.EOF
+                DupSW.WriteLine("<GSTINDtls>")
+                DupSW.WriteLine("<GSTINNo>" & Trim(rs3.Fields("txt1").Value & "") & "</GSTINNo>")
+                DupSW.WriteLine("<AmtTurnGrossRcptGSTIN>" & Val(rs3.Fields("num1").Value & "") & "</AmtTurnGrossRcptGSTIN>")
+                DupSW.WriteLine("</GSTINDtls>")
+                Tot = Tot + Val(rs3.Fields("num1").Value & "")
+                rs3.MoveNext()
+            Loop
+            DupSW.WriteLine("<TotAmtTurnGrossRcptGSTIN>" & Tot & "</TotAmtTurnGrossRcptGSTIN>")
+            DupSW.WriteLine("</ScheduleGST>")
+        End If
+        rs3.Close()
+        DupSW.Close()
+    End Sub
 End Class

@@ -288,4 +288,76 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
         fs = Nothing
     End Sub
 
+    ''' <summary>
+    ''' Appends one OthAuditDtls entry for each audit report under another section of the Act
+    ''' (efile rows of type OTHAUDIT: txt1 the section, date1 the date of the report).
+    ''' </summary>
+    Private Sub ADDOthAudit()
+        Dim SW As New IO.StreamWriter(New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        Dim Rs As New ADODB.Recordset
+        Rs.CursorLocation = CursorLocationEnum.adUseClient
+        Rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'OTHAUDIT' order by num1", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not Rs.EOF
+            SW.WriteLine("<OthAuditDtls>")
+            SW.WriteLine("<SectionCode>" & Trim(Rs("txt1").Value & "") & "</SectionCode>")
+            SW.WriteLine("<AuditDate>" & JalriviaDate(Rs("date1").Value & "") & "</AuditDate>")
+            SW.WriteLine("</OthAuditDtls>")
+            Rs.MoveNext()
+        Loop
+        Rs.Close()
+        SW.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Appends one OwnershipInfo entry for each owner held in ret_dep1 under d_type OWNER:
+    ''' name, address (descr, city, state, pin), PAN in fig_1 and the share in fig_2.
+    ''' </summary>
+    Private Sub ADDOwner()
+        Dim SW As New IO.StreamWriter(New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        Dim Rs As New ADODB.Recordset
+        Rs.CursorLocation = CursorLocationEnum.adUseClient
+        Rs.Open(NewSqlCommand(con, "select * from ret_dep1 where code = ? and d_type = 'OWNER'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not Rs.EOF
+            SW.WriteLine("<OwnershipInfo>")
+            SW.WriteLine("<Name>" & Rs("name").Value & "" & "</Name>")
+            SW.WriteLine("<AddressDetailWithZipCode>")
+            SW.WriteLine("<AddrDetail>" & Rs("descr").Value & "" & "</AddrDetail>")
+            SW.WriteLine("<CityOrTownOrDistrict>" & Rs("city").Value & "" & "</CityOrTownOrDistrict>")
+            SW.WriteLine("<StateCode>" & Rs("state").Value & "" & "</StateCode>")
+            SW.WriteLine("<CountryCode>91</CountryCode>")
+            SW.WriteLine("<PinCode>" & Rs("pin").Value & "" & "</PinCode>")
+            SW.WriteLine("</AddressDetailWithZipCode>")
+            SW.WriteLine("<PAN>" & Trim(Rs("fig_1").Value & "") & "</PAN>")
+            SW.WriteLine("<Percentage>" & Val(Rs("fig_2").Value & "") & "</Percentage>")
+            SW.WriteLine("</OwnershipInfo>")
+            Rs.MoveNext()
+        Loop
+        Rs.Close()
+        SW.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Appends the raw materials of a manufacturing concern, one RawMaterial entry for each efile
+    ''' row of type MANU: txt1 item, txt2 unit, num1 to num8 the quantities.
+    ''' </summary>
+    Private Sub ADDManu()
+        Dim SW As New IO.StreamWriter(New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        Dim Rs As New ADODB.Recordset
+        Dim Tags() As String = {"OpeningStock", "Purchase", "Consumption", "Sales", "ClosingStock", "YieldFinishedProducts", "PercentYield", "Shortage"}
+        Rs.CursorLocation = CursorLocationEnum.adUseClient
+        Rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'MANU'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not Rs.EOF
+            SW.WriteLine("<RawMaterial>")
+            SW.WriteLine("<ItemName>" & Rs("txt1").Value & "" & "</ItemName>")
+            SW.WriteLine("<UnitCode>" & Rs("txt2").Value & "" & "</UnitCode>")
+            For i As Integer = 0 To 7
+                SW.WriteLine("<" & Tags(i) & ">" & Val(Rs("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
+            Next
+            SW.WriteLine("</RawMaterial>")
+            Rs.MoveNext()
+        Loop
+        Rs.Close()
+        SW.Close()
+    End Sub
+
 End Class

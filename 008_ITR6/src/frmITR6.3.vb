@@ -61,4 +61,59 @@ Partial Public Class frmITR6
         SW.Close()
     End Sub
 
+    ''' <summary>
+    ''' For an updated return (section 139(8A), TempRetFileSec "21"): appends PartA_139_8A with the
+    ''' PAN from ret_1, the earlier return from the DATE9 efile row (txt1 receipt, date2 filed on)
+    ''' and the reason and period from the UPDRET efile row (txt1, txt2).
+    ''' </summary>
+    Private Sub FillUp_Ret1()
+        Dim SW As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim temp_rs As New Recordset
+        temp_rs.CursorLocation = CursorLocationEnum.adUseClient
+        SW.WriteLine("<PartA_139_8A>")
+        temp_rs.Open(NewSqlCommand(con, "select pan from ret_1 where code = ?", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If temp_rs.RecordCount > 0 Then SW.WriteLine("<PAN>" & Trim(temp_rs("pan").Value & "") & "</PAN>")
+        temp_rs.Close()
+        SW.WriteLine("<AssessmentYear>" & Mid(GlYear, 1, 4) & "</AssessmentYear>")
+        temp_rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'DATE9'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If temp_rs.RecordCount > 0 AndAlso temp_rs("txt1").Value & "" <> "" Then
+            SW.WriteLine("<PreviouslyFiledForThisAY>Y</PreviouslyFiledForThisAY>")
+            SW.WriteLine("<ReceiptNo>" & temp_rs("txt1").Value & "" & "</ReceiptNo>")
+            SW.WriteLine("<OrigRetFiledDate>" & JalriviaDate(temp_rs("date2").Value & "") & "</OrigRetFiledDate>")
+        Else
+            SW.WriteLine("<PreviouslyFiledForThisAY>N</PreviouslyFiledForThisAY>")
+        End If
+        temp_rs.Close()
+        temp_rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'UPDRET'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If temp_rs.RecordCount > 0 Then
+            SW.WriteLine("<LaidOutIn>" & temp_rs("txt1").Value & "" & "</LaidOutIn>")
+            SW.WriteLine("<UpdatedReturnDuringPeriod>" & temp_rs("txt2").Value & "" & "</UpdatedReturnDuringPeriod>")
+        End If
+        temp_rs.Close()
+        SW.WriteLine("<ITRFormUpdatingInc>ITR6</ITRFormUpdatingInc>")
+        SW.WriteLine("</PartA_139_8A>")
+        SW.Close()
+    End Sub
+
+    ''' <summary>
+    ''' For an updated return: appends PartB-ATI, the additional tax on the updated income, from the
+    ''' figures num1 to num8 of the UPDRET efile row (nothing without that row).
+    ''' </summary>
+    Private Sub FillUp_Ret2()
+        Dim SW As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim temp_rs As New Recordset
+        Dim Tags() As String = {"TotIncAsPerLastReturn", "TotIncUpdatedReturn", "AddIncUpdatedReturn", "TaxPayableUpdatedReturn", "TaxPaidLastReturn", "AddTaxPayable", "AddTaxUs140B", "NetPayable"}
+        temp_rs.CursorLocation = CursorLocationEnum.adUseClient
+        temp_rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'UPDRET'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If temp_rs.RecordCount > 0 Then
+            SW.WriteLine("<PartB-ATI>")
+            For i As Integer = 0 To 7
+                SW.WriteLine("<" & Tags(i) & ">" & Val(temp_rs("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
+            Next
+            SW.WriteLine("</PartB-ATI>")
+        End If
+        temp_rs.Close()
+        SW.Close()
+    End Sub
+
 End Class

@@ -262,7 +262,7 @@ Partial Public Class frmITR6
         End If
 
         Call edfunGeneral_1("<ScheduleHP >")
-        Call edfunGeneral_H_2019("<PropertyDetails>", "</PropertyDetails>")
+        Call edfunGeneral_H_2017("<PropertyDetails>", "</PropertyDetails>")
         Call edfunGeneral_1("</TotalIncomeChargeableUnHP>")
         Call edfunGeneral_1("</ScheduleHP>")
 
@@ -310,7 +310,7 @@ Partial Public Class frmITR6
         Call edfunGeneral_1("</SummaryFromDeprSch>")
 
         Call edfunGeneral_1("</ScheduleDEP>")
-        Call edfunGeneral_D("<ScheduleDCG >", "</ScheduleDCG>")
+        Call edfunGeneral_2("<ScheduleDCG >", "</ScheduleDCG>", False)
         Call edfunGeneral_2("<ScheduleESR >", "</ScheduleESR>", False)
 
         ''''Change on 02022010
@@ -490,7 +490,7 @@ Partial Public Class frmITR6
             Call edfunGeneral_DDT_2020("<DDT>", "</DDT>")
         End If
         Call edfunGeneral_1("</ScheduleDDT>")
-        Call ScheduleFSI_2019_Details(ds)
+        Call ScheduleFSI_2014_Details(ds)
         Call edfunGeneral_1("<ScheduleTR1 >")
         Call edfunGeneral_2_SI("<ScheduleTR>", "</ScheduleTR>", False)
         Call edfunGeneral_1("<TotalTaxOutsideIndia>")
@@ -729,9 +729,7 @@ Partial Public Class frmITR6
                 End While
                 iTaxSReader.Close()
                 swrite.Close()
-                ' This name differs from "_Dup" above only in letter case, and Windows file names
-                ' ignore case, so it is the same file.
-                fi5 = New FileInfo(ClientPath & "_dup")
+                fi5 = New FileInfo(ClientPath & "_Dup")
                 ' The copy overwrites the original return before the temporary file is deleted. If
                 ' the copy fails, the temporary file stays and the original is left as it was.
                 fi3 = fi5.CopyTo(ClientPath, True)

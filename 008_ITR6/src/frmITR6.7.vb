@@ -158,7 +158,7 @@ Partial Public Class frmITR6
 
         ' The reader and writer must be closed before this point, because CopyTo overwrites
         ' ClientPath and the original stream held it open.
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -206,7 +206,7 @@ Partial Public Class frmITR6
             readSHS.Close()
             writeSHS.Close()
 
-            fname = New FileInfo(ClientPath & "_dup")
+            fname = New FileInfo(ClientPath & "_Dup")
             wfnme = fname.CopyTo(ClientPath, True)
             fname.Delete()
         End If
@@ -250,7 +250,7 @@ Partial Public Class frmITR6
                 readSHS.Close()
                 writeSHS.Close()
 
-                fname = New FileInfo(ClientPath & "_dup")
+                fname = New FileInfo(ClientPath & "_Dup")
                 wfnme = fname.CopyTo(ClientPath, True)
                 fname.Delete()
             End If
@@ -282,7 +282,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -354,7 +354,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -389,7 +389,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -417,7 +417,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -443,7 +443,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -472,7 +472,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -501,7 +501,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -530,7 +530,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub

@@ -68,9 +68,8 @@ Nextl:
 
         sr.Close()
         sw.Close()
-        ' "_dup" and "_Dup" name the same file, because Windows file names ignore case. The copy
-        ' replaces ClientPath and the temporary file is removed.
-        dir2 = New FileInfo(ClientPath & "_dup")
+        ' The copy replaces ClientPath and the temporary file is removed.
+        dir2 = New FileInfo(ClientPath & "_Dup")
         file = dir2.CopyTo(ClientPath, True)
         dir2.Delete()
     End Sub
@@ -126,7 +125,7 @@ Nextl:
 
         sr.Close()
         sw.Close()
-        dir2 = New FileInfo(ClientPath & "_dup")
+        dir2 = New FileInfo(ClientPath & "_Dup")
         file = dir2.CopyTo(ClientPath, True)
         dir2.Delete()
     End Sub
@@ -187,13 +186,13 @@ Nextl:
 
         sr.Close()
         sw.Close()
-        dir2 = New FileInfo(ClientPath & "_dup")
+        dir2 = New FileInfo(ClientPath & "_Dup")
         file = dir2.CopyTo(ClientPath, True)
         dir2.Delete()
     End Sub
     Private Sub RemoveRows_Xml()
         Dim fs As New FileStream(ClientPath, FileMode.Open)
-        Dim f1 As New FileInfo(ClientPath & "_dup")
+        Dim f1 As New FileInfo(ClientPath & "_Dup")
         ' CreateNew fails if the file exists, so any leftover copy is removed first.
         If f1.Exists Then
             f1.Delete()
@@ -239,7 +238,7 @@ Nextl:
     End Sub
     Private Sub EditXmlFile()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim f1 As New FileInfo(ClientPath & "_dup")
+        Dim f1 As New FileInfo(ClientPath & "_Dup")
         If f1.Exists Then
             f1.Delete()
         End If
@@ -300,7 +299,7 @@ Nextl:
         If flg Then
             Dim Dir1 As FileInfo
             Dim file1 As FileInfo
-            Dir1 = New FileInfo(ClientPath & "_dup")
+            Dir1 = New FileInfo(ClientPath & "_Dup")
             file1 = Dir1.CopyTo(ClientPath, True)
             Dir1.Delete()
         End If
@@ -333,6 +332,51 @@ Nextl:
         Loop
 last1:
         sr.Close()
+        sw.Close()
+    End Sub
+    ''' <summary>
+    ''' Appends, after AnyOtherIncome in ScheduleOS, one OthersGrossDtls entry for each other
+    ''' income held as an efile row of type OTH_OTH (txt1 its nature, num1 its amount).
+    ''' </summary>
+    Private Sub OTH_OTH()
+        Dim sw As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rs As New ADODB.Recordset
+        rs.CursorLocation = CursorLocationEnum.adUseClient
+        rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'OTH_OTH'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not rs.EOF
+            sw.WriteLine("<OthersGrossDtls>")
+            sw.WriteLine("<SourceDescription>" & rs.Fields("txt1").Value & "" & "</SourceDescription>")
+            sw.WriteLine("<SourceAmount>" & Val(rs.Fields("num1").Value & "") & "</SourceAmount>")
+            sw.WriteLine("</OthersGrossDtls>")
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        sw.Close()
+    End Sub
+    ''' <summary>
+    ''' Appends, after IncChargeableFrmOthSrc, the receipt of dividend (txt1 DIVIDEND) or lottery
+    ''' income by period, from efile rows of type OTH_LAST: num1 to num5 are the amounts up to
+    ''' 15 June, 15 September, 15 December, 15 March and 31 March.
+    ''' </summary>
+    Private Sub OTH_NewLast()
+        Dim sw As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rs As New ADODB.Recordset
+        Dim Tags() As String = {"Upto15Of6", "Upto15Of9", "Up16Of9To15Of12", "Up16Of12To15Of3", "Up16Of3To31Of3"}
+        Dim Head As String
+        rs.CursorLocation = CursorLocationEnum.adUseClient
+        rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'OTH_LAST'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not rs.EOF
+            If UCase(Trim(rs.Fields("txt1").Value & "")) = "DIVIDEND" Then Head = "DividendIncUs115BBDA" Else Head = "IncFrmLottery"
+            sw.WriteLine("<" & Head & ">")
+            sw.WriteLine("<DateRange>")
+            For i As Integer = 0 To 4
+                sw.WriteLine("<" & Tags(i) & ">" & Val(rs.Fields("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
+            Next
+            sw.WriteLine("</DateRange>")
+            sw.WriteLine("</" & Head & ">")
+            rs.MoveNext()
+        Loop
+        rs.Close()
         sw.Close()
     End Sub
     ''' <summary>
@@ -386,4 +430,93 @@ last1:
         rs.Close()
         sw.Close()
     End Sub
+    ''' <summary>
+    ''' Appends one StartStr … EndStr entry for each row the given ret_dep1 query returns (Schedule
+    ''' 10A/10AA and the like): the undertaking in descr and the deduction in fig_1.
+    ''' </summary>
+    Private Sub edfunGeneral_10GEN2(ByVal DType As String, ByVal Sql As String, ByVal StartStr As String, ByVal EndStr As String)
+        Dim sw As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rs As New ADODB.Recordset
+        rs.CursorLocation = CursorLocationEnum.adUseClient
+        rs.Open(Sql, con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not rs.EOF
+            sw.WriteLine("          " & StartStr)
+            sw.WriteLine("            <Undertaking>" & rs.Fields("descr").Value & "" & "</Undertaking>")
+            sw.WriteLine("            <AmtDeductUs" & DType & ">" & Val(rs.Fields("fig_1").Value & "") & "</AmtDeductUs" & DType & ">")
+            sw.WriteLine("          " & EndStr)
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        sw.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Appends a whole schedule (SchOpen … SchClose) with an entry for each row of the query and
+    ''' the total of fig_1; nothing when the query returns no row.
+    ''' </summary>
+    Private Sub edfunGeneral_10GEN(ByVal DType As String, ByVal Sql As String, ByVal SchOpen As String, ByVal StartStr As String, ByVal EndStr As String, ByVal SchClose As String)
+        Dim rs As New ADODB.Recordset
+        Dim Tot As Double = 0
+        Dim Cnt As Integer
+        rs.CursorLocation = CursorLocationEnum.adUseClient
+        rs.Open(Sql, con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Cnt = rs.RecordCount
+        Do While Not rs.EOF
+            Tot = Tot + Val(rs.Fields("fig_1").Value & "")
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        If Cnt > 0 Then
+            Call edfunGeneral_WL("    " & SchOpen)
+            Call edfunGeneral_10GEN2(DType, Sql, StartStr, EndStr)
+            Call edfunGeneral_WL("          <TotalDedUs" & DType & ">" & Tot & "</TotalDedUs" & DType & ">")
+            Call edfunGeneral_WL("    " & SchClose)
+        End If
+    End Sub
+
+    Private Sub Schedule80IA_2014()
+        Call edfunGeneral_WL("    <Schedule80_IA >")
+        Call edfunGeneral_WL("          <TotSchedule80_IA>" & Schedule80I_2014("80IA", "", "<DeductUs80IA>", "</DeductUs80IA>") & "</TotSchedule80_IA>")
+        Call edfunGeneral_WL("    </Schedule80_IA>")
+    End Sub
+
+    Private Sub Schedule80IB_2014()
+        Call edfunGeneral_WL("    <Schedule80_IB >")
+        Call edfunGeneral_WL("          <TotSchedule80_IB>" & Schedule80I_2014("80IB", "", "<DeductUs80IB>", "</DeductUs80IB>") & "</TotSchedule80_IB>")
+        Call edfunGeneral_WL("    </Schedule80_IB>")
+    End Sub
+
+    ''' <summary>
+    ''' Opens Schedule80_IC with the undertakings in Sikkim, Himachal Pradesh and Uttaranchal; the
+    ''' caller copies the north-east part, the total and the closing tag.
+    ''' </summary>
+    Private Sub Schedule80IC_2014()
+        Call edfunGeneral_WL("    <Schedule80_IC >")
+        Schedule80I_2014("80IC", "Sikkim", "<DeductInSikkim>", "</DeductInSikkim>")
+        Schedule80I_2014("80IC", "Himachal Pradesh", "<DeductInHP>", "</DeductInHP>")
+        Schedule80I_2014("80IC", "Uttaranchal", "<DeductInUttaranchal>", "</DeductInUttaranchal>")
+    End Sub
+
+    ''' <summary>
+    ''' Writes one entry for each ret_dep1 row of the section DType (and of the group Grp, when
+    ''' given): undertaking in descr, deduction in fig_1. Returns the total deduction.
+    ''' </summary>
+    Private Function Schedule80I_2014(ByVal DType As String, ByVal Grp As String, ByVal StartStr As String, ByVal EndStr As String) As Double
+        Dim sw As New StreamWriter(New FileStream(ClientPath & "_Dup", FileMode.Append))
+        Dim rs As New ADODB.Recordset
+        Dim Tot As Double = 0
+        rs.CursorLocation = CursorLocationEnum.adUseClient
+        rs.Open(NewSqlCommand(con, "select * from ret_dep1 where code = ? and d_type = ? and (? = '' or grp = ?) order by grp", Trim(Glcode), DType, Grp, Grp), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Do While Not rs.EOF
+            sw.WriteLine("          " & StartStr)
+            sw.WriteLine("            <Undertaking>" & rs.Fields("descr").Value & "" & "</Undertaking>")
+            sw.WriteLine("            <AmtDeductUs" & DType & ">" & Val(rs.Fields("fig_1").Value & "") & "</AmtDeductUs" & DType & ">")
+            sw.WriteLine("          " & EndStr)
+            Tot = Tot + Val(rs.Fields("fig_1").Value & "")
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        sw.Close()
+        Return Tot
+    End Function
 End Class

@@ -447,9 +447,8 @@ abc:
         sw.Close()
 
         If flg = True Then
-            ' Windows file names ignore case, so "_dup" names the file opened as "_Dup". Its whole
-            ' content replaces ClientPath.
-            Dim oldfilenew As New System.IO.FileInfo(ClientPath & "_dup")
+            ' The whole content of the "_Dup" file replaces ClientPath.
+            Dim oldfilenew As New System.IO.FileInfo(ClientPath & "_Dup")
             Dim originalfilenew As System.IO.FileInfo = oldfilenew.CopyTo(ClientPath, True)
             oldfilenew.Delete()
         End If

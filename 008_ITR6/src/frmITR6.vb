@@ -292,34 +292,34 @@ Partial Public Class frmITR6
             ' This drops the last five characters of dataPath. For example, "C:\Tax\Data" (11
             ' characters) becomes "C:\Tax" (6). A dataPath shorter than five characters makes Left
             ' raise an error.
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s.xsd")
 
         ElseIf GlYear = "2008-09" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s08.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s08.xsd")
         ElseIf GlYear = "2009-10" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s09.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s09.xsd")
         ElseIf GlYear = "2010-11" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s10.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s10.xsd")
         ElseIf GlYear = "2011-12" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s11.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s11.xsd")
         ElseIf GlYear = "2012-13" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s12.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s12.xsd")
         ElseIf GlYear = "2013-14" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s13.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR6s13.xsd")
         ElseIf GlYear = "2014-15" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2014.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2014.xsd")
         ElseIf GlYear = "2015-16" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2015.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2015.xsd")
         ElseIf GlYear = "2016-17" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2016.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2016.xsd")
         ElseIf GlYear = "2017-18" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2017.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2017.xsd")
         ElseIf GlYear = "2018-19" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2018.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2018.xsd")
         ElseIf GlYear = "2019-20" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2019.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2019.xsd")
         Else
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2020.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ITR-6_2020.xsd")
 
         End If
 
