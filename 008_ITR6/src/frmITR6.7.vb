@@ -156,7 +156,7 @@ Partial Public Class frmITR6
 
         ' The reader and writer must be closed before this point, because CopyTo overwrites
         ' ClientPath and the original stream held it open.
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -204,7 +204,7 @@ Partial Public Class frmITR6
             readSHS.Close()
             writeSHS.Close()
 
-            fname = New FileInfo(ClientPath & "_dup")
+            fname = New FileInfo(ClientPath & "_Dup")
             wfnme = fname.CopyTo(ClientPath, True)
             fname.Delete()
         End If
@@ -248,7 +248,7 @@ Partial Public Class frmITR6
                 readSHS.Close()
                 writeSHS.Close()
 
-                fname = New FileInfo(ClientPath & "_dup")
+                fname = New FileInfo(ClientPath & "_Dup")
                 wfnme = fname.CopyTo(ClientPath, True)
                 fname.Delete()
             End If
@@ -280,7 +280,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -352,7 +352,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -387,7 +387,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -415,7 +415,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -441,7 +441,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -470,7 +470,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -499,7 +499,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -528,7 +528,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
