@@ -6,7 +6,7 @@
 ''' lacks is left out.
 ''' </summary>
 Partial Public Class clsMain
-    Private Const Lists6 As String = ",AssesseeRep,AuditDetails,KeyPersons,ShareHolderInfo,NatureOfBusiness,RawMaterial,FinishedProducts,TradingItem,PropertyDetails,OtherExmptIncDtls,ScheduleUD,Don100Percent,Don50PercentNoApprReqd,Don100PercentApprReqd,Don50PercentApprReqd,DoneeWithPan,SplCodeRateTax,UtilMATCredAvl,DDT,ScheduleTR,DetailsForiegnBank,TaxPayment,TCSDetails,"
+    Private Const Lists6 As String = ",AssesseeRep,AuditDetails,KeyPersons,ShareHolderInfo,NatureOfBusiness,ManfactrConcern,FinishrByProd,TradingConcern,PropertyDetails,OtherExmptIncDtls,ScheduleUD,Don100Percent,Don50PercentNoApprReqd,Don100PercentApprReqd,Don50PercentApprReqd,DoneeWithPan,SplCodeRateTax,UtilMATCredAvl,DDT,ScheduleTR,DetailsForiegnBank,TaxPayment,TCSDetails,"
 
     ''' <summary>The rows of ret_itr6 of one sect, as element -> figure for each slno.</summary>
     Private Function Figures6(ByVal sect As String) As Dictionary(Of Integer, Dictionary(Of String, String))
