@@ -89,6 +89,14 @@ Partial Public Class clsMain
         Return True
     End Function
 
+    ''' <summary>The return is verified on the day it is made unless a date is given.</summary>
+    Private Function Verification6(ByVal das As DataSet) As Boolean
+        Dim r As DataRow = Section6(das, "Verification")
+        If r Is Nothing Then Return False
+        If r("Date") & "" = "" Then r("Date") = Format(Today, "yyyy-MM-dd")
+        Return True
+    End Function
+
     ''' <summary>The company's name and PAN are the client's (ret_1).</summary>
     Private Function PartA_GEN16(ByVal das As DataSet) As Boolean
         If Section6(das, "PartA_GEN1") Is Nothing Then Return False

@@ -24,7 +24,7 @@ Partial Public Class clsMain
     End Sub
 
     Public Sub Verification_Details(ByVal ds As DataSet)
-        If Section6(ds, "Verification") IsNot Nothing Then Exit Sub
+        If Verification6(ds) Then Exit Sub
     End Sub
 
     Public Sub TRP_Details(ByVal ds As DataSet)
