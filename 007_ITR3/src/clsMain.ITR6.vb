@@ -104,6 +104,11 @@ Partial Public Class clsMain
             das.Tables("AssesseeName").Rows(0)("SurNameOrOrgName") = Trim(rs.Fields("Ass_name").Value & "")
         End If
         rs.Close()
+        ' The return-filing section tells frmITR6 how the return is filed: 21 an updated return
+        ' (139(8A)), 18 under 139(9), 15 and 16 under 153A and 153C, 19 under 92CD.
+        TempRetFileSec = Trim(das.Tables("FilingStatus").Rows(0)("ReturnFileSec") & "")
+        Sec1399 = (TempRetFileSec = "18") : Sec153 = (TempRetFileSec = "15" Or TempRetFileSec = "16") : Sec92CD = (TempRetFileSec = "19")
+        If das.Tables("FilingStatus").Columns.Contains("ReturnType") Then GLRetType = das.Tables("FilingStatus").Rows(0)("ReturnType") & ""
         Return True
     End Function
 
@@ -156,6 +161,17 @@ Partial Public Class clsMain
 
     Public Sub PartB_QD_Details(ByVal ds As DataSet)
         Section6(ds, "PARTA_QD")
+        ' A manufacturing concern is one with raw materials (efile rows of type MANU), which
+        ' frmITR6's ADDManu writes.
+        Dim rs As New ADODB.Recordset
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = con
+        cmd.CommandText = "select code from efile where code = ? and type = 'MANU'"
+        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        GLManu = rs.RecordCount > 0
+        rs.Close()
     End Sub
 
     Public Sub PartB_TTI_Details_2012(ByVal ds As DataSet)

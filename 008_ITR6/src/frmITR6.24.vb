@@ -338,7 +338,8 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
 
     ''' <summary>
     ''' Appends the raw materials of a manufacturing concern, one RawMaterial entry for each efile
-    ''' row of type MANU: txt1 item, txt2 unit, num1 to num8 the quantities.
+    ''' row of type MANU (txt1 item, txt2 unit, num1 to num8 the quantities), and closes
+    ''' ManfactrConcern, whose span the caller ends at its opening tag.
     ''' </summary>
     Private Sub ADDManu()
         Dim SW As New IO.StreamWriter(New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
@@ -349,13 +350,14 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
         Do While Not Rs.EOF
             SW.WriteLine("<RawMaterial>")
             SW.WriteLine("<ItemName>" & Rs("txt1").Value & "" & "</ItemName>")
-            SW.WriteLine("<UnitCode>" & Rs("txt2").Value & "" & "</UnitCode>")
+            SW.WriteLine("<Unit>" & Rs("txt2").Value & "" & "</Unit>")
             For i As Integer = 0 To 7
                 SW.WriteLine("<" & Tags(i) & ">" & Val(Rs("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
             Next
             SW.WriteLine("</RawMaterial>")
             Rs.MoveNext()
         Loop
+        SW.WriteLine("</ManfactrConcern>")
         Rs.Close()
         SW.Close()
     End Sub
