@@ -798,17 +798,17 @@ Partial Public Class frmITR6
                 If Val(Mid(GlYear, 1, 4)) = 2015 Then
                     ' Arguments are joined with "^". Years from 2020 onward all send the 2020
                     ' values.
-                    objProcess1 = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "APP_ID_2015" & "^" & ClientPath & "^" & "SECRET_KEY_2015")
+                    objProcess1 = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "APP_ID_2015" & "^" & ClientPath & "^" & "SECRET_KEY_2015")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2016 Then
-                    objProcess1 = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "APP_ID_2016" & "^" & ClientPath & "^" & "SECRET_KEY_2016")
+                    objProcess1 = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "APP_ID_2016" & "^" & ClientPath & "^" & "SECRET_KEY_2016")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2017 Then
-                    objProcess1 = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "APP_ID_2017" & "^" & ClientPath & "^" & "SECRET_KEY_2017")
+                    objProcess1 = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "APP_ID_2017" & "^" & ClientPath & "^" & "SECRET_KEY_2017")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2018 Then
-                    objProcess1 = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "APP_ID_2018" & "^" & ClientPath & "^" & "SECRET_KEY_2018")
+                    objProcess1 = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "APP_ID_2018" & "^" & ClientPath & "^" & "SECRET_KEY_2018")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2019 Then
-                    objProcess1 = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "APP_ID_2019" & "^" & ClientPath & "^" & "SECRET_KEY_2019")
+                    objProcess1 = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "APP_ID_2019" & "^" & ClientPath & "^" & "SECRET_KEY_2019")
                 ElseIf Val(Mid(GlYear, 1, 4)) >= 2020 Then
-                    objProcess1 = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "APP_ID_2020" & "^" & ClientPath & "^" & "SECRET_KEY_2020")
+                    objProcess1 = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "APP_ID_2020" & "^" & ClientPath & "^" & "SECRET_KEY_2020")
                 End If
 
                 ' Polls until the utility exits. The form's thread does nothing else meanwhile,

@@ -680,17 +680,17 @@ Partial Public Class frmITR6
                 If Val(Mid(GlYear, 1, 4)) = 2015 Then
                     ' Each call passes one argument joined with "^": a number for the year, the
                     ' XML path, and a verification label for the year.
-                    iTaxProcess = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "1526" & "^" & ClientPath & "^VERIFICATION_CODE_2015")
+                    iTaxProcess = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "1526" & "^" & ClientPath & "^VERIFICATION_CODE_2015")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2016 Then
-                    iTaxProcess = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "1961" & "^" & ClientPath & "^VERIFICATION_CODE_2016")
+                    iTaxProcess = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "1961" & "^" & ClientPath & "^VERIFICATION_CODE_2016")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2017 Then
-                    iTaxProcess = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "1624" & "^" & ClientPath & "^VERIFICATION_CODE_2017")
+                    iTaxProcess = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "1624" & "^" & ClientPath & "^VERIFICATION_CODE_2017")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2018 Then
-                    iTaxProcess = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "1405" & "^" & ClientPath & "^VERIFICATION_CODE_2018")
+                    iTaxProcess = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "1405" & "^" & ClientPath & "^VERIFICATION_CODE_2018")
                 ElseIf Val(Mid(GlYear, 1, 4)) = 2019 Then
-                    iTaxProcess = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "1248" & "^" & ClientPath & "^VERIFICATION_CODE_2019")
+                    iTaxProcess = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "1248" & "^" & ClientPath & "^VERIFICATION_CODE_2019")
                 ElseIf Val(Mid(GlYear, 1, 4)) >= 2020 Then
-                    iTaxProcess = Process.Start(Application.StartupPath & "\iTAX_ITR.exe", "1645" & "^" & ClientPath & "^VERIFICATION_CODE_2020")
+                    iTaxProcess = Process.Start(IO.Path.Combine(Application.StartupPath, "iTAX_ITR.exe"), "1645" & "^" & ClientPath & "^VERIFICATION_CODE_2020")
                 End If
 
                 ' Every year from 2015 on matches one branch above, so iTaxProcess is always set
@@ -700,7 +700,7 @@ Partial Public Class frmITR6
                     If iTaxProcess.HasExited = True Then
                         MyIni = New clsIniFile
                         MyIni.INIFileName = Application.StartupPath & "\TempITR.ini"
-                        ' The digest is read from section "ITR" of TempRetINI.ini, keyed by
+                        ' The digest is read from section "ITR" of TempITR.ini, keyed by
                         ' ClientPath with all spaces removed. It is stored with "###1234###" in
                         ' place of each "=", and that marker is turned back into "=" here.
                         Digesdt = Replace(MyIni.GetValue("ITR", Replace(ClientPath, " ", "")), "###1234###", "=")
