@@ -243,7 +243,7 @@ Partial Public Class frmITR6
             TempFile = ClientPath
             TempITR = "ITR-6"
             Me.Hide()
-            ' Form2.Show(): 002's Form2, once the 002 project builds
+            Call New WindowsApplication1.Form2().Show()
             Exit Sub
         End If
     End Sub
