@@ -243,7 +243,7 @@ Partial Public Class frmITR6
             TempFile = ClientPath
             TempITR = "ITR-6"
             Me.Hide()
-            Form2.Show()
+            Call New WindowsApplication1.Form2().Show()
             Exit Sub
         End If
     End Sub
