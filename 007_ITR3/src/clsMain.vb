@@ -68,6 +68,7 @@ Partial Public Class clsMain
     End Function
 
     Public Sub CreationInfo_Details(ByVal ds As DataSet)
+        If CreationInfo6(ds) Then Exit Sub
         Dim row As DataRow = NewSec(ds, "CreationInfo")
         SetV(row, "SWVersionNo", Application.ProductVersion)
         SetV(row, "XMLCreationDate", Today)
@@ -87,6 +88,7 @@ Partial Public Class clsMain
     ''' <summary>Personal information and filing status from ret_1. The surname is the last word of
     ''' Ass_name, the first name the words before it.</summary>
     Public Sub PartA_GEN1_Details(ByVal ds As DataSet)
+        If PartA_GEN16(ds) Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_1 where code = ?")
         If rs.RecordCount > 0 Then
             Dim gen As DataRow = AddRow(NewSec(ds, "PartA_GEN1"))
@@ -133,6 +135,7 @@ Partial Public Class clsMain
     End Sub
 
     Public Sub PartB_TI_Details(ByVal ds As DataSet)
+        If Section6(ds, "PartB-TI") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_Comp where code = ?")
         If rs.RecordCount > 0 Then
             Dim ti As DataRow = AddRow(SetFigs(NewSec(ds, "PartB-TI"), rs, "Salaries=Fig_701", "IncomeFromHP=Fig_702", "TotalTI=Fig_741",
@@ -150,6 +153,7 @@ Partial Public Class clsMain
     ''' <summary>Tax computation and taxes paid from ret_Comp; the refund's bank account from
     ''' ret_1.</summary>
     Public Sub PartB_TTI_Details(ByVal ds As DataSet)
+        If Section6(ds, "PartB_TTI") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_Comp where code = ?")
         If rs.RecordCount > 0 Then
             Dim tti As DataRow = AddRow(NewSec(ds, "PartB_TTI"))
@@ -176,6 +180,7 @@ Partial Public Class clsMain
     ''' <summary>The assessee's declaration, signed at the city of the address on the day the file is
     ''' made.</summary>
     Public Sub Verification_Details(ByVal ds As DataSet)
+        If Verification6(ds) Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_1 where code = ?")
         If rs.RecordCount > 0 Then
             Dim ver As DataRow = NewSec(ds, "Verification")
@@ -236,6 +241,7 @@ Partial Public Class clsMain
     ''' <summary>Ret_House holds up to four properties in one row (columns ending H1 to H4); each
     ''' with an address gives a PropertyDetails block.</summary>
     Public Sub ScheduleHP_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleHP") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from Ret_House where code = ?")
         If rs.RecordCount > 0 Then
             Dim hp As DataRow = AddRow(SetFigs(NewSec(ds, "ScheduleHP"), rs, "RentOfEarlierYrSec25AandAA=Fig_345", "TotalIncomeChargeableUnHP=Fig_347"))
@@ -328,6 +334,7 @@ Partial Public Class clsMain
     End Sub
 
     Public Sub ScheduleOS_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleOS") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from Ret_Other where code = ?")
         If rs.RecordCount > 0 Then
             Dim os As DataRow = AddRow(SetFigs(NewSec(ds, "ScheduleOS"), rs, "WinLottRacePuzz=Fig_477", "TotOthSrcNoRaceHorse=Fig_478"))
@@ -343,6 +350,7 @@ Partial Public Class clsMain
     ''' then house property, business, short- and long-term gains and other sources (Fig_1_1 to
     ''' Fig_5_5).</summary>
     Public Sub ScheduleCYLA_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleCYLA") IsNot Nothing Then Exit Sub
         Dim heads() As String = {"Salary", "HP", "BusProfExclSpecProf", "ShortTermCapGain", "LongTermCapGain", "OthSrcExclRaceHorse"}
         Dim rs As ADODB.Recordset = OpenRs("select * from Ret_CurLoss where code = ?")
         If rs.RecordCount > 0 Then
@@ -359,6 +367,7 @@ Partial Public Class clsMain
     ''' <summary>Set-off of earlier years' losses, one head a Ret_PrevLoss group (Fig_1_x house
     ''' property to Fig_5_x other sources: income, loss set off, income after it).</summary>
     Public Sub ScheduleBFLA_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleBFLA", True) IsNot Nothing Then Exit Sub
         Dim heads() As String = {"HP", "BusProfExclSpecProf", "ShortTermCapGain", "LongTermCapGain", "OthSrcExclRaceHorse"}
         Dim rs As ADODB.Recordset = OpenRs("select * from Ret_PrevLoss where code = ?")
         If rs.RecordCount > 0 Then
@@ -400,6 +409,7 @@ Partial Public Class clsMain
 
     ''' <summary>Chapter VI-A deductions from ret_Misc, the total being their sum.</summary>
     Public Sub ScheduleVIA_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleVIA") IsNot Nothing Then Exit Sub
         Dim sections() As String = {"Section80C=Fig_235", "Section80CCC=Fig_236", "Section80CCDEmployeeOrSE=Fig_237", "Section80D=Fig_239",
             "Section80DD=Fig_240", "Section80DDB=Fig_242", "Section80E=Fig_243", "Section80G=Fig_248", "Section80GG=Fig_252", "Section80GGA=Fig_256",
             "Section80GGC=Fig_257", "Section80U=Fig_283", "Section80QQB=Fig_275"}
@@ -435,6 +445,7 @@ Partial Public Class clsMain
     ''' <summary>Income taxed at special rates: ret_Misc's four section slots (Sec_n, Rate_n,
     ''' AmtIn_n, AmtTax_n) that name a section.</summary>
     Public Sub ScheduleSI_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleSI") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_Misc where code = ?")
         If rs.RecordCount > 0 Then
             Dim si As DataRow = Nothing
@@ -454,6 +465,7 @@ Partial Public Class clsMain
     End Sub
 
     Public Sub ScheduleEI_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleEI") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_Misc where code = ?")
         If rs.RecordCount > 0 Then
             AddRow(SetFigs(NewSec(ds, "ScheduleEI"), rs, "InterestInc=Fig_5501", "DividendInc=Fig_5502", "LTCGWhereSTTPaid=Fig_5503",
@@ -464,6 +476,7 @@ Partial Public Class clsMain
 
     ''' <summary>Advance and self-assessment tax challans (ret_taxes ADVTAX and SELFTAX rows).</summary>
     Public Sub ScheduleIT_Details(ByVal ds As DataSet)
+        If ScheduleIT6(ds) Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_taxes where code = ? and (D_TYPE='ADVTAX' or D_TYPE='SELFTAX') order by Srno")
         If rs.RecordCount > 0 Then
             Dim it As DataRow = AddRow(NewSec(ds, "ScheduleIT"))
@@ -512,6 +525,7 @@ Partial Public Class clsMain
 
     ''' <summary>Tax deducted from other income (ret_taxes TDS rows).</summary>
     Public Sub ScheduleTDS2_Details(ByVal ds As DataSet)
+        If Section6(ds, "ScheduleTDS2") IsNot Nothing Then Exit Sub
         Dim rs As ADODB.Recordset = OpenRs("select * from ret_taxes where code = ? and D_TYPE='TDS' order by Srno")
         If rs.RecordCount > 0 Then
             Dim tds As DataRow = AddRow(NewSec(ds, "ScheduleTDS2"))

@@ -13,8 +13,6 @@ Partial Public Class frmITR6
 
         Dim IsDispDetailExist As Boolean
 
-        INDAS = False
-
         Dim fname As FileInfo
         Dim wfnme As FileInfo
         Dim writeFS As FileStream
@@ -158,7 +156,7 @@ Partial Public Class frmITR6
 
         ' The reader and writer must be closed before this point, because CopyTo overwrites
         ' ClientPath and the original stream held it open.
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -206,7 +204,7 @@ Partial Public Class frmITR6
             readSHS.Close()
             writeSHS.Close()
 
-            fname = New FileInfo(ClientPath & "_dup")
+            fname = New FileInfo(ClientPath & "_Dup")
             wfnme = fname.CopyTo(ClientPath, True)
             fname.Delete()
         End If
@@ -250,7 +248,7 @@ Partial Public Class frmITR6
                 readSHS.Close()
                 writeSHS.Close()
 
-                fname = New FileInfo(ClientPath & "_dup")
+                fname = New FileInfo(ClientPath & "_Dup")
                 wfnme = fname.CopyTo(ClientPath, True)
                 fname.Delete()
             End If
@@ -282,7 +280,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -354,7 +352,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -389,7 +387,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -417,7 +415,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -443,7 +441,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -472,7 +470,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
@@ -501,7 +499,7 @@ Partial Public Class frmITR6
         readSHS.Close()
         writeSHS.Close()
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
 
@@ -530,7 +528,7 @@ Partial Public Class frmITR6
         writeSHS.Close()
 
 
-        fname = New FileInfo(ClientPath & "_dup")
+        fname = New FileInfo(ClientPath & "_Dup")
         wfnme = fname.CopyTo(ClientPath, True)
         fname.Delete()
     End Sub
