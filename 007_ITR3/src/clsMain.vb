@@ -70,7 +70,6 @@ Partial Public Class clsMain
     Public Sub CreationInfo_Details(ByVal ds As DataSet)
         If CreationInfo6(ds) Then Exit Sub
         Dim row As DataRow = NewSec(ds, "CreationInfo")
-        SetV(row, "SWVersionNo", Application.ProductVersion)
         SetV(row, "XMLCreationDate", Today)
         AddRow(row)
     End Sub
