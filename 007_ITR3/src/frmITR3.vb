@@ -1345,8 +1345,8 @@ Last1:
     End Sub
     ''' <summary>
     ''' Copies every Salaries block (one for each employer), each from a line containing StartStr
-    ''' but not EndStr through the next line containing EndStr. Empty "&lt;PANofEmployer /&gt;" lines are left out. The
-    ''' leading spaces in both markers tie the match to that nesting depth.
+    ''' but not EndStr through the next line containing EndStr. Empty "&lt;PANofEmployer /&gt;"
+    ''' lines are left out. The leading spaces in both markers tie the match to that nesting depth.
     ''' </summary>
     Private Sub edfunGeneral_S(ByVal StartStr As String, ByVal EndStr As String)
         fs = New FileStream(ClientPath, FileMode.Open)
