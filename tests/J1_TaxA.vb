@@ -58,6 +58,14 @@ INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'In
         Return Query(Path.Combine(d, "itax", "Company.mdb"), "SELECT type,name1,name2,Am3,Am4 FROM misc_items ORDER BY type,Am4,name2;")
     End Function
 
+    ''' <summary>Clicks the top of a visible button: Mono draws these forms shorter than designed, so
+    ''' only the top few pixels of the bottom bar's buttons show.</summary>
+    Public Sub ClickTop(caption As String, Optional skip As String = "")
+        Dim id = WaitWindow("^" & caption & "$")
+        If id = skip Then id = Run("xdotool", "search --onlyvisible --name ""^" & caption & "$""").Split(ControlChars.Lf).First(Function(x) x.Trim() <> "" AndAlso x.Trim() <> skip).Trim()
+        Click(id, 10, 2)
+    End Sub
+
     ''' <summary>Double-clicks at x,y inside a window.</summary>
     Public Sub DoubleClick(window As String, x As Integer, y As Integer)
         Run("xdotool", "mousemove --window " & window & " " & x & " " & y & " click --repeat 2 --delay 120 1")

@@ -12,18 +12,19 @@ Public Class J2_LinkForm
     <Test> Public Sub BalanceSheetLinksSaveShowDeleteAndImport()
         Dim d = Prepare("J2bal", "BAL")
         Dim p = Start("iTaxLink"), w = WaitWindow("Vertical Form")
-        Click(w, 67, 92) : Click(w, 417, 70) : Click(WaitWindow("<=>"), 10, 5)    ' Capital Account <=> Proprietor's capital
-        Click(w, 67, 180) : Click(w, 417, 92) : Click(WaitWindow("<=>"), 10, 5)   ' Current Assets (the same A_ID) <=> Sundry creditors
-        Click(w, 67, 202) : Click(w, 417, 114) : Click(WaitWindow("<=>"), 10, 5)  ' Cash in Hand <=> Cash-in-hand
-        Click(w, 67, 246) : Click(w, 417, 158) : Click(WaitWindow("<=>"), 10, 5)  ' Fixed Assets <=> Fixed assets
-        Click(WaitWindow("Save"), 10, 4)
+        Click(w, 67, 86) : Click(w, 400, 63) : ClickTop("<=>")      ' Capital Account <=> Proprietor's capital
+        Click(w, 67, 178) : Click(w, 400, 86) : ClickTop("<=>")     ' Current Assets (the same A_ID) <=> Sundry creditors
+        Click(w, 67, 201) : Click(w, 400, 109) : ClickTop("<=>")    ' Cash in Hand <=> Cash-in-hand
+        Click(w, 67, 247) : Click(w, 400, 155) : ClickTop("<=>")    ' Fixed Assets <=> Fixed assets
+        ClickTop("Save")
         Dim others = "AMLNK|1|7|0.0|" & vbLf & "BSLNK|C7|Assets|5.0|1.0" & vbLf
         Assert.AreEqual(others & "BSLNK|C7|Assets|2.0|2.0" & vbLf & "BSLNK|C7|Liabilities|1.0|2.0" & vbLf & "BSLNK|C7|Assets|3.0|3.0", Links(d))
-        DoubleClick(w, 67, 180)
-        Click(WaitWindow("Delete", 10), 10, 5)
+        Dim formBack = WaitWindow("^Back$")
+        DoubleClick(w, 67, 178)
+        ClickTop("Delete")
         Assert.AreEqual(others & "BSLNK|C7|Liabilities|1.0|2.0" & vbLf & "BSLNK|C7|Assets|3.0|3.0", Links(d))
-        Click(w, 447, 344)                                                         ' the link panel's Back
-        Click(WaitWindow("Import"), 10, 4)
+        ClickTop("Back", skip:=formBack)                            ' the link panel's Back
+        ClickTop("Import")
         Assert.AreEqual(0, WaitExit(p))
         ' the fixed assets' gross, depreciation and net block under items 6 to 8, none of the cash under 5
         Assert.AreEqual("NEWBAL|1.0|12000" & vbLf & "NEWBAL|3.0|25000" & vbLf & "NEWBAL|5.0|0" & vbLf & "NEWBAL|6.0|50000" & vbLf & "NEWBAL|7.0|5000" & vbLf & "NEWBAL|8.0|45000", Stored(d))
@@ -33,9 +34,9 @@ Public Class J2_LinkForm
     <Test> Public Sub ProfitAndLossImportsTheGroupTotal()
         Dim d = Prepare("J2pl", "PL")
         Dim p = Start("iTaxLink"), w = WaitWindow("Vertical Form")
-        Click(w, 67, 70) : Click(w, 417, 70) : Click(WaitWindow("<=>"), 10, 5)    ' Revenue <=> Sales
-        Click(WaitWindow("Save"), 10, 4)
-        Click(WaitWindow("Import"), 10, 4)
+        Click(w, 67, 63) : Click(w, 400, 63) : ClickTop("<=>")      ' Revenue <=> Sales
+        ClickTop("Save")
+        ClickTop("Import")
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("NEWPL|1.0|52000", Stored(d))
     End Sub

@@ -12,9 +12,9 @@ Public Class J3_LinkAssessee
     <Test> Public Sub LinkAssesseeSavesTheLinkAndImports()
         Dim d = Prepare("J3", "BAL", linked:=False)
         Dim p = Start("iTaxLink")
-        Click(WaitWindow("Link Assessee"), 10, 4)
-        Click(WaitWindow("Audit Manager Assessee"), 65, 87)                        ' Beta Industries
-        Click(WaitWindow("Save"), 10, 4)
+        ClickTop("Link Assessee")
+        Click(WaitWindow("Audit Manager Assessee"), 60, 84)                        ' Beta Industries
+        ClickTop("Save")
         Run("xdotool", "key --window " & WaitWindow("iTaxLink") & " Return", check:=False)   ' the company code shown
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("AMLNK|2|7|0.0|", Links(d))
@@ -26,9 +26,9 @@ Public Class J3_LinkAssessee
         Query(Path.Combine(d, "itax", "Company.mdb"), "UPDATE misc_items SET name1='2';")
         Query(Path.Combine(d, "am", "balancesheet.mdb"), "INSERT INTO U_fassets_IT(code,t_type,f_name,f_deprate,f_clbal) VALUES('2','I','Furniture',10,900);")
         Dim p = Start("iTaxLink")
-        Click(WaitWindow("Link Assessee"), 10, 4)
+        ClickTop("Link Assessee")
         WaitWindow("Audit Manager Assessee")
-        Click(WaitWindow("Save"), 10, 4)                                           ' Beta Industries, already linked
+        ClickTop("Save")                                           ' Beta Industries, already linked
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("AMLNK|2|7|0.0|", Links(d))
         Assert.AreEqual("IT|1.0|900" & vbLf & "IT|1.0|10" & vbLf & "IT|1.0|Furniture" & vbLf & "PL|1.0|3000" & vbLf & "PL|3.0|1000", Stored(d))
