@@ -34,14 +34,14 @@ Public Class J7_ITR3
         Dim xml = Path.Combine(dir, "xml", "0000042", "ABCPS1234K_ITR3.xml")
         Dim p = Start("ITR3")
         Try
-            Dim w = WaitWindow("^ITR-3$")
-            Click(w, 460, 62)                                   ' Generate with no path: the code's message
+            WaitWindow("^ITR-3$")
+            ClickButton("Generate")                             ' with no path: the code's message
             Answer("^XML Generator :- ITR-3$")
             Assert.IsFalse(p.HasExited)
 
-            Click(w, 535, 28)                                   ' Browse: keep the proposed PAN file name
+            ClickButton("Browse")                               ' keep the proposed PAN file name
             Answer("^Save$")
-            Click(w, 460, 62)                                   ' Generate
+            ClickButton("Generate")
             Answer("^XML Generator :- ITR-3$")
             Assert.AreEqual(0, WaitExit(p))
         Finally
