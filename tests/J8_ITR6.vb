@@ -10,81 +10,74 @@ Public Class J8_ITR6
         "('C1','KeyPersons',1,'Name','RAVI KUMAR'),('C1','KeyPersons',1,'Designation','DIRECTOR'),('C1','KeyPersons',2,'Name','ANITA RAO')," &
         "('C1','ShareHolderInfo',1,'Name','RAVI KUMAR'),('C1','ShareHolderInfo',1,'PercentShareHeld','60'),('C1','ShareHolderInfo',2,'Name','ANITA RAO')," &
         "('C1','CorpScheduleBP',0,'ProfBfrTaxPL','1250000'),('C1','ScheduleDEP',0,'TotalDepreciation','85000')," &
-        "('C1','ScheduleBFLA',0,'BusProfExclSpecProf.BFlossPrevYrUndSameHeadSetoff','70000')," &
+        "('C1','ScheduleBFLA',0,'BusProfExclSpecProf.BFlossPrevYrUndSameHeadSetoff','70000'),('C1','ScheduleVIA',0,'Section80G','12500')," &
         "('C1','Don100Percent',1,'TotDon','25000'),('C1','Don100Percent.DoneeWithPan',1,'DoneeWithPanName','PM CARES')," &
         "('C1','Don100Percent.DoneeWithPan',2,'DoneeWithPanName','CITY TRUST'),('C1','ScheduleMAT',0,'BookProfUs115JB','1250000')," &
         "('C1','PartB-TI',0,'TotalIncome','1240000'),('C1','Verification',0,'Place','MUMBAI');" &
-        "insert into ret_taxes (code,d_type,bsr_bank,date_dep,sno_chal,bank_amt) values ('C1','IT','0510002','15/06/2019','00011',100000),('C1','IT','0510002','15/09/2019','00022',150000);" &
-        "insert into ret_taxes (code,d_type,tan,name,year,circle,bank_amt,last_amt) values ('C1','TCS','MUMA12345B','SELLER ONE','2019',0,1200,1200),('C1','TCS','MUMA22222C','SELLER TWO','2019',0,800,800);" &
-        "insert into ret_cgain (code,fig_s1,fig_l1) values ('C1',40000,90000); insert into ret_cfloss (code) values ('C1');" &
-        "insert into ret_pgbp (code) values ('C1'); insert into ret_misc values ('C1','','');" &
+        "insert into ret_cgain (code,fig_s1,fig_l1) values ('C1',40000,90000);" &
+        "insert into ret_cfloss (code,fig_2_1,fig_4_1) values ('C1','30/09/2018',70000);" &
+        "insert into ret_pgbp (code) values ('C1'); insert into ret_misc (code) values ('C1');" &
         "insert into ret_taxauditnew (code,d_type,slno,pslno,xmlhead,fig,figure,headbreak) values ('C1','BS_6',1,1,'ShareCapital',0,'100000',0)," &
         "('C1','BS_6',2,2,'TotEquityAndLiabilities',0,'500000',0),('C1','BS_6',3,3,'TotalAssets',0,'500000',0),('C1','OI_6',1,1,'PercentageOfStock',0,'0',0)," &
-        "('C1','PL_6',1,1,'TradingAccount',1,'',0),('C1','PL_6',2,2,'GrossProfitFrmBusProf',0,'1250000',0),('C1','PL_6',3,3,'TotCreditsToPL',0,'1300000',0)," &
-        "('C1','PL_6',4,4,'PBT',0,'1250000',0),('C1','PL_6',5,5,'PartnerAccBalTrf',0,'0',0),('C1','PL_6',6,6,'',0,'',0),('C1','PL_6',7,7,'NetProfit',0,'0',0);"
+        "('C1','PL_6',10,10,'TradingAccount',1,'',0),('C1','PL_6',190,12,'UnionExciseDuty',0,'0',0),('C1','PL_6',8028,13,'GrossProfitTrnsfFrmTrdAcc',0,'1250000',0)," &
+        "('C1','PL_6',20,20,'GrossProfitFrmBusProf',0,'1250000',0),('C1','PL_6',30,30,'TotCreditsToPL',0,'1300000',0),('C1','PL_6',40,40,'PBT',0,'1250000',0)," &
+        "('C1','PL_6',50,50,'PartnerAccBalTrf',0,'0',0),('C1','PL_6',60,60,'',0,'',0),('C1','PL_6',70,70,'NetProfit',0,'0',0);"
+    Const Taxes As String = "insert into ret_taxes (code,d_type,bsr_bank,date_dep,sno_chal,bank_amt) values ('C1','IT','0510002','15/06/2019','00011',100000),('C1','IT','0510002','15/09/2019','00022',150000);" &
+        "insert into ret_taxes (code,d_type,tan,name,year,circle,bank_amt,last_amt) values ('C1','TCS','MUMA12345B','SELLER ONE','2019',0,1200,1200),('C1','TCS','MUMA22222C','SELLER TWO','2019',0,800,800);" &
+        "insert into ret_taxes (code,d_type,nat_payment,tan,year,circle,bank_amt,last_amt,amt_recd) values ('C1','TDS','Interest','DELB11111A','2019',0,5000,5000,50000),('C1','TDS','Rent','DELC22222B','2019',0,9000,9000,90000);"
 
     <Test>
-    Public Sub CompanyReturnIsWrittenRecordedAndHandedToForm2()
-        Dim dir = NewDir("J8")
+    Public Sub CompanyReturnIsWrittenWithDigestRecordedAndHandedToForm2()
+        Dim text = Generate(Client & Taxes)
+        For Each figure In {"AAACA1234B", "ACME WIDGETS PRIVATE LIMITED", "RAVI KUMAR", "ANITA RAO", "1250000", "85000", "PM CARES",
+                            "CITY TRUST", ">12500<", "1240000", "0510002", "2019-09-15", "MUMA22222C", "DELC22222B",
+                            "TotalTaxPayments>250000<", "TotalSchTCS>2000<", "BFlossPrevYrUndSameHeadSetoff>70000<"}
+            StringAssert.Contains(figure, text)
+        Next
+        Assert.That(text.IndexOf("<ITRForm:PartA_GEN1") < text.IndexOf("<ITRForm:ScheduleBFLA") And
+                    text.IndexOf("<ITRForm:ScheduleBFLA") < text.IndexOf("<ITRForm:PartB-TI") And
+                    text.IndexOf("<ITRForm:PartB_TTI") < text.IndexOf("<ITRForm:ScheduleIT") And
+                    text.IndexOf("<ITRForm:ScheduleIT") < text.IndexOf("<ITRForm:Verification"), "sections in the return's order")
+        Assert.That(text, Does.Match("<ITRForm:Digest>[A-Za-z0-9+/=]{20,}</ITRForm:Digest>"), "digest from iTAX_ITR")
+        Assert.AreEqual("C1|" & Xml, Query(Db, "select code, filename from table1"))
+    End Sub
+
+    <Test>
+    Public Sub ClientWithoutEfileRowsOrTaxesStillGetsAWellFormedReturn()
+        Dim text = Generate(Client)
+        StringAssert.DoesNotContain("<ITRForm:ScheduleIT", text)
+        StringAssert.DoesNotContain("<ITRForm:ScheduleTCS", text)
+        StringAssert.Contains("ACME WIDGETS PRIVATE LIMITED", text)
+    End Sub
+
+    Private Db, Xml As String
+
+    ''' <summary>Makes the client, runs ITR6 with the start command (Browse, Save dialog, Generate) until
+    ''' Form2 shows, and returns the return's text once it has loaded as XML.</summary>
+    Private Function Generate(sql As String) As String
+        Dim dir = NewDir("J8itr6")
         Dim data = Path.Combine(Bin, "Data")
         Directory.CreateDirectory(data)
-        Dim db = MakeDb(data, "JALRIVIATempN", Client)
+        Db = MakeDb(data, "JALRIVIATempN", sql)
         File.WriteAllText(Path.Combine(dir, "itax.net"), "C1" & vbLf)
         File.WriteAllText(Path.Combine(Bin, "Drive.txt"), dir & "\" & vbLf)
-        Dim xml = Path.Combine(dir, "AAACA1234B_ITR6.xml")
+        Xml = Path.Combine(dir, "acme.xml")              ' typed into the dialog: no capitals
 
         Dim p = Start("ITR6")
         Try
             Dim w = WaitWindow("^ITR-6$")
             Thread.Sleep(1000)
-            ClickButton(w, "Browse")
-            Dim s = WaitWindow("^Save$")
-            Thread.Sleep(500)
-            Keys(s, "ctrl+a")
-            TypeText(s, xml)
-            Keys(s, "Return")
-            Thread.Sleep(1000)
-            ClickButton(w, "Generate")
-            ' No digest tool beside the exe here unless the suite ships it: answer its message if it comes.
-            Dim until = Now.AddSeconds(60)
-            Do Until Visible("^Form2$") Or Now > until
-                If Visible("^ITR6$") Then Keys(WaitWindow("^ITR6$"), "Return")
-                Thread.Sleep(500)
-            Loop
-            Assert.That(Visible("^Form2$"), "Form2 is shown after the return is written")
+            Click(w, 538, 27)                           ' Browse (the form as Mono lays it out)
+            Keys(WaitWindow("^Save$"), "ctrl+a")        ' over the name Browse offers
+            AnswerFileDialog("Save", Xml)
+            Click(w, 460, 62)                           ' Generate
+            WaitWindow("^Check TAN$", 120)
         Finally
             Try : p.Kill() : Catch : End Try
         End Try
-
-        Dim text = File.ReadAllText(xml)
+        Dim text = File.ReadAllText(Xml)
         Dim doc As New Xml.XmlDocument
         doc.LoadXml(text)
-        For Each figure In {"AAACA1234B", "ACME WIDGETS PRIVATE LIMITED", "RAVI KUMAR", "ANITA RAO", "1250000", "PM CARES",
-                            "CITY TRUST", "1240000", "0510002", "2019-09-15", "MUMA22222C", "TotalTaxPayments>250000<", "TotalSchTCS>2000<"}
-            StringAssert.Contains(figure, text)
-        Next
-        Assert.That(text.IndexOf("<ITRForm:PartA_GEN1") < text.IndexOf("<ITRForm:ScheduleBFLA") And
-                    text.IndexOf("<ITRForm:ScheduleBFLA") < text.IndexOf("<ITRForm:PartB-TI") And
-                    text.IndexOf("<ITRForm:PartB_TTI") < text.IndexOf("<ITRForm:ScheduleIT"), "sections in the return's order")
-        Assert.That(text, Does.Match("<ITRForm:Digest>[^<]*</ITRForm:Digest>"))
-        Assert.AreEqual("C1|" & xml, Query(db, "select code, filename from table1"))
-    End Sub
-
-    Private Shared Function Visible(title As String) As Boolean
-        Dim psi As New ProcessStartInfo("xdotool", "search --onlyvisible --name """ & title & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using q = Process.Start(psi)
-            Dim o = q.StandardOutput.ReadToEnd()
-            q.WaitForExit()
-            Return o.Trim() <> ""
-        End Using
+        Return text
     End Function
-
-    ''' <summary>Clicks the middle of a button of the form (found by its caption), as a person would.</summary>
-    Private Shared Sub ClickButton(form As String, caption As String)
-        Dim b = WaitWindow("^" & caption & "$")
-        Dim geo = Run("xdotool", "getwindowgeometry --shell " & b).Split(ControlChars.Lf)
-        Dim v = geo.Where(Function(l) l.Contains("=")).ToDictionary(Function(l) l.Split("="c)(0), Function(l) Val(l.Split("="c)(1)))
-        Run("xdotool", "mousemove " & (v("X") + v("WIDTH") \ 2) & " " & (v("Y") + v("HEIGHT") \ 2) & " click 1")
-        Thread.Sleep(500)
-    End Sub
 End Class
