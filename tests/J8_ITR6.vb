@@ -50,6 +50,12 @@ Public Class J8_ITR6
         StringAssert.Contains("ACME WIDGETS PRIVATE LIMITED", text)
     End Sub
 
+    <Test>
+    Public Sub IndAsCompanyGetsAnEmptyDigest()
+        Dim text = Generate(Client & "insert into ret_itr6 values ('C1','ScheduleMAT',0,'FinancialStamentFlag','Y');")
+        StringAssert.Contains("<ITRForm:Digest></ITRForm:Digest>", text)
+    End Sub
+
     Private Db, Xml As String
 
     ''' <summary>Makes the client, runs ITR6 with the start command (Browse, Save dialog, Generate) until
