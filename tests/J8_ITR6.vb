@@ -71,12 +71,12 @@ Public Class J8_ITR6
 
         Dim p = Start("ITR6")
         Try
-            Dim w = WaitWindow("^ITR-6$")
+            WaitWindow("^ITR-6$")
             Thread.Sleep(1000)
-            Click(w, 538, 27)                           ' Browse (the form as Mono lays it out)
+            ClickButton("Browse")
             Keys(WaitWindow("^Save$"), "ctrl+a")        ' over the name Browse offers
             AnswerFileDialog("Save", Xml)
-            Click(w, 460, 62)                           ' Generate
+            ClickButton("Generate")
             WaitWindow("^Check TAN$", 120)
         Finally
             Try : p.Kill() : Catch : End Try
