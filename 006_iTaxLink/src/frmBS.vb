@@ -506,6 +506,7 @@ skip:
     Private Sub FillGrid_Link(ByVal iTaxID As String, ByVal iTaxName As String)
         SetGrid_Link()
         Me.lbliTax.Text = iTaxName
+        Me.PLink.Tag = iTaxID
         Dim str() As String
         Dim TGrid As VallavexGrid
         Dim itGrid As VallavexGrid
@@ -536,7 +537,7 @@ skip:
         Next
 
         If f = True Then
-            Call SetCenter(Me.Panel2, Me.PLink)
+            Call SetCenter(Me, Me.PLink)
             Me.Panel2.Enabled = False
             Me.PLink.Enabled = True
             Me.PLink.Visible = True
@@ -554,7 +555,7 @@ skip:
         amt = New VallavexGrid(Grid)
 
         If Trim(amt.GetText(1, amt.RowIndex())) <> "" And amt.RowIndex() >= 0 Then
-            atag = GetiTaxID(Trim(Trim(amt.GetText(14, amt.RowIndex()))))
+            atag = GetiTaxID(Trim(Trim(amt.GetText(14, amt.RowIndex()))), Trim(amt.GetText(6, amt.RowIndex())))
             If atag <> "" Then
                 aID = GetiTaxName(atag)
                 FillGrid_Link(atag, Trim(aID))
@@ -562,13 +563,13 @@ skip:
         End If
 
     End Sub
-    Private Function GetiTaxID(ByVal AMID As String) As String
+    Private Function GetiTaxID(ByVal AMID As String, ByVal AType As String) As String
         Dim str() As String
         Dim i As Integer
         If Me.lstLink.Items.Count > 0 Then
             For i = 0 To Me.lstLink.Items.Count - 1
                 str = Split(Me.lstLink.Items(i), "#")
-                If Val(Trim(str(0))) = Val(AMID) Then
+                If Val(Trim(str(0))) = Val(AMID) And Trim(str(1)) = AType Then
                     Return Trim(str(2))
                 End If
             Next
@@ -608,7 +609,7 @@ skip:
             ExecuteSQL(GLDelS & " from misc_items where amt1=" & Val(SpInc) & " and name2='" & Trim(Link.GetText(2, Link.RowIndex())) & "' and Am4=" & Val(Trim(atag.GetText(0, atag.RowIndex()))) & " and name1='" & Trim(Glcode) & "' and Type='" & Trim(SchType) & "'", CnnComp)
             FillGrid(Me.Tag)
             GetBSDetails(Me.Tag)
-            FillGrid_Link(Trim(atag.GetText(0, atag.RowIndex())), Trim(atag.GetText(1, atag.RowIndex())))
+            FillGrid_Link(Me.PLink.Tag, Me.lbliTax.Text)
         End If
     End Sub
     Private Function GetAM_Value(ByVal AMID As String, ByVal Atype As String) As String
@@ -648,6 +649,7 @@ skip:
             ExecuteSQL("DELETE from JALRIVIAGeneral where code='" & Trim(Glcode) & "' and type='" & Trim(stype) & "' and amt2=" & Val(SpInc), CnnBal)
             For k As Integer = 0 To Me.lstLink.Items.Count - 1
                 str = Split(Me.lstLink.Items(k), "#")
+                AMValue = ""
                 If Val(Trim(str(0))) = 1 And Trim(str(1)) = "Assets" Then ' Fixed Assets
                     Dim FassetTot() As String = Split(GetAM_Value(str(0), str(1)), "#")
 
@@ -693,7 +695,7 @@ skip:
         End If
     End Function
     Private Sub CmdAssessee_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdAssessee.Click
-        Me.Dispose()
+        Me.Hide()
         My.Forms.frmAss.ShowDialog()
     End Sub
 
