@@ -161,17 +161,9 @@ Partial Public Class clsMain
 
     Public Sub PartB_QD_Details(ByVal ds As DataSet)
         Section6(ds, "PARTA_QD")
-        ' A manufacturing concern is one with raw materials (efile rows of type MANU), which
-        ' frmITR6's ADDManu writes.
-        Dim rs As New ADODB.Recordset
-        Dim cmd As New ADODB.Command
-        cmd.ActiveConnection = con
-        cmd.CommandText = "select code from efile where code = ? and type = 'MANU'"
-        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-        GLManu = rs.RecordCount > 0
-        rs.Close()
+        ' A manufacturing concern is one whose quantitative details hold raw materials; frmITR6's
+        ' ADDManu then writes them with their yields.
+        GLManu = ds.Tables.Contains("RawMaterial") AndAlso ds.Tables("RawMaterial").Rows.Count > 0
     End Sub
 
     Public Sub PartB_TTI_Details_2012(ByVal ds As DataSet)

@@ -337,28 +337,33 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
     End Sub
 
     ''' <summary>
-    ''' Appends the raw materials of a manufacturing concern, one RawMaterial entry for each efile
-    ''' row of type MANU (txt1 item, txt2 unit, num1 to num8 the quantities), and closes
+    ''' Appends the raw materials of a manufacturing concern, the RawMaterial rows of ds, each with
+    ''' the yield of finished products, its percentage and the shortage held for that item in an
+    ''' efile row of type MANU (txt1 the item, num1 to num3; 0 without one), and closes
     ''' ManfactrConcern, whose span the caller ends at its opening tag.
     ''' </summary>
     Private Sub ADDManu()
         Dim SW As New IO.StreamWriter(New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
         Dim Rs As New ADODB.Recordset
-        Dim Tags() As String = {"OpeningStock", "Purchase", "Consumption", "Sales", "ClosingStock", "YieldFinishedProducts", "PercentYield", "Shortage"}
+        Dim Tags() As String = {"YieldFinishedProducts", "PercentYield", "Shortage"}
         Rs.CursorLocation = CursorLocationEnum.adUseClient
-        Rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'MANU'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        Do While Not Rs.EOF
+        For Each Row As DataRow In ds.Tables("RawMaterial").Rows
             SW.WriteLine("<RawMaterial>")
-            SW.WriteLine("<ItemName>" & Rs("txt1").Value & "" & "</ItemName>")
-            SW.WriteLine("<Unit>" & Rs("txt2").Value & "" & "</Unit>")
-            For i As Integer = 0 To 7
-                SW.WriteLine("<" & Tags(i) & ">" & Val(Rs("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
+            For Each Col As DataColumn In ds.Tables("RawMaterial").Columns
+                If Col.ColumnMapping = MappingType.Element Then SW.WriteLine("<" & Col.ColumnName & ">" & Row(Col) & "" & "</" & Col.ColumnName & ">")
             Next
+            Rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'MANU' and txt1 = ?", Trim(Glcode), Row("ItemName") & ""), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+            For i As Integer = 0 To 2
+                If Rs.RecordCount > 0 Then
+                    SW.WriteLine("<" & Tags(i) & ">" & Val(Rs("num" & (i + 1)).Value & "") & "</" & Tags(i) & ">")
+                Else
+                    SW.WriteLine("<" & Tags(i) & ">0</" & Tags(i) & ">")
+                End If
+            Next
+            Rs.Close()
             SW.WriteLine("</RawMaterial>")
-            Rs.MoveNext()
-        Loop
+        Next
         SW.WriteLine("</ManfactrConcern>")
-        Rs.Close()
         SW.Close()
     End Sub
 

@@ -274,6 +274,6 @@ CREATE TABLE table1 (code TEXT COLLATE NOCASE, filename TEXT COLLATE NOCASE);
 -- clsMain's ITR-6 sections: one row an element (sect = section or list table, slno = row of a list).
 CREATE TABLE ret_itr6 (code TEXT COLLATE NOCASE, sect TEXT COLLATE NOCASE, slno INTEGER, xmlhead TEXT COLLATE NOCASE,
   figure TEXT COLLATE NOCASE);
--- 008 ITR-6: rows frmITR6 writes as blocks of its own: efile types OTHAUDIT, MANU, UPDRET, OTH_OTH,
+-- 008 ITR-6: rows frmITR6 writes as blocks of its own: efile types OTHAUDIT, MANU (yields by item), UPDRET, OTH_OTH,
 -- OTH_LAST, EXPGST, PRGST; ret_dep1 d_types OWNER, 80IA, 80IB, 80IC (grp the state), 10A, 10AA
 -- ret_taxes REB90 (foreign income); ret_pgbp fig_4b, fig_4c.
