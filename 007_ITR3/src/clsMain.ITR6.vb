@@ -6,7 +6,7 @@
 ''' lacks is left out.
 ''' </summary>
 Partial Public Class clsMain
-    Private Const Lists6 As String = ",AssesseeRep,AuditDetails,KeyPersons,ShareHolderInfo,NatureOfBusiness,RawMaterial,FinishedProducts,TradingItem,PropertyDetails,OtherExmptIncDtls,ScheduleUD,Don100Percent,Don50PercentNoApprReqd,Don100PercentApprReqd,Don50PercentApprReqd,DoneeWithPan,SplCodeRateTax,UtilMATCredAvl,DDT,ScheduleTR,DetailsForiegnBank,TaxPayment,TCSDetails,"
+    Private Const Lists6 As String = ",AssesseeRep,AuditDetails,KeyPersons,ShareHolderInfo,NatureOfBusiness,ManfactrConcern,FinishrByProd,TradingConcern,PropertyDetails,OtherExmptIncDtls,ScheduleUD,Don100Percent,Don50PercentNoApprReqd,Don100PercentApprReqd,Don50PercentApprReqd,DoneeWithPan,SplCodeRateTax,UtilMATCredAvl,DDT,ScheduleTR,DetailsForiegnBank,TaxPayment,TCSDetails,"
 
     ''' <summary>The rows of ret_itr6 of one sect, as element -> figure for each slno.</summary>
     Private Function Figures6(ByVal sect As String) As Dictionary(Of Integer, Dictionary(Of String, String))
@@ -86,6 +86,14 @@ Partial Public Class clsMain
         Dim r As DataRow = Section6(das, "CreationInfo")
         If r Is Nothing Then Return False
         r("XMLCreationDate") = Format(Today, "yyyy-MM-dd")
+        Return True
+    End Function
+
+    ''' <summary>The return is verified on the day it is made unless a date is given.</summary>
+    Private Function Verification6(ByVal das As DataSet) As Boolean
+        Dim r As DataRow = Section6(das, "Verification")
+        If r Is Nothing Then Return False
+        If r("Date") & "" = "" Then r("Date") = Format(Today, "yyyy-MM-dd")
         Return True
     End Function
 
