@@ -96,7 +96,8 @@ CREATE TABLE Ret_TaxAudit (
 );
 -- ret_PGBP: 003: BY POSITION (frmxmlform1.4 FillSchedule1): fields 1..33 fill businessincome.
 -- 010: BY POSITION (frmform2.2): fields 1..Count-45 fill businessincome, so the table keeps exactly
---   code + Fig_1..Fig_77 (78 fields); adding a column here changes what 010 copies.
+--   code + 77 figures (78 fields); adding a column here changes what 010 copies. The last four are
+--   the ones 008 reads by name (FIG_A37, FIG_2615, FIG_4B, FIG_4C).
 CREATE TABLE ret_PGBP (
   code TEXT COLLATE NOCASE, Fig_1 REAL, Fig_2 REAL, Fig_3 REAL, Fig_4 REAL, Fig_5 REAL, Fig_6 REAL, Fig_7 REAL,
   Fig_8 REAL, Fig_9 REAL, Fig_10 REAL, Fig_11 REAL, Fig_12 REAL, Fig_13 REAL, Fig_14 REAL, Fig_15 REAL,
@@ -107,7 +108,8 @@ CREATE TABLE ret_PGBP (
   Fig_48 REAL, Fig_49 REAL, Fig_50 REAL, Fig_51 REAL, Fig_52 REAL, Fig_53 REAL, Fig_54 REAL, Fig_55 REAL,
   Fig_56 REAL, Fig_57 REAL, Fig_58 REAL, Fig_59 REAL, Fig_60 REAL, Fig_61 REAL, Fig_62 REAL, Fig_63 REAL,
   Fig_64 REAL, Fig_65 REAL, Fig_66 REAL, Fig_67 REAL, Fig_68 REAL, Fig_69 REAL, Fig_70 REAL, Fig_71 REAL,
-  Fig_72 REAL, Fig_73 REAL, Fig_74 REAL, Fig_75 REAL, Fig_76 REAL, Fig_77 REAL
+  Fig_72 REAL, Fig_73 REAL, Fig_A37 REAL DEFAULT 0, Fig_2615 REAL DEFAULT 0, Fig_4B REAL DEFAULT 0,
+  Fig_4C REAL DEFAULT 0
 );
 -- Ret_Sal: 010: by name.
 CREATE TABLE Ret_Sal (
@@ -262,10 +264,6 @@ ALTER TABLE Ret_TaxDed ADD COLUMN Name TEXT COLLATE NOCASE;
 -- 008 ITR-6: columns 008 reads in the shared tables. Ret_CFLoss and Ret_CGain figures default to 0, as Access
 -- number fields do: 008 reads them with Val(x.Value), which a NULL stops.
 ALTER TABLE ret_1 ADD COLUMN ASSYR TEXT COLLATE NOCASE;
-ALTER TABLE ret_PGBP ADD COLUMN Fig_A37 REAL DEFAULT 0;
-ALTER TABLE ret_PGBP ADD COLUMN Fig_2615 REAL DEFAULT 0;
-ALTER TABLE ret_PGBP ADD COLUMN Fig_4B REAL DEFAULT 0;
-ALTER TABLE ret_PGBP ADD COLUMN Fig_4C REAL DEFAULT 0;
 ALTER TABLE Ret_CGain ADD COLUMN fig_2biv REAL DEFAULT 0;
 ALTER TABLE Ret_CGain ADD COLUMN fig_2d REAL DEFAULT 0;
 ALTER TABLE Ret_CGain ADD COLUMN fig_2e REAL DEFAULT 0;
