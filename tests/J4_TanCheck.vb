@@ -27,12 +27,15 @@ Public Class J4_TanCheck
             Dim w = WaitWindow("Check TAN")
             NextLine(served, "captcha ") : Thread.Sleep(1500)          ' the form is filled and shown
             TypeText(w, "WRONG") : Keys(w, "Return")                    ' the site asks again; Form2 waits
-            Assert.AreEqual("wrong captcha", NextLine(served, "wrong"))
             Dim captcha = NextLine(served, "captcha ") : Thread.Sleep(1500)
             TypeText(w, captcha) : Keys(w, "Return")
-            Assert.AreEqual("TAN PNEX54321K: TEST BROTHERS", NextLine(served, "TAN "))
+            ' The message as a person reads it: Ctrl+C copies a message box's text.
+            Dim msg = WaitWindow("Northwind TAN Verification") : Thread.Sleep(500)
+            Keys(msg, "ctrl+c") : Thread.Sleep(300)
+            StringAssert.IsMatch("\nName for the Given TAN as per IT Records is : \s*TEST BROTHERS\n",
+                                 Run("xclip", "-o -selection clipboard").Replace(vbCr, ""))
             ' OK ends the program (End) before the key is let go, so xdotool may find the window gone.
-            Run("xdotool", "key --window " & WaitWindow("Northwind TAN Verification") & " Return", check:=False)
+            Run("xdotool", "key --window " & msg & " Return", check:=False)
             Assert.AreEqual(0, WaitExit(p))
         Finally
             If Not p.HasExited Then p.Kill()

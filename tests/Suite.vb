@@ -116,3 +116,30 @@ Public Module Suite
         Return p.ExitCode
     End Function
 End Module
+
+''' <summary>Leaves bin/ as the tests found it: after the run, the files the tests wrote there (Drive.txt, the ini
+''' files, the client databases in Data, the digest file) are put back as they were, and those they added removed.</summary>
+<SetUpFixture>
+Public Class BinAsFound
+    Private Shared ReadOnly Written As String() = {"Drive.txt", "Settings.ini", "AMitax.ini", "TempITR.ini", "Data"}
+    Private ReadOnly kept As New Dictionary(Of String, Byte())
+
+    <OneTimeSetUp>
+    Public Sub Keep()
+        For Each f In Directory.GetFiles(Bin, "*", SearchOption.AllDirectories)
+            kept(f) = If(Written.Any(Function(w) f.StartsWith(Path.Combine(Bin, w))), File.ReadAllBytes(f), Nothing)
+        Next
+    End Sub
+
+    <OneTimeTearDown>
+    Public Sub PutBack()
+        For Each f In Directory.GetFiles(Bin, "*", SearchOption.AllDirectories)
+            If Not kept.ContainsKey(f) Then File.Delete(f)
+        Next
+        For Each f In kept.Keys.Where(Function(k) kept(k) IsNot Nothing)
+            File.WriteAllBytes(f, kept(f))
+        Next
+        Dim data = Path.Combine(Bin, "Data")
+        If Directory.Exists(data) AndAlso Not kept.Keys.Any(Function(k) k.StartsWith(data)) Then Directory.Delete(data)
+    End Sub
+End Class
