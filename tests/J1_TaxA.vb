@@ -21,7 +21,7 @@ INSERT INTO M_Vertical_Form(v_id,v_type,v_name,v_TempCode,V_Descr) VALUES (1,'BA
  (1,'PL','Income','INC','Revenue'),(2,'PL','Expenditure','EXP','Expenses'),(3,'PL','INC-EXP','TOT3','Net Profit');
 INSERT INTO u_Account(Id,Code,A_Id,A_Name,A_Key,A_pKey,A_Type,A_TempCode,A_Group,A_Bal,A_pBal,A_Exp,A_Order,a_deb) VALUES
  (1,'1',2,'Capital Account','1','','Liabilities','CAP',1,0,0,0,1,0),(2,'1',3,'Proprietor''s Capital','1.1','1','Liabilities','',0,12000,10000,1,1,0),
- (3,'1',5,'Current Liabilities','6','','Liabilities','CL',1,0,0,0,2,0),(4,'1',6,'Sundry Creditors','6.1','6','Liabilities','',0,14000,8000,1,1,0),
+ (3,'1',1,'Current Liabilities','6','','Liabilities','CL',1,0,0,0,2,0),(4,'1',6,'Sundry Creditors','6.1','6','Liabilities','',0,14000,8000,1,1,0),
  (5,'1',2,'Current Assets','2','','Assets','CA',1,0,0,1,1,1),(6,'1',3,'Cash in Hand','2.1','2','Assets','',0,25000,20000,1,1,1),
  (7,'1',4,'Bank','2.2','2','Assets','',0,15000,7000,1,2,1),(8,'1',2,'Revenue','4','','Income','INC',1,0,0,0,1,0),
  (9,'1',3,'Sales','4.1','4','Income','',0,50000,40000,1,1,0),(10,'1',4,'Other Income','4.2','4','Income','',0,2000,0,1,2,0),

@@ -2,8 +2,8 @@ Imports System.Data.Odbc
 ''' <summary>
 ''' The link between Audit Manager and iTax. ShowDialog opens the form a BAL or PL run shows
 ''' (LinkForm, handed in by the program's start) on a working copy of u_Account (Temp_Account).
-''' The StoreDataFromXML subs keep what an XML hand-off brings in Balance.mdb JALRIVIAGeneral, as
-''' the vertical form's Import does: one row an item, by code, type and SpInc.
+''' The StoreDataFromXML subs keep what an XML hand-off brings in Balance.mdb JALRIVIAGeneral, by code,
+''' type and SpInc: one row an item (StoreDataFromXML_IT: one row a field).
 ''' </summary>
 Module frmiTaxLink
     Public GlJALRIVIATitle As String = GLTitle
@@ -11,7 +11,7 @@ Module frmiTaxLink
     Public Temp_Account As String = ""
     Public flg_Cap As Boolean = False
     Public LinkForm As Form
-    Private PLId, PLBal, PLpBal As Double, PLType As String = ""
+    Private PLId, PLBal, PLpBal As Double, PLType As String = "", PLOn As Boolean
 
     Public Function ShowDialog() As DialogResult
         Temp_Account = "Temp_Account"
@@ -76,8 +76,10 @@ Module frmiTaxLink
         rTable.WriteXml(File)
     End Sub
     ''' <summary>The current-year amount of one account of Temp_Account, as the vertical form shows it:
-    ''' an account that is not expanded (A_Exp=0) shows the total of the accounts under it.</summary>
+    ''' an account that is not expanded (A_Exp=0) shows the total of the accounts under it, and the
+    ''' account that takes the year's profit has it (Process_PL, unless the caller has run it).</summary>
     Public Function GetTotal(ByVal AMID As Double, ByVal AType As String, ByVal Code As String) As String
+        If Not PLOn Then Process_PL(Code) : GetTotal = GetTotal(AMID, AType, Code) : UNDO_PL(Code) : Exit Function
         Dim rTable As DataTable = GetTable("SELECT A_Key,A_Bal,A_Exp FROM " & Temp_Account & " WHERE code=? AND A_Type=? AND A_ID=?", CnnSQL, Trim(Code), Trim(AType), AMID)
         If rTable.Rows.Count = 0 Then Return ""
         If Val(rTable.Rows(0)("A_Exp") & "") <> 0 Then Return Val(rTable.Rows(0)("A_Bal") & "")
@@ -100,6 +102,7 @@ Module frmiTaxLink
     ''' UNDO_PL puts the account back.</summary>
     Public Sub Process_PL(ByVal Code As String)
         Dim rTable As DataTable = GetTable("SELECT M_Id,M_F1 FROM u_misc WHERE Code=? AND T_Type='TRANSFER'", CnnSQL, Trim(Code))
+        PLOn = True
         flg_Cap = rTable.Rows.Count > 0
         If Not flg_Cap Then Exit Sub
         PLId = Val(rTable.Rows(0)("M_Id") & "") : PLType = Trim(rTable.Rows(0)("M_F1") & "")
@@ -113,6 +116,7 @@ Module frmiTaxLink
                PLBal + Val(rIncome.Rows(0)(0) & "") - Val(rExpense.Rows(0)(0) & ""), PLpBal + Val(rIncome.Rows(0)(1) & "") - Val(rExpense.Rows(0)(1) & ""), Trim(Code), PLType, PLId)
     End Sub
     Public Sub UNDO_PL(ByVal Code As String)
+        PLOn = False
         If flg_Cap Then RunSQL("UPDATE " & Temp_Account & " SET A_Bal=?, A_pBal=? WHERE code=? AND A_Type=? AND A_ID=?", CnnSQL, PLBal, PLpBal, Trim(Code), PLType, PLId)
     End Sub
 

@@ -619,7 +619,7 @@ skip:
         If amt.Rows() > 0 Then
             If Val(AMID) = 1 And Atype = "Assets" Then ' Fixed Assets
                 For i = 0 To amt.Rows() - 1
-                    If Val(AMID) = Val(amt.GetText(14, i)) Then
+                    If Val(AMID) = Val(amt.GetText(14, i)) And Trim(amt.GetText(6, i)) = Atype Then
                         Return Trim(amt.GetText(3, i + 1)) & "#" & Trim(amt.GetText(3, i + 2)) & "#" & Trim(amt.GetText(3, i + 3))
                     End If
                 Next
