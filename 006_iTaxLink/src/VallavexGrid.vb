@@ -49,9 +49,10 @@ Public Class VallavexGrid
     Public Function Rows() As Integer
         Return Grd.Rows.Count
     End Function
+    ''' <summary>The selected row (the forms select whole rows, one at a time), or -1.</summary>
     Public Function RowIndex() As Integer
-        If Grd.CurrentCell Is Nothing Then Return -1
-        Return Grd.CurrentCell.RowIndex
+        If Grd.SelectedRows.Count = 0 Then Return -1
+        Return Grd.SelectedRows(0).Index
     End Function
     Public Sub RowAdd()
         Grd.Rows.Add()

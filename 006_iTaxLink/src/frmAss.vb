@@ -42,7 +42,7 @@ Public Class frmAss
             iAssNo = Val(TbIter.Value(0, "name1") & "")
             For i As Integer = 0 To Grd.Rows
                 If Val(iAssNo) = Val(Grd.GetText(0, i)) Then
-                    Grid.CurrentCell = Grid.Item(1, i)
+                    Grid.Rows(i).Selected = True
                     Exit For
                 End If
             Next
