@@ -13,7 +13,10 @@ Public Class J8_ITR6
         "('C1','ScheduleBFLA',0,'BusProfExclSpecProf.BFlossPrevYrUndSameHeadSetoff','70000'),('C1','ScheduleVIA',0,'Section80G','12500')," &
         "('C1','Don100Percent',1,'TotDon','25000'),('C1','Don100Percent.DoneeWithPan',1,'DoneeWithPanName','PM CARES')," &
         "('C1','Don100Percent.DoneeWithPan',2,'DoneeWithPanName','CITY TRUST'),('C1','ScheduleMAT',0,'BookProfUs115JB','1250000')," &
-        "('C1','PartB-TI',0,'TotalIncome','1240000'),('C1','Verification',0,'Place','MUMBAI');" &
+        "('C1','PartB-TI',0,'TotalIncome','1240000'),('C1','Verification',0,'Place','MUMBAI'),('C1','ScheduleMAT',0,'FinancialStamentFlag','Y')," &
+        "('C1','ManfactrConcern',1,'ItemName','STEEL'),('C1','ManfactrConcern',1,'Consumption','900'),('C1','ManfactrConcern',2,'ItemName','ZINC')," &
+        "('C1','FinishrByProd',1,'ItemName','WIDGET'),('C1','FinishrByProd',2,'ItemName','BOLT');" &
+        "insert into ret_dep1 (code,d_type,grp,descr,fig_1) values ('C1','80IC','Sikkim','UNIT A',20000),('C1','80IC','Himachal Pradesh','UNIT B',15000);" &
         "insert into ret_cgain (code,fig_s1,fig_l1) values ('C1',40000,90000);" &
         "insert into ret_cfloss (code,fig_2_1,fig_4_1) values ('C1','30/09/2018',70000);" &
         "insert into ret_pgbp (code) values ('C1'); insert into ret_misc (code) values ('C1');" &
@@ -22,7 +25,8 @@ Public Class J8_ITR6
         "('C1','PL_6',10,10,'TradingAccount',1,'',0),('C1','PL_6',190,12,'UnionExciseDuty',0,'0',0),('C1','PL_6',8028,13,'GrossProfitTrnsfFrmTrdAcc',0,'1250000',0)," &
         "('C1','PL_6',20,20,'GrossProfitFrmBusProf',0,'1250000',0),('C1','PL_6',30,30,'TotCreditsToPL',0,'1300000',0),('C1','PL_6',40,40,'PBT',0,'1250000',0)," &
         "('C1','PL_6',50,50,'PartnerAccBalTrf',0,'0',0),('C1','PL_6',60,60,'',0,'',0),('C1','PL_6',70,70,'NetProfit',0,'0',0);"
-    Const Taxes As String = "insert into ret_taxes (code,d_type,bsr_bank,date_dep,sno_chal,bank_amt) values ('C1','IT','0510002','15/06/2019','00011',100000),('C1','IT','0510002','15/09/2019','00022',150000);" &
+    Const Taxes As String = "insert into efile (code,type,txt1,num1,num2,num3) values ('C1','MANU','STEEL',850,94,5),('C1','MANU','ZINC',95,95,1);" &
+        "insert into ret_taxes (code,d_type,bsr_bank,date_dep,sno_chal,bank_amt) values ('C1','IT','0510002','15/06/2019','00011',100000),('C1','IT','0510002','15/09/2019','00022',150000);" &
         "insert into ret_taxes (code,d_type,tan,name,year,circle,bank_amt,last_amt) values ('C1','TCS','MUMA12345B','SELLER ONE','2019',0,1200,1200),('C1','TCS','MUMA22222C','SELLER TWO','2019',0,800,800);" &
         "insert into ret_taxes (code,d_type,nat_payment,tan,year,circle,bank_amt,last_amt,amt_recd) values ('C1','TDS','Interest','DELB11111A','2019',0,5000,5000,50000),('C1','TDS','Rent','DELC22222B','2019',0,9000,9000,90000);"
 
@@ -31,14 +35,15 @@ Public Class J8_ITR6
         Dim text = Generate(Client & Taxes)
         For Each figure In {"AAACA1234B", "ACME WIDGETS PRIVATE LIMITED", "RAVI KUMAR", "ANITA RAO", "1250000", "85000", "PM CARES",
                             "CITY TRUST", ">12500<", "1240000", "0510002", "2019-09-15", "MUMA22222C", "DELC22222B",
-                            "TotalTaxPayments>250000<", "TotalSchTCS>2000<", "BFlossPrevYrUndSameHeadSetoff>70000<"}
+                            "TotalTaxPayments>250000<", "TotalSchTCS>2000<", "BFlossPrevYrUndSameHeadSetoff>70000<", "TotSchedule80_IC>35000<"}
             StringAssert.Contains(figure, text)
         Next
         Assert.That(text.IndexOf("<ITRForm:PartA_GEN1") < text.IndexOf("<ITRForm:ScheduleBFLA") And
                     text.IndexOf("<ITRForm:ScheduleBFLA") < text.IndexOf("<ITRForm:PartB-TI") And
                     text.IndexOf("<ITRForm:PartB_TTI") < text.IndexOf("<ITRForm:ScheduleIT") And
                     text.IndexOf("<ITRForm:ScheduleIT") < text.IndexOf("<ITRForm:Verification"), "sections in the return's order")
-        Assert.That(text, Does.Match("<ITRForm:Digest>[A-Za-z0-9+/=]{20,}</ITRForm:Digest>"), "digest from iTAX_ITR")
+        Assert.That(text, Does.Match("<ITRForm:ManfactrConcern>\s*<ITRForm:RawMaterial>\s*<ITRForm:ItemName>STEEL<[\s\S]*?YieldFinishedProducts>850<[\s\S]*?ZINC<[\s\S]*?YieldFinishedProducts>95<"), "raw materials with their yields")
+        Assert.That(text, Does.Match("<ITRForm:Digest>[A-Za-z0-9+/=]{20,}</ITRForm:Digest>"), "digest from iTAX_ITR, Ind AS too")
         Assert.AreEqual("C1|" & Xml, Query(Db, "select code, filename from table1"))
     End Sub
 
@@ -48,12 +53,8 @@ Public Class J8_ITR6
         StringAssert.DoesNotContain("<ITRForm:ScheduleIT", text)
         StringAssert.DoesNotContain("<ITRForm:ScheduleTCS", text)
         StringAssert.Contains("ACME WIDGETS PRIVATE LIMITED", text)
-    End Sub
-
-    <Test>
-    Public Sub IndAsCompanyGetsAnEmptyDigest()
-        Dim text = Generate(Client & "insert into ret_itr6 values ('C1','ScheduleMAT',0,'FinancialStamentFlag','Y');")
-        StringAssert.Contains("<ITRForm:Digest></ITRForm:Digest>", text)
+        Assert.That(text, Does.Match("<ITRForm:ScheduleDDT >\s*</ITRForm:ScheduleDDT>\s*<ITRForm:ScheduleTR1 "), "empty ScheduleDDT")
+        Assert.That(text, Does.Match("<ITRForm:ScheduleFA >\s*</ITRForm:ScheduleFA>\s*<ITRForm:ScheduleDI>"), "empty ScheduleFA")
     End Sub
 
     Private Db, Xml As String

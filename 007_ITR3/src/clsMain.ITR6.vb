@@ -11,14 +11,7 @@ Partial Public Class clsMain
     ''' <summary>The rows of ret_itr6 of one sect, as element -> figure for each slno.</summary>
     Private Function Figures6(ByVal sect As String) As Dictionary(Of Integer, Dictionary(Of String, String))
         Dim lst As New Dictionary(Of Integer, Dictionary(Of String, String))
-        Dim cmd As New ADODB.Command
-        Dim rs As New ADODB.Recordset
-        cmd.ActiveConnection = con
-        cmd.CommandText = "select slno, xmlhead, figure from ret_itr6 where code = ? and sect = ? order by slno"
-        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        cmd.Parameters.Append(cmd.CreateParameter("sect", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, sect))
-        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Dim rs As ADODB.Recordset = OpenRs("select slno, xmlhead, figure from ret_itr6 where code = ? and sect = ? order by slno", sect)
         Do While Not rs.EOF
             Dim n As Integer = Val(rs.Fields("slno").Value & "")
             If Not lst.ContainsKey(n) Then lst.Add(n, New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase))
@@ -100,13 +93,7 @@ Partial Public Class clsMain
     ''' <summary>The company's name and PAN are the client's (ret_1).</summary>
     Private Function PartA_GEN16(ByVal das As DataSet) As Boolean
         If Section6(das, "PartA_GEN1") Is Nothing Then Return False
-        Dim cmd As New ADODB.Command
-        Dim rs As New ADODB.Recordset
-        cmd.ActiveConnection = con
-        cmd.CommandText = "select Ass_name, pan from ret_1 where code = ?"
-        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Dim rs As ADODB.Recordset = OpenRs("select Ass_name, pan from ret_1 where code = ?")
         If rs.RecordCount > 0 Then
             das.Tables("OrgFirmInfo").Rows(0)("PAN") = Trim(rs.Fields("pan").Value & "")
             das.Tables("AssesseeName").Rows(0)("SurNameOrOrgName") = Trim(rs.Fields("Ass_name").Value & "")
@@ -146,15 +133,7 @@ Partial Public Class clsMain
     End Function
 
     Private Function Taxes6(ByVal dtype As String) As ADODB.Recordset
-        Dim cmd As New ADODB.Command
-        Dim rs As New ADODB.Recordset
-        cmd.ActiveConnection = con
-        cmd.CommandText = "select * from ret_taxes where code = ? and d_type = ?"
-        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        cmd.Parameters.Append(cmd.CreateParameter("type", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, dtype))
-        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-        Return rs
+        Return OpenRs("select * from ret_taxes where code = ? and d_type = ?", dtype)
     End Function
 
     ' ---- ITR-6 fillers ----
@@ -169,9 +148,10 @@ Partial Public Class clsMain
 
     Public Sub PartB_QD_Details(ByVal ds As DataSet)
         Section6(ds, "PARTA_QD")
-        ' A manufacturing concern is one whose quantitative details hold raw materials; frmITR6's
-        ' ADDManu then writes them with their yields.
-        GLManu = ds.Tables.Contains("RawMaterial") AndAlso ds.Tables("RawMaterial").Rows.Count > 0
+        ' A manufacturing concern is one whose quantitative details hold raw materials and finished
+        ' products (rows of ManfactrConcern and FinishrByProd, where frmITR6's second span starts);
+        ' frmITR6's ADDManu then writes the raw materials with their yields.
+        GLManu = ds.Tables.Contains("ManfactrConcern") AndAlso ds.Tables("ManfactrConcern").Rows.Count > 0 AndAlso ds.Tables("FinishrByProd").Rows.Count > 0
     End Sub
 
     Public Sub PartB_TTI_Details_2012(ByVal ds As DataSet)
@@ -218,8 +198,14 @@ Partial Public Class clsMain
         Section6(ds, "Schedule80_IA")
     End Sub
 
+    ''' <summary>The total is the deductions of the undertakings (ret_dep1 rows of type 80IC, which
+    ''' frmITR6 writes) and of the North East.</summary>
     Public Sub Schedule80_IC_Details(ByVal ds As DataSet)
-        Section6(ds, "Schedule80_IC")
+        Dim r As DataRow = Section6(ds, "Schedule80_IC")
+        If r Is Nothing Then Exit Sub
+        Dim rs As ADODB.Recordset = OpenRs("select sum(fig_1) as tot from ret_dep1 where code = ? and d_type = '80IC'")
+        r("TotSchedule80_IC") = Val(rs.Fields("tot").Value & "") + Val(ds.Tables("DeductInNorthEast").Rows(0)("TotDeductInNorthEast") & "")
+        rs.Close()
     End Sub
 
     Public Sub ScheduleSTTC_Details(ByVal ds As DataSet)
@@ -230,7 +216,8 @@ Partial Public Class clsMain
         Section6(ds, "ScheduleSI")
     End Sub
 
-    ''' <summary>Ind AS statements (FinancialStamentFlag Y) set INDAS for frmITR6's digest.</summary>
+    ''' <summary>Ind AS statements (FinancialStamentFlag Y) set INDAS, which empties frmITR6's digest
+    ''' before 2020 (Correction2020 clears it from 2020 on).</summary>
     Public Sub ScheduleMAT_Details(ByVal ds As DataSet)
         Dim r As DataRow = Section6(ds, "ScheduleMAT")
         If r IsNot Nothing Then INDAS = (r("FinancialStamentFlag") & "" = "Y")

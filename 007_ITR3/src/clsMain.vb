@@ -6,14 +6,17 @@
 ''' </summary>
 Partial Public Class clsMain
 
-    ''' <summary>Opens sql, whose one ? is the client code, on mdmain.con.</summary>
-    Private Function OpenRs(ByVal sql As String) As ADODB.Recordset
+    ''' <summary>Opens sql on mdmain.con: its first ? is the client code, the others values in turn.</summary>
+    Private Function OpenRs(ByVal sql As String, ByVal ParamArray values() As String) As ADODB.Recordset
         Dim rs As New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim cmd As New ADODB.Command
         cmd.ActiveConnection = con
         cmd.CommandText = sql
         cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
+        For Each value As String In values
+            cmd.Parameters.Append(cmd.CreateParameter("", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, value))
+        Next
         rs.Open(cmd, Type.Missing, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         Return rs
     End Function

@@ -1,6 +1,8 @@
 ''' <summary>
-''' The globals that only the ITR-6 generator (008) reads, kept with mdmain because clsMain's fillers
-''' set them from the client's rows as they fill the return.
+''' The globals that only the ITR-6 generator (008) reads, kept with mdmain. clsMain's fillers set
+''' TempRetFileSec, GLRetType, Sec1399, Sec153, Sec92CD, GLManu, INDAS, TCS_2015 and TAXPay_2015 from
+''' the client's rows; nothing sets the others, which only the passes of the years before 2020 read
+''' (their schemas are not shipped), so those keep the values given here.
 ''' </summary>
 Partial Public Module mdmain
     ' The return-filing section code ("21" an updated return, "14" no notice number), the return

@@ -337,7 +337,7 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
     End Sub
 
     ''' <summary>
-    ''' Appends the raw materials of a manufacturing concern, the RawMaterial rows of ds, each with
+    ''' Appends the raw materials of a manufacturing concern, the ManfactrConcern rows of ds, each with
     ''' the yield of finished products, its percentage and the shortage held for that item in an
     ''' efile row of type MANU (txt1 the item, num1 to num3; 0 without one), and closes
     ''' ManfactrConcern, whose span the caller ends at its opening tag.
@@ -347,9 +347,9 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
         Dim Rs As New ADODB.Recordset
         Dim Tags() As String = {"YieldFinishedProducts", "PercentYield", "Shortage"}
         Rs.CursorLocation = CursorLocationEnum.adUseClient
-        For Each Row As DataRow In ds.Tables("RawMaterial").Rows
+        For Each Row As DataRow In ds.Tables("ManfactrConcern").Rows
             SW.WriteLine("<RawMaterial>")
-            For Each Col As DataColumn In ds.Tables("RawMaterial").Columns
+            For Each Col As DataColumn In ds.Tables("ManfactrConcern").Columns
                 If Col.ColumnMapping = MappingType.Element Then SW.WriteLine("<" & Col.ColumnName & ">" & Row(Col) & "" & "</" & Col.ColumnName & ">")
             Next
             Rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'MANU' and txt1 = ?", Trim(Glcode), Row("ItemName") & ""), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)

@@ -13,6 +13,8 @@ Partial Public Class frmITR6
 
         Dim IsDispDetailExist As Boolean
 
+        INDAS = False
+
         Dim fname As FileInfo
         Dim wfnme As FileInfo
         Dim writeFS As FileStream
