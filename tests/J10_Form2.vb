@@ -11,6 +11,7 @@ Public Class J10_Form2
         "('C010','Ravi Kumar','ABCPK1234F','05/03/68','12 MG Road','1','139','1','00123456','SAVING','1','State Bank')," &
         "('C011','Other Person','ZZZPZ9999Z','01/01/70','x','1','139','1','999','SAVING','1','Other Bank');" &
         "INSERT INTO Ret_eRET (code,C_TYPE,Txt1,Txt2,Txt3,Txt4) VALUES ('C010','GEN','PNE','W','3','1');" &
+        "INSERT INTO Ret_eRET (code,C_TYPE,Txt2,Txt3,Txt7) VALUES ('C010','VALLAVEX_C2','Rice','4','885'),('C010','VALLAVEX_C2','Wheat','4','1490');" &
         "INSERT INTO ret_Comp (code,Fig_701,Fig_703,Fig_744,Fig_896) VALUES ('C010',250000,480000,742000,1500),('C011',1,1,1,1);" &
         "INSERT INTO ret_BS (code,Fig_9001,Fig_9390) VALUES ('C010',500000,120000);" &
         "INSERT INTO Ret_TaxAudit (code,Fig_9515,Fig_9795,Fig_9800) VALUES ('C010',1,777,12.5);" &
@@ -60,6 +61,7 @@ Public Class J10_Form2
         Assert.AreEqual("500000", v("balance_sheet/capital_sharehldr_fund"))
         Assert.AreEqual("777", v("other_info/othinfo_incomeexpend_amt"))
         Assert.AreEqual("12.5", v("other_info/othinfo_gross_turnover_perct"))
+        Assert.AreEqual({"885", "1490"}, f.SelectNodes("other_info/principalitemdet/principalitem_trading/netstock").Cast(Of XmlNode).Select(Function(n) n.InnerText))
         Assert.AreEqual("300000", v("Salaries/Salary"))
         ' Header pairs merged by RemoveRows_Xml: the details, then the totals, once.
         Assert.AreEqual(1, f.SelectNodes("capitalgain23").Count)

@@ -51,7 +51,7 @@ Partial Public Class frmForm2
                     dr2("openingstock") = Val(rs_8.Fields("Txt4").Value & "")
                     dr2("purchageduringyear") = Val(rs_8.Fields("Txt5").Value & "")
                     dr2("closingstock") = Val(rs_8.Fields("Txt6").Value & "")
-                    dr2("netstock") = Val(rs_8.Fields("Txt3").Value & "")
+                    dr2("netstock") = Val(rs_8.Fields("Txt7").Value & "")
                     ' Every child row of the three stock tables carries 95 to point at the single
                     ' parent row made above.
                     dr2("principalitemdet_Id") = Val("95")
