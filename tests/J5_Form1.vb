@@ -5,7 +5,7 @@ Imports NUnit.Framework
 ''' <summary>J5: the Form 1 generator (003) writes one client's Form 1 XML from Data\JALRIVIATempN.mdb.</summary>
 <TestFixture, Category("J5")>
 Public Class J5_Form1
-    ' A company client with two rows wherever the form has lists.
+    ' A company client with two rows wherever the form has lists; C002 without tax audit (Ret_TaxAudit) and FBT (ret_FBT) rows.
     Const Client As String =
 "INSERT INTO ret_1 (code,Ass_name,PAN,DOB,Add1,R_Sec,Ori_Rev,Status,N_Company,Q_Rep,Q_Bus_Code1,Q_Bus_Desc1,Q_Bus_Code2,Q_Bus_Desc2,Bank_No,Bank_Type,BAnk_ECS,Bank_MICR,Bank_Add1,Bank)
  VALUES ('C001','Kaveri Mills Ltd','AAACK1234F','12/03/1990','12 Mill Road','139','1','1','1','2','0101','Spinning','0102','Weaving','123456','SAVING','1','641002003','Race Course','State Bank');
@@ -28,7 +28,9 @@ INSERT INTO ret_taxes (code,D_Type,Srno,Date_Dep,Bank_Amt,BSR_Bank,SNO_Chal,Name
  ('C001','ADVTAX',1,'15/09/05',100000,'0510001','11','SBI','','',0),('C001','ADVTAX',2,'15/12/05',150000,'0510001','12','SBI','','',0),
  ('C001','SELFTAX',1,'20/10/06',8000,'0510001','21','SBI','','',0),('C001','SELFTAX',2,'25/10/06',2000,'0510001','22','SBI','','',0),
  ('C001','TDS',1,'30/06/05',2000,'','','Axis Bank','CHEA12345B','194A',20000),('C001','TDS',2,'30/09/05',3000,'','','HDFC Bank','MUMH12345C','194C',150000),
- ('C001','TCS',1,'30/06/05',500,'','','Forest Dept','CHEF12345D','206C',50000),('C001','TCS',2,'30/09/05',400,'','','Mines Dept','CHEM12345E','206C',40000);"
+ ('C001','TCS',1,'30/06/05',500,'','','Forest Dept','CHEF12345D','206C',50000),('C001','TCS',2,'30/09/05',400,'','','Mines Dept','CHEM12345E','206C',40000);
+INSERT INTO ret_1 (code,Ass_name,N_Company) VALUES ('C002','Godavari Traders Ltd','1');INSERT INTO ret_Comp (code,Fig_702) VALUES ('C002',100);
+INSERT INTO ret_BS (code,Fig_9001) VALUES ('C002',1000);INSERT INTO ret_PGBP (code,Fig_1) VALUES ('C002',200);"
 
     ''' <summary>Makes the client's database, Drive.txt and itax.net (holding code), then runs the
     ''' program: Browse, the save dialog, Generate, and the closing message.</summary>
@@ -93,6 +95,10 @@ INSERT INTO ret_taxes (code,D_Type,Srno,Date_Dep,Bank_Amt,BSR_Bank,SNO_Chal,Name
         Assert.That(names("tdsdetails1", "Tdsdetail", "tan"), [Is].EqualTo("CHEA12345B,MUMH12345C"))
         Assert.That(names("tcsdetails1", "tcsdetail", "totaltcs"), [Is].EqualTo("500,400"))
         Assert.That(File.Exists(xml & "_Dup"), [Is].False)
+        ' C002: no other_info to close; FBT_Payable_Refundable (0) still ends the main figures.
+        Dim f2 = XDocument.Load(Generate("j5-c002", "C002")).Root.Element("formno1")
+        Assert.That(f2.Element("other_info"), [Is].Null)
+        Assert.That(f2.Element("FBT_Payable_Refundable").Value, [Is].EqualTo("0"))
     End Sub
 
     <Test>

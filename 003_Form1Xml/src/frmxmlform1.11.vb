@@ -405,8 +405,8 @@ Partial Public Class frmxmlform1
             End If
         End While
         ' Writes the closing other_info tag itself because the copied range ends partway inside
-        ' that element. It is written even when the start tag is never found.
-        sw.WriteLine("</other_info>")
+        ' that element, only when there was one to close.
+        If flag = 1 Then sw.WriteLine("</other_info>")
         sr.Close()
         sw.Close()
     End Sub
