@@ -16,7 +16,7 @@ Public Class J7_ITR3
         "insert into Ret_House (code,Fig_347,Add_H1,Q2_H1,Fig_3_H1,Fig_9_H1) values ('CL0000042',84000,'Flat 7 Kothrud',12,132000,84000);" &
         "insert into Ret_Firm (code,Srno,Name,PAN,Share_Per,Fig_Share,Fig_Rem,Fig_Exp) values ('CL0000042',1,'Shah and Partners','AAFFS2222G','25',45000,160000,10000);" &
         "insert into Ret_CGain (code,Fig_607,Fig_609,Fig_616,Fig_657,Fig_659,Fig_666,Fig_3400) values ('CL0000042',130000,95000,35000,400000,330000,70000,105000);" &
-        "insert into ret_Misc (code,Fig_235,Fig_239) values ('CL0000042',85000,15000);" &
+        "insert into ret_Misc (code,Fig_235,Fig_239,Sec_1,AmtTax_1,Sec_2,AmtTax_2) values ('CL0000042',85000,15000,'111A',6000,'112',10000);" &
         "insert into ret_taxes (code,D_TYPE,Srno,BSR_Bank,Date_Dep,SNO_Chal,Bank_Amt,Name_Bank,tan,Last_Amt,Notes) values " &
         "('CL0000042','ADVTAX',1,'0510308','15/09/2010','00123',60000,'','',0,'')," &
         "('CL0000042','TDS',2,'','',''  ,1500,'State Bank of India','PNES12345A',1500,'')," &
@@ -62,7 +62,8 @@ Public Class J7_ITR3
             "Sahyadri Traders", "<ITRForm:TotIncUnderHeadSalaries>910000<", "<ITRForm:AddrDetail>Flat 7 Kothrud<", "<ITRForm:IncomeOfHP>84000<",
             "<ITRForm:FirmName>Shah and Partners<", "<ITRForm:NetIncomeFromFirms>150000<", "<ITRForm:BalanceCG>35000<",
             "<ITRForm:AquisitCostIndexed>330000<", "<ITRForm:TotScheduleCGFor23>105000<", "<ITRForm:Section80C>85000<",
-            "<ITRForm:TotalChapVIADeductions>100000<", "<ITRForm:DateDep>2010-09-15<", "<ITRForm:TAN>PNED11111A<",
+            "<ITRForm:TotalChapVIADeductions>100000<", "<ITRForm:SecCode>111A<", "<ITRForm:SecCode>112<",
+            "<ITRForm:TotSplRateIncTax>16000<", "<ITRForm:DateDep>2010-09-15<", "<ITRForm:TAN>PNED11111A<",
             "<ITRForm:TotalTDSSal>29686<", "<ITRForm:TAN>PNES12345A<", "</ITRETURN:ITR>", "Notes: Figures as per Form 16"}
         Dim last = -1
         For Each s In inOrder

@@ -326,7 +326,7 @@ Public Class frmITR3
         Call edfunGeneral_2("<ScheduleSPI >", "</ScheduleSPI>")
 
         Call edfunGeneral_1("<ScheduleSI >")
-        Call edfunGeneral_2("<SplCodeRateTax>", "</SplCodeRateTax>")
+        Call edfunGeneral_S("<SplCodeRateTax>", "</SplCodeRateTax>")
         Call edfunGeneral_1("</TotSplRateIncTax>")
         Call edfunGeneral_1("</ScheduleSI>")
 
@@ -1344,7 +1344,7 @@ Last1:
 
     End Sub
     ''' <summary>
-    ''' Copies every Salaries block (one for each employer), each from a line containing StartStr
+    ''' Copies every block (Salaries: one for each employer; SplCodeRateTax), each from a line containing StartStr
     ''' but not EndStr through the next line containing EndStr. Empty "&lt;PANofEmployer /&gt;"
     ''' lines are left out. The leading spaces in both markers tie the match to that nesting depth.
     ''' </summary>
