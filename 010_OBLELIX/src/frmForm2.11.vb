@@ -96,7 +96,11 @@ Partial Public Class frmForm2
     ''' </summary>
     Private Sub FillMainForm()
         Dim rstMaster As New ADODB.Recordset
-        rstMaster.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode & ""), "'", "''") & "'", con, 3, 3)
+        Dim cmd As New Command
+        cmd.ActiveConnection = con
+        cmd.CommandText = "select * from ret_1 where code = ?"
+        cmd.Parameters.Append(cmd.CreateParameter("code", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, Trim(Glcode & "")))
+        rstMaster.Open(cmd, , 3, 3)
         If rstMaster.RecordCount > 0 Then
             MainFlag = 1
 
@@ -158,7 +162,8 @@ Partial Public Class frmForm2
 
             Dim rstAO As New ADODB.Recordset
             ' Txt1 to Txt4 hold the current assessing officer codes and Txt5 to Txt8 the old ones.
-            rstAO.Open("select * from Ret_eRET where C_TYPE='GEN' and code = '" & Replace(Trim(Glcode & ""), "'", "''") & "'", con, 3, 3)
+            cmd.CommandText = "select * from Ret_eRET where C_TYPE='GEN' and code = ?"
+            rstAO.Open(cmd, , 3, 3)
             If rstAO.RecordCount > 0 Then
                 Form2TR("area_cd") = Trim(rstAO.Fields("Txt1").Value & "")
                 Form2TR("ao_typ") = Trim(rstAO.Fields("Txt2").Value & "")
