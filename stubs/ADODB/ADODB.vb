@@ -95,18 +95,6 @@ Public Class Parameters
     Public Sub Append(ByVal Object1 As Parameter)
         List.Add(Object1)
     End Sub
-
-    Public ReadOnly Property Count As Integer
-        Get
-            Return List.Count
-        End Get
-    End Property
-
-    Default Public ReadOnly Property Item(ByVal Index As Integer) As Parameter
-        Get
-            Return List(Index)
-        End Get
-    End Property
 End Class
 
 Public Class Command
