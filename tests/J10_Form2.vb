@@ -40,7 +40,6 @@ Public Class J10_Form2
             Assert.AreEqual(0, WaitExit(p))
         Finally
             If Not p.HasExited Then p.Kill()
-            File.Delete(Path.Combine(Bin, "Drive.txt"))
         End Try
         Assert.False(File.Exists(xml & "_Dup"))
         Dim doc As New XmlDocument

@@ -3,10 +3,9 @@ Imports NUnit.Framework
 
 ''' <summary>The iTax link program's data: two Audit-Manager companies (1 with a vertical form, accounts,
 ''' fixed assets and 3CD answers; 2 with the older U_AMLink links), iTax's assessee 7 and its tax-audit items, and
-''' AMitax.ini beside the exe (put back after each test).</summary>
+''' AMitax.ini beside the exe.</summary>
 Public Module LinkData
     Private ReadOnly Ini As String = Path.Combine(Bin, "AMitax.ini")
-    Private Shipped As String
 
     Public Function Prepare(name As String, glrep As String, Optional linked As Boolean = True, Optional amPath As String = Nothing) As String
         Dim d = NewDir(name), am = Path.Combine(d, "am"), itax = Path.Combine(d, "itax")
@@ -40,15 +39,10 @@ INSERT INTO U_AMLink VALUES('2',3,'Liabilities',1),('2',3,'Assets',3),('2',3,'In
  ('BS_4',3,3,'','','Cash-in-hand',''),('BS_4',4,4,'','','','Bank balance'),('PL_4',1,1,'Sales','','',''),('PL_4',2,2,'Other income','','',''),
  ('BS_4',5,5,'Fixed assets','','',''),('BS_4',6,6,'','Gross block','',''),('BS_4',7,7,'','Depreciation','',''),('BS_4',8,8,'','Net block','',''),
  ('PL_4',3,3,'Purchases','','',''),('PL_4',4,4,'Salaries','','','');")
-        If Shipped Is Nothing Then Shipped = File.ReadAllText(Ini)
         File.WriteAllText(Ini, "[AM]" & vbLf & "AMCODE=1" & vbLf & "AMPATH=" & If(amPath, am) & vbLf &
                           "[ITAX]" & vbLf & "ITAXAM=" & itax & "/" & vbLf & "PATH=" & itax & vbLf)
         Return d
     End Function
-
-    Public Sub Restore()
-        If Shipped IsNot Nothing Then File.WriteAllText(Ini, Shipped)
-    End Sub
 
     ''' <summary>Rows of JALRIVIAGeneral (type|amt1|name8) and misc_items (type|name1|name2|Am3|Am4).</summary>
     Public Function Stored(d As String) As String
@@ -75,10 +69,6 @@ End Module
 
 <TestFixture, Category("J1")>
 Public Class J1_TaxA
-    <TearDown> Public Sub TearDown()
-        Restore()
-    End Sub
-
     <Test> Public Sub TaxaStoresTheNonBlankAnswersAndLeavesNoXml()
         Dim d = Prepare("J1", "TAXA")
         Assert.AreEqual(0, WaitExit(Start("iTaxLink")))

@@ -5,10 +5,6 @@ Imports NUnit.Framework
 ''' the links of a line on double-click, delete one, and Import the amounts into JALRIVIAGeneral.</summary>
 <TestFixture, Category("J2")>
 Public Class J2_LinkForm
-    <TearDown> Public Sub TearDown()
-        Restore()
-    End Sub
-
     <Test> Public Sub BalanceSheetLinksSaveShowDeleteAndImport()
         Dim d = Prepare("J2bal", "BAL")
         Dim p = Start("iTaxLink"), w = WaitWindow("Vertical Form")

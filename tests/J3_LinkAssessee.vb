@@ -5,10 +5,6 @@ Imports NUnit.Framework
 ''' of the U_AMLink totals (the capital account with the year's profit).</summary>
 <TestFixture, Category("J3")>
 Public Class J3_LinkAssessee
-    <TearDown> Public Sub TearDown()
-        Restore()
-    End Sub
-
     <Test> Public Sub LinkAssesseeSavesTheLinkAndImports()
         Dim d = Prepare("J3", "BAL", linked:=False)
         Dim p = Start("iTaxLink")

@@ -14,9 +14,7 @@ Public Class J4_TanCheck
         File.WriteAllText(Path.Combine(dir, "itaxsite.ini"), "[CHALLAN]" & vbCrLf & "TAN=PNEX54321K" & vbCrLf)
         Dim records = Path.Combine(dir, "records.txt")
         File.WriteAllText(records, "DELS12345A|OTHER TRADERS LIMITED" & vbLf & "PNEX54321K|TEST BROTHERS" & vbLf)
-        Dim drive = Path.Combine(Bin, "Drive.txt")
-        Dim before = If(File.Exists(drive), File.ReadAllText(drive), Nothing)
-        File.WriteAllText(drive, "C:\old" & vbCrLf & dir)     ' the last line names the folder
+        File.WriteAllText(Path.Combine(Bin, "Drive.txt"), "C:\old" & vbCrLf & dir)     ' the last line names the folder
         Environment.SetEnvironmentVariable("TANSITE_RECORDS", records)
         ' The site stand-in writes to the start command's output what it serves: the test reads the
         ' captcha there, where a person reads it in the form's window.
@@ -40,7 +38,6 @@ Public Class J4_TanCheck
         Finally
             If Not p.HasExited Then p.Kill()
             Environment.SetEnvironmentVariable("TANSITE_RECORDS", Nothing)
-            If before Is Nothing Then File.Delete(drive) Else File.WriteAllText(drive, before)
         End Try
     End Sub
 

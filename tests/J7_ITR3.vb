@@ -46,8 +46,7 @@ Public Class J7_ITR3
             Assert.AreEqual(0, WaitExit(p))
         Finally
             If Not p.HasExited Then p.Kill()
-            File.Delete(Path.Combine(Bin, "Drive.txt"))
-            File.Delete(Path.Combine(Bin, "Settings.ini"))
+            File.Delete(Path.Combine(Bin, "Settings.ini"))      ' ITR-6 would propose its file under this folder
         End Try
 
         Dim doc As New XmlDocument
