@@ -188,7 +188,7 @@ Friend Class VallavexSchedule
         If ans >= Asc("A") And ans <= Asc("Z") Then
             A = UCase(Chr(ans))
         ElseIf ans > Asc("Z") Then
-            A = A + Alpha(ans - Asc("Z"))
+            A = A + Alpha(ans - 26)
         End If
         Alpha = A
     End Function
