@@ -30,8 +30,8 @@ Module mdiTax
                 "PageTimeout=5;PWD=YOUR_DB_PASSWORD;" & _
                 "SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
         Try
-            CnnTemp.ConnectionString = sConnB
             If CnnTemp.State <> ConnectionState.Open Then
+                CnnTemp.ConnectionString = sConnB
                 CnnTemp.Open()
                 Return True
             End If
