@@ -48,6 +48,7 @@ Public Class Form2
         Dim ieOld As SHDocVw.IWebBrowserApp, ieNew As SHDocVw.IWebBrowserApp
         ieOld = IE3
         ieNew = IE3
+        IE3.Quit()
         '' =================GET TAN =============================
         GetGlDrive()
         Dim MyIni As clsIniFile = New clsIniFile
@@ -76,9 +77,11 @@ Public Class Form2
             FirstRun1 = True
             D = WB1.Document
             Dim BB As HtmlElement
-            ' If the page has no element with this id, BB is Nothing and RaiseEvent throws.
+            ' If the page has no element with this id, BB is Nothing and no click is raised.
             BB = D.GetElementById("281")
-            BB.RaiseEvent("OnClick")
+            If BB IsNot Nothing Then
+                BB.RaiseEvent("OnClick")
+            End If
             WB1.Visible = True
 
         ElseIf (FirstRun1) Then
