@@ -17,9 +17,9 @@ Public Class FillDetails
             BankDTs.Rows.Add(NewBanksDR)
         End If
         NewBankDR = BankDT.NewRow()
-        ' Appending "" turns a Null field into "", which Val reads as 0. Val also drops leading
-        ' zeros, so "00123" becomes 123.
-        NewBankDR("accountnumber") = Val(rst.Fields("Bank_No").Value & "")
+        ' Appending "" turns a Null field into "". The number is kept as text, so leading
+        ' zeros stay, and "00123" stays "00123".
+        NewBankDR("accountnumber") = Trim(rst.Fields("Bank_No").Value & "")
         ' Any other type, even an empty one, gets 11.
         If UCase(Trim((rst.Fields("Bank_Type").Value & ""))) = "SAVING" Then
             NewBankDR("accounttype") = 10
