@@ -123,6 +123,7 @@ Partial Public Class frmxmlform1
 
         rs = New ADODB.Recordset
         rs.Open("select * from ret_Comp where code = '" & Replace(Trim("" & Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+        Try
         If rs.RecordCount > 0 Then
             While Not rs.EOF
                 ATAXDR.Item("") = Val("" & rs.Fields("Fig_856").Value & "")
@@ -134,7 +135,9 @@ Partial Public Class frmxmlform1
                 rs.MoveNext()
             End While
         End If
+        Finally
         rs.Close()
+        End Try
     End Sub
     Private Sub FillSchedule19()
         Dim rs As ADODB.Recordset
