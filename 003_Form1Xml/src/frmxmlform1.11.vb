@@ -85,7 +85,7 @@ Partial Public Class frmxmlform1
                 dr("circlepplrname") = Trim((rs("Circle").Value & ""))
                 dr("tan") = Trim((rs("tan").Value & ""))
                 ' Keeps only the first three characters of the section code.
-                dr("sectioncode") = Trim(Strings.Left(rs("TDS_Sec").Value, 3) & "")
+                dr("sectioncode") = Trim(Strings.Left(rs("TDS_Sec").Value & "", 3))
 
                 If rs("Date_Dep").Value & "" <> "" Then
                     dr("tdsdate") = JalriviaDate(rs("Date_Dep").Value & "")
@@ -98,6 +98,8 @@ Partial Public Class frmxmlform1
                 ' Id 24 ties each detail row to the tdsdetails1 row created with that id.
                 dr("Tdsdetails1_Id") = Val("24")
                 Dt2.Rows.Add(dr)
+                ' A second totals row, meant: RemoveRows_Xml merges the two rows, so the totals
+                ' follow the details in one tdsdetails1 (tcsdetails1 below likewise).
                 If recno = 0 Then
                     dr1 = Dt1.NewRow
                     dr1("TOT_TDS_SCHD_8850") = Val(rs("Fig_Tot1").Value & "")
