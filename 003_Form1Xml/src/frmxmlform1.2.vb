@@ -14,6 +14,7 @@ Partial Public Class frmxmlform1
         ' null code into an empty string. Cursor type 3 is static, which lets RecordCount report
         ' the real row count.
         rstMaster.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode & ""), "'", "''") & "'", con, 3, 3)
+        Try
         If rstMaster.RecordCount > 0 Then
             MainFlag = 1
 
@@ -294,8 +295,10 @@ Partial Public Class frmxmlform1
             FillSchedule24()
             FillSchedule25()
         End If
+        Finally
         ' Closed whether or not a master record was found.
         rstMaster.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -307,7 +310,7 @@ Partial Public Class frmxmlform1
         rstMaster.Open("select N_Company from Ret_1 where code = '" & Replace(Trim(Glcode & ""), "'", "''") & "'", con, 3, 3)
         If rstMaster.RecordCount > 0 Then
             While rstMaster.EOF = False
-                If rstMaster.Fields(0).Value = "" Then
+                If rstMaster.Fields(0).Value & "" = "" Then
                     GetCompanyNature = 0
                 Else
                     GetCompanyNature = Val(rstMaster.Fields(0).Value & "")
