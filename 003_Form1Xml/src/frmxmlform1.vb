@@ -231,8 +231,11 @@ Partial Public Class frmxmlform1
         con.Open("", "", "", -1)
         ' The XML is built while the connection is open, and the connection is closed only
         ' afterwards.
-        CreateForm1Xml()
-        con.Close()
+        Try
+            CreateForm1Xml()
+        Finally
+            con.Close()
+        End Try
     End Sub
 
     Private Sub CreateForm1Xml()
