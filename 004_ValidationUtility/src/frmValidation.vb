@@ -57,11 +57,17 @@ Public Class frmValidation
         AddHandler vreader.ValidationEventHandler, AddressOf ValidationCallBack
 
         'Read XML data.
-        While vreader.Read()
-        End While
+        Try
+            While vreader.Read()
+            End While
+        Catch ex As XmlException
+            m_success = False
+            lsterr.Text = lsterr.Text & vbCrLf & "-->Validation error: " & ex.Message
+        Finally
+            vreader.Close()
+        End Try
 
         lsterr.Text = lsterr.Text & vbCrLf & "# Validation finished. Validation {0} " & IIf(m_success, "successful", "failed")
-        vreader.Close()
     End Sub
 
 
@@ -179,7 +185,7 @@ Public Class frmValidation
     End Function
 
     Private Sub cboName_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboName.SelectedIndexChanged
-        If cboYr.SelectedIndex < 0 Then
+        If cboYr.SelectedIndex < 0 AndAlso cboName.SelectedIndex > -1 Then
             MsgBox("Please select Assessment Year.", MsgBoxStyle.Information, "XML Validator")
             ' Clearing the form makes the user pick a year first.
             cboName.SelectedIndex = -1
