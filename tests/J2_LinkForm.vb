@@ -23,8 +23,8 @@ Public Class J2_LinkForm
         ClickTop("Import")
         Assert.AreEqual(0, WaitExit(p))
         ' the capital with the year's profit (12000 + 14000); the fixed assets' gross, depreciation and net block
-        ' under items 6 to 8 (not the lines after Current Liabilities, also A_ID 1), none of the cash under 5
-        Assert.AreEqual("NEWBAL|1.0|26000" & vbLf & "NEWBAL|3.0|25000" & vbLf & "NEWBAL|5.0|0" & vbLf & "NEWBAL|6.0|50000" & vbLf & "NEWBAL|7.0|5000" & vbLf & "NEWBAL|8.0|45000", Stored(d))
+        ' under items 6 to 8 (not the lines after Current Liabilities, also A_ID 1), nothing under 5
+        Assert.AreEqual("NEWBAL|1.0|26000" & vbLf & "NEWBAL|3.0|25000" & vbLf & "NEWBAL|6.0|50000" & vbLf & "NEWBAL|7.0|5000" & vbLf & "NEWBAL|8.0|45000", Stored(d))
         StringAssert.DoesNotContain("Temp_Account", Query(Path.Combine(d, "am", "balancesheet.mdb"), ".tables"))
     End Sub
 

@@ -49,7 +49,7 @@ Public Class frmBS
             Rtemp.OpenTable("SELECT A_Bal,A_pBal FROM " & Temp_Account & " WHERE Code='" & Trim(AMCode) & "' AND A_Type='" & Trim(CrYearTransfer) & "' AND A_ID = " & PLTransferLnk & "  ", CnnSQL)
             If Rtemp.Rows.Count > 0 Then
                 PLQry = Val(Rtemp.Rows(0).Item("A_Bal") & "")
-                PYBal = Rtemp.Rows(0).Item("A_pBal")
+                PYBal = Val(Rtemp.Rows(0).Item("A_pBal") & "")
             End If
 
             '****  Update Balance AccounT
@@ -210,7 +210,7 @@ skip:
                     Else
                         rTable1.OpenTable("SELECT A_Type,A_pKey,A_Key,A_Name,A_Id FROM " & Temp_Account & " WHERE rtrim(Code)='" & Trim(AMCode) & "' AND  A_name IS NOT NULL AND A_tempCode='" & Trim(rTable0.Rows(i).Item("v_TempCode") & "") & "' " & FormingQry & "  ", CnnSQL)
                         If rTable1.Rows.Count > 0 Then
-                            vName = rTable0.Rows(i).Item("V_Descr")
+                            vName = rTable0.Rows(i).Item("V_Descr") & ""
                             If Trim(vName) = "" Then vName = Trim(rTable0.Rows(i).Item("v_name") & "")
                             If Val(rTable1.Rows(0).Item("A_Id")) = 1 And Trim(rTable1.Rows(0).Item("A_Type")) = "Assets" Then
                                 fColumn = " sum(f_gross) As fGross, sum(f_dep) As fDep, sum(f_net) As fNet, sum(f_pgross) As fpGross, sum(f_pdep) As fpDep, sum(f_pnet) As fPNet  "
@@ -649,7 +649,6 @@ skip:
             ExecuteSQL("DELETE from JALRIVIAGeneral where code='" & Trim(Glcode) & "' and type='" & Trim(stype) & "' and amt2=" & Val(SpInc), CnnBal)
             For k As Integer = 0 To Me.lstLink.Items.Count - 1
                 str = Split(Me.lstLink.Items(k), "#")
-                AMValue = ""
                 If Val(Trim(str(0))) = 1 And Trim(str(1)) = "Assets" Then ' Fixed Assets
                     Dim FassetTot() As String = Split(GetAM_Value(str(0), str(1)), "#")
 
@@ -666,11 +665,11 @@ skip:
                     ExecuteSQL("INSERT into JALRIVIAGeneral(code,type,name8,amt2,amt1,name7) values('" & Trim(Glcode) & "','" & Trim(stype) & "'," & Val(memtot) & "," & Val(SpInc) & "," & Val(Trim(str(2))) + 3 & ",'" & Glstatus & "')", CnnBal)
                 Else
                     AMValue = GetTotal(Val(Trim(str(0))), Trim(str(1)), AMCode)
-                End If
 
-                memtot = GetExistingValue(Trim(str(2)))
-                memtot = memtot + Val(AMValue)
-                ExecuteSQL("INSERT into JALRIVIAGeneral(code,type,name8,amt2,amt1,name7) values('" & Trim(Glcode) & "','" & Trim(stype) & "'," & Val(memtot) & "," & Val(SpInc) & "," & Val(Trim(str(2))) & ",'" & Glstatus & "')", CnnBal)
+                    memtot = GetExistingValue(Trim(str(2)))
+                    memtot = memtot + Val(AMValue)
+                    ExecuteSQL("INSERT into JALRIVIAGeneral(code,type,name8,amt2,amt1,name7) values('" & Trim(Glcode) & "','" & Trim(stype) & "'," & Val(memtot) & "," & Val(SpInc) & "," & Val(Trim(str(2))) & ",'" & Glstatus & "')", CnnBal)
+                End If
             Next
             Do
                 rTable1 = New VallavexTable
