@@ -82,8 +82,8 @@ Public Class frmITR3
 
         If SFD.ShowDialog = Windows.Forms.DialogResult.OK Then
 
-            ' ClientPath is set only here, and generation writes to it, so Browse must be used
-            ' before Generate.
+            ' Generate takes ClientPath again from the text box, so a path edited or typed there
+            ' is the one written.
             ClientPath = SFD.FileName
 
             txtXML.Text = Trim(ClientPath)
@@ -92,13 +92,13 @@ Public Class frmITR3
 
     Private Sub cmdGenerate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdGenerate.Click
 
-        ' Only an empty box is rejected; typing a path without using Browse leaves ClientPath
-        ' unset.
+        ' Only an empty box is rejected; the path in the box is the one written.
         If Trim(txtXML.Text) = "" Then
             MsgBox("Please select the XML File Path", MsgBoxStyle.Information, "XML Generator :- ITR-3")
             txtXML.Focus()
             Exit Sub
         End If
+        ClientPath = Trim(txtXML.Text)
 
 
         Me.Cursor = Cursors.WaitCursor
@@ -147,8 +147,8 @@ Public Class frmITR3
         cmdInsert.CommandText = "insert into table1 (code,filename) values (?,?)"
         cmdInsert.Parameters.Append(cmdInsert.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
         ' ADO rejects a zero Size for a variable-length parameter, hence the minimum of 1. The
-        ' name recorded is the text box content.
-        cmdInsert.Parameters.Append(cmdInsert.CreateParameter("filename", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(txtXML.Text), 1), txtXML.Text))
+        ' name recorded is the path the file was written to.
+        cmdInsert.Parameters.Append(cmdInsert.CreateParameter("filename", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(Len(ClientPath), 1), ClientPath))
         cmdInsert.Execute()
 
         con.Close()
@@ -558,7 +558,7 @@ Public Class frmITR3
 
         DirectData = sr.ReadLine()
         ' As in the 2011 pass, the declaration from WriteXml is read and replaced by a fixed one.
-        DirectData = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>"
+        DirectData = "<?xml version=""1.0"" encoding=""UTF-8""?>"
         sw.WriteLine(DirectData)
         DirectData = "<ITRETURN:ITR xsi:schemaLocation=""http://incometaxindiaefiling.gov.in/main ITRMain10.xsd"" xmlns:ITR1FORM=""http://incometaxindiaefiling.gov.in/ITR1"" xmlns:ITR2FORM=""http://incometaxindiaefiling.gov.in/ITR2"" xmlns:ITR3FORM=""http://incometaxindiaefiling.gov.in/ITR3"" xmlns:ITR4FORM=""http://incometaxindiaefiling.gov.in/ITR4"" xmlns:ITRETURN=""http://incometaxindiaefiling.gov.in/main"" xmlns:ITRForm=""http://incometaxindiaefiling.gov.in/master"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" > "
 
@@ -1416,7 +1416,7 @@ Line1:
                 End While
 
                 sw.WriteLine("<!-- NOTES ON RETURN")
-                sw.WriteLine("Notes: " & Trim(rs.Fields("Notes").Value & "") & "-->")
+                sw.WriteLine("Notes: " & Replace(Replace(Trim(rs.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 sr.Close()
                 sw.Close()
 
