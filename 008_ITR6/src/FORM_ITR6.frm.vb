@@ -32,6 +32,7 @@ Partial Public Class frmITR6
         fs = New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim Sw As StreamWriter
         Sw = New StreamWriter(fs)
+        Try
         Dim Path As String = ""
         ' Single quotes are doubled so the client code can sit inside the SQL string literals.
         ' Every query in this method uses SqlCode.
@@ -235,7 +236,7 @@ Partial Public Class frmITR6
             If RsCompute1.RecordCount > 0 Then
                 RsCompute1.Close()
                 RsCompute1.Open("select * from efile where txt2<>'54B' and code = '" & SqlCode & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
-                RsCompute1.MoveFirst()
+                If RsCompute1.RecordCount > 0 Then RsCompute1.MoveFirst()
                 Sw.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 Sw.WriteLine("<UnutilizedCg>")
                 Do While Not RsCompute1.EOF
@@ -323,18 +324,30 @@ Partial Public Class frmITR6
         RsStcg.Close()
         '7B
         RsStcg.Open("select * from efile where code = '" & SqlCode & "' and type = 'CG_2014_B'", con, 3, 3)
-        ' SlumpSaleInLtcg is written whether or not a CG_2014_B row exists, and its fields are
-        ' read with no count check. The CapgainonAssets figure comes from the date1 column through
+        ' SlumpSaleInLtcg is written whether or not a CG_2014_B row exists, with zeros when
+        ' there is none. The CapgainonAssets figure comes from the date1 column through
         ' Val.
-        Sw.WriteLine("<SlumpSaleInLtcg>")
-        Sw.WriteLine("<FullConsideration>" & Val(RsStcg.Fields("txt17").Value & "") & "</FullConsideration>")
-        Sw.WriteLine("<NetWorthOfDivision>" & Val(RsStcg.Fields("txt18").Value & "") & "</NetWorthOfDivision>")
-        Sw.WriteLine("<SlumpBalance>" & Val(RsStcg.Fields("txt19").Value & "") & "</SlumpBalance>")
-        Sw.WriteLine("<ExemptionOrDednUs54>")
-        Sw.WriteLine("<ExemptionGrandTotal>" & Val(RsStcg.Fields("txt20").Value & "") & "</ExemptionGrandTotal>")
-        Sw.WriteLine("</ExemptionOrDednUs54>")
-        Sw.WriteLine("<CapgainonAssets>" & Val(RsStcg.Fields("date1").Value & "") & "</CapgainonAssets>")
-        Sw.WriteLine("</SlumpSaleInLtcg>")
+        If RsStcg.RecordCount > 0 Then
+            Sw.WriteLine("<SlumpSaleInLtcg>")
+            Sw.WriteLine("<FullConsideration>" & Val(RsStcg.Fields("txt17").Value & "") & "</FullConsideration>")
+            Sw.WriteLine("<NetWorthOfDivision>" & Val(RsStcg.Fields("txt18").Value & "") & "</NetWorthOfDivision>")
+            Sw.WriteLine("<SlumpBalance>" & Val(RsStcg.Fields("txt19").Value & "") & "</SlumpBalance>")
+            Sw.WriteLine("<ExemptionOrDednUs54>")
+            Sw.WriteLine("<ExemptionGrandTotal>" & Val(RsStcg.Fields("txt20").Value & "") & "</ExemptionGrandTotal>")
+            Sw.WriteLine("</ExemptionOrDednUs54>")
+            Sw.WriteLine("<CapgainonAssets>" & Val(RsStcg.Fields("date1").Value & "") & "</CapgainonAssets>")
+            Sw.WriteLine("</SlumpSaleInLtcg>")
+        Else
+            Sw.WriteLine("<SlumpSaleInLtcg>")
+            Sw.WriteLine("<FullConsideration>" & 0 & "</FullConsideration>")
+            Sw.WriteLine("<NetWorthOfDivision>" & 0 & "</NetWorthOfDivision>")
+            Sw.WriteLine("<SlumpBalance>" & 0 & "</SlumpBalance>")
+            Sw.WriteLine("<ExemptionOrDednUs54>")
+            Sw.WriteLine("<ExemptionGrandTotal>" & 0 & "</ExemptionGrandTotal>")
+            Sw.WriteLine("</ExemptionOrDednUs54>")
+            Sw.WriteLine("<CapgainonAssets>" & 0 & "</CapgainonAssets>")
+            Sw.WriteLine("</SlumpSaleInLtcg>")
+        End If
         RsStcg.Close()
         '7C
         RsStcg.Open("select * from efile where code = '" & SqlCode & "' and type = 'Cap2014_3'", con, 3, 3)
@@ -449,7 +462,7 @@ Partial Public Class frmITR6
             If RsCompute1.RecordCount > 0 Then
                 RsCompute1.Close()
                 RsCompute1.Open("select * from efile where txt2<>'54B' and code = '" & SqlCode & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
-                RsCompute1.MoveFirst()
+                If RsCompute1.RecordCount > 0 Then RsCompute1.MoveFirst()
                 Sw.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
                 Sw.WriteLine("<UnutilizedCg>")
                 Do While Not RsCompute1.EOF
@@ -751,8 +764,10 @@ Partial Public Class frmITR6
         Sw.WriteLine("</LongTermUnder20Per>")
         Sw.WriteLine("</AccruOrRecOfCG>")
         Sw.WriteLine("</ScheduleCG>")
+        Finally
         ' Closing the writer flushes its buffer and also closes the underlying FileStream.
         Sw.Close()
+        End Try
 
     End Sub
 #End Region
