@@ -57,12 +57,12 @@ Partial Public Class frmITR6
                 sw1.WriteLine(DateofDep)
                 sw1.WriteLine(SerialNo)
                 str = sr.ReadLine
-                sw1.WriteLine(str)
                 StartStr = "<TaxPayment>"
+                ' The closing schedule line is written once, after the loop.
                 If InStr(str, EndStr, CompareMethod.Text) Then
-                    sw1.WriteLine(str)
                     Exit While
                 End If
+                sw1.WriteLine(str)
             End If
         End While
 
@@ -116,12 +116,12 @@ Partial Public Class frmITR6
                 sw1.WriteLine(DateofDep)
                 sw1.WriteLine(SerialNo)
                 str = sr.ReadLine
-                sw1.WriteLine(str)
                 StartStr = "<TaxPayment>"
+                ' The closing schedule line is written once, after the loop.
                 If InStr(str, EndStr, CompareMethod.Text) Then
-                    sw1.WriteLine(str)
                     Exit While
                 End If
+                sw1.WriteLine(str)
             End If
         End While
         If Findinterest Then sw1.WriteLine("    </ScheduleFBT>")
@@ -171,12 +171,12 @@ Partial Public Class frmITR6
                 sw1.WriteLine(DateofDep)
                 sw1.WriteLine(SerialNo)
                 str = sr.ReadLine
-                sw1.WriteLine(str)
                 StartStr = "<TaxPayment>"
+                ' The closing schedule line is written once, after the loop.
                 If InStr(str, EndStr, CompareMethod.Text) Then
-                    sw1.WriteLine(str)
                     Exit While
                 End If
+                sw1.WriteLine(str)
             End If
         End While
         If Findinterest Then sw1.WriteLine("    </ScheduleDDTP>")
