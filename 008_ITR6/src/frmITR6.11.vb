@@ -17,6 +17,7 @@ Partial Public Class frmITR6
         Dim sw As New IO.StreamWriter(fsFile)
 
         rsVal = New ADODB.Recordset
+        Try
         ' A client-side cursor makes RecordCount the true row count, so the test below can rely on
         ' it. A server-side forward cursor can report -1 instead.
         rsVal.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -329,11 +330,13 @@ Partial Public Class frmITR6
 
             sw.WriteLine("</ScheduleCFL>")
         End If
+        Finally
         ' The recordset is closed whether or not a row was found.
-        rsVal.Close()
+        If rsVal IsNot Nothing AndAlso rsVal.State <> ADODB.ObjectStateEnum.adStateClosed Then rsVal.Close()
         rsVal = Nothing
         ' Closing the writer flushes the buffered XML and also closes fsFile. Without it, the
         ' appended text may not reach the file, and the file stays open.
         sw.Close()
+        End Try
     End Sub
 End Class
