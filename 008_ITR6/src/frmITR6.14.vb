@@ -13,6 +13,7 @@ Partial Public Class frmITR6
         ' The default StreamWriter encoding is UTF-8 with no byte order mark, so no marker bytes
         ' land partway through a file that already has content.
         Dim BSInsAS As New System.IO.StreamWriter(FSBSInsAS)
+        Try
         ' This element is only opened and closed within this method. Any enclosing element belongs
         ' to the content written before and after this call.
         BSInsAS.WriteLine("<PARTA_BSIndAS>")
@@ -278,7 +279,9 @@ Partial Public Class frmITR6
         BSInsAS.WriteLine("</PARTA_BSIndAS>")
         ' Close flushes the writer's buffer and closes the FileStream. If this call is not
         ' reached, the buffered lines may never reach the file.
+        Finally
         BSInsAS.Close()
+        End Try
     End Sub
 
     ''' <summary>
