@@ -266,7 +266,7 @@ Partial Public Class frmITR6
 				myWriter.WriteLine(Temp6)
 				myWriter.WriteLine(Temp8)
 				
-				Temp1 = ts.ReadLine
+				If InStr(Temp1, "</OtherAssetNoProviso112>", CompareMethod.Text) = 0 Then Temp1 = ts.ReadLine
 				myWriter.WriteLine(Temp1)
 				
 				Temp1 = ts.ReadLine
@@ -298,7 +298,7 @@ Partial Public Class frmITR6
 				myWriter.WriteLine(Temp5)
 				myWriter.WriteLine(Temp7)
 				
-				Temp1 = ts.ReadLine
+				If InStr(Temp1, "</OtherAssetProviso112>", CompareMethod.Text) = 0 Then Temp1 = ts.ReadLine
 				myWriter.WriteLine(Temp1)
 				
 				myWriter.WriteLine(Temp2)
