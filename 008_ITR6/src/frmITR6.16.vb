@@ -7,6 +7,7 @@ Partial Public Class frmITR6
         Dim Fs6 As New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim tmptable As ADODB.Recordset
         Dim sw6 As New StreamWriter(Fs6)
+        Try
         Dim Body As String = ""
         Dim Grossbloxkhead As String = ""
         Dim netblockhead As String = ""
@@ -149,7 +150,7 @@ Partial Public Class frmITR6
                                     sw6.WriteLine(Space(11) & "<MethodOfAcct>MERC</MethodOfAcct>")
                                 End If
                                 tempreo.MoveNext()
-                                If Not IsDBNull((tempreo.Fields("Figure").Value) & "") Then
+                                If Not tempreo.EOF AndAlso Not IsDBNull((tempreo.Fields("Figure").Value) & "") Then
                                     If Trim((tempreo.Fields("Figure").Value) & "") = "Yes" Then
                                         sw6.WriteLine(Space(11) & "<ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                     Else
@@ -167,6 +168,7 @@ Partial Public Class frmITR6
                             ' The loop advances here and again at its end, so the row after
                             ' MethodOfAcct is never written by this loop.
                             .MoveNext()
+                            If .EOF Then .MovePrevious()
                         Else
                             ' OtherHead adds two spaces while a wrapper such as DutyTaxPay,
                             ' AmtUs43B or ExciseCustomsVAT is open.
@@ -267,7 +269,9 @@ Partial Public Class frmITR6
             End If
             .Close()
         End With
-        sw6.Close()
+        Finally
+            sw6.Close()
+        End Try
     End Sub
 
 End Class

@@ -187,6 +187,11 @@ Public Class Recordset
         pos += 1
     End Sub
 
+    Public Sub MovePrevious()
+        If pos = 0 Then Throw NoCurrentRecord()
+        pos -= 1
+    End Sub
+
     ' rs("name") and rs!name
     Default Public ReadOnly Property Item(ByVal Index As Object) As Field
         Get
