@@ -67,9 +67,6 @@ Partial Public Class frmITR6
                         End If
                     End If
                     xmlstring = Space(NT1) & "<" & Trim(RSBS.Fields("xmlhead").Value & "") & ">"
-                    If Trim(RSBS.Fields("xmlhead").Value & "") = "TotalNonCurrLiab" Then
-                        MsgBox("A")
-                    End If
                     ' These rows are written whole on one line with their amount. For example,
                     ' NetBlock with figure 1500 at level 1 gives eleven spaces then
                     ' <NetBlock>1500</NetBlock>.
