@@ -188,7 +188,7 @@ Partial Public Class frmITR6
                             End If
 
                             rsAcct.MoveNext()
-                            If Not IsDBNull(rsAcct.Fields("Figure").Value) Then
+                            If Not rsAcct.EOF AndAlso Not IsDBNull(rsAcct.Fields("Figure").Value) Then
                                 ' Only an exact "Yes" gives Y.
                                 If rsAcct.Fields("Figure").Value = "Yes" Then
                                     W.WriteLine("           <ChangeInAcctMethFlg>" & "Y" & "</ChangeInAcctMethFlg>")
@@ -219,7 +219,7 @@ Partial Public Class frmITR6
                                 W.WriteLine(Tab & "<OtherOperatingRevenueDtls>")
                                 ' If descr3 is empty or "__", the name falls back to Others.
                                 If Trim(rsRepTable.Fields("descr3").Value & "") <> "" And Trim(rsRepTable.Fields("descr3").Value & "") <> "__" Then
-                                    W.WriteLine(Tab & "<OperatingRevenueName>" & Trim(rsRepTable.Fields("descr3").Value & "") & "</OperatingRevenueName>")
+                                    W.WriteLine(Tab & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rsRepTable.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
                                 Else
                                     W.WriteLine(Tab & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                 End If
@@ -236,7 +236,7 @@ Partial Public Class frmITR6
                             If Val(Mid(Trim(PLText), CellPos + 1, EndPos - CellPos - 1)) <> 0 Then
                                 W.WriteLine(Tab & "<OtherIncDtls>")
                                 If Trim(rsRepTable.Fields("descr3").Value & "") <> "" And Trim(rsRepTable.Fields("descr3").Value & "") <> "__" Then
-                                    W.WriteLine(Tab & "<NatureOfIncome>" & Trim(rsRepTable.Fields("descr3").Value & "") & "</NatureOfIncome>")
+                                    W.WriteLine(Tab & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim(rsRepTable.Fields("descr3").Value & "")) & "</NatureOfIncome>")
                                 Else
                                     W.WriteLine(Tab & "<NatureOfIncome>Others</NatureOfIncome>")
                                 End If
@@ -251,7 +251,7 @@ Partial Public Class frmITR6
                             If Val(Mid(Trim(PLText), CellPos + 1, EndPos - CellPos - 1)) <> 0 Then
                                 W.WriteLine(Tab & "<OtherExpensesDtls>")
                                 If Trim(rsRepTable.Fields("descr2").Value & "") <> "" And Trim(rsRepTable.Fields("descr2").Value & "") <> "__" Then
-                                    W.WriteLine(Tab & "<ExpenseNature>" & Trim(rsRepTable.Fields("descr2").Value & "") & "</ExpenseNature>")
+                                    W.WriteLine(Tab & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim(rsRepTable.Fields("descr2").Value & "")) & "</ExpenseNature>")
                                 Else
                                     W.WriteLine(Tab & "<ExpenseNature>Other Expenses</ExpenseNature>")
                                 End If
@@ -268,7 +268,7 @@ Partial Public Class frmITR6
                                 ' the PAN.
                                 W.WriteLine(Tab & "<BadDebtAmtDtls>")
                                 If Trim(rsRepTable.Fields("descr2").Value & "") <> "" And Trim(rsRepTable.Fields("descr2").Value & "") <> "__" Then
-                                    W.WriteLine(Tab & "<PAN>" & Trim(rsRepTable.Fields("descr2").Value & "") & "</PAN>")
+                                    W.WriteLine(Tab & "<PAN>" & System.Security.SecurityElement.Escape(Trim(rsRepTable.Fields("descr2").Value & "")) & "</PAN>")
                                 Else
                                     W.WriteLine(Tab & "<PAN>PANNOTAVBL</PAN>")
                                 End If
@@ -284,7 +284,7 @@ Partial Public Class frmITR6
                             If Val(Mid(Trim(PLText), CellPos + 1, EndPos - CellPos - 1)) <> 0 Then
                                 W.WriteLine(Tab & "<OtherResrvDtls>")
                                 If Trim(rsRepTable.Fields("descr4").Value & "") <> "" And Trim(rsRepTable.Fields("descr4").Value & "") <> "__" Then
-                                    W.WriteLine(Tab & "<Nature>" & Trim(rsRepTable.Fields("descr4").Value & "") & "</Nature>")
+                                    W.WriteLine(Tab & "<Nature>" & System.Security.SecurityElement.Escape(Trim(rsRepTable.Fields("descr4").Value & "")) & "</Nature>")
                                 Else
                                     W.WriteLine(Tab & "<Nature>Other Reserve</Nature>")
                                 End If
