@@ -17,6 +17,7 @@ Partial Public Class frmITR6
         Dim mLine As Integer = 0
         Dim mCol As Integer = 0
         Dim Data_Stream2 As New System.IO.StreamWriter(aFile10)
+        Try
         Dim StrFirst, StrSecond, StrThird, StrFourth As String
         StrFirst = ""
         StrSecond = ""
@@ -50,7 +51,7 @@ Partial Public Class frmITR6
         End If
         ' From 2017 onward, fixed zero elements go ahead of the OI rows. Only the first row's
         ' xmlhead is tested, because the cursor has not moved yet.
-        If Val(Mid(GlYear, 1, 4)) >= 2017 And TempType = "OI" Then
+        If Val(Mid(GlYear, 1, 4)) >= 2017 And TempType = "OI" AndAlso rs.RecordCount > 0 Then
             If rs.Fields("xmlhead").Value & "" = "NonComp40aiiiChapXVIIBAmt" Then
                 Data_Stream2.WriteLine("<NonComp40aibChapXVIIBAmt>0</NonComp40aibChapXVIIBAmt>")
             End If
@@ -161,7 +162,7 @@ Partial Public Class frmITR6
                             ' A blank descr4, or one equal to "__", falls back to a fixed Nature
                             ' text.
                             If (Trim(rs.Fields("descr4").Value & "") <> "") And (Trim(rs.Fields("descr4").Value & "") <> "__") Then
-                                Data_Stream2.WriteLine(MySpace & "<Nature>" & Trim(rs.Fields("descr4").Value & "") & "</Nature>")
+                                Data_Stream2.WriteLine(MySpace & "<Nature>" & System.Security.SecurityElement.Escape(Trim(rs.Fields("descr4").Value & "")) & "</Nature>")
                             Else
                                 Data_Stream2.WriteLine(MySpace & "<Nature>Other Reserve</Nature>")
                             End If
@@ -286,6 +287,8 @@ Partial Public Class frmITR6
         rs = Nothing
         ' The stream was opened in append mode, so earlier sections in the file are kept. Closing
         ' it flushes the lines written here.
+        Finally
         Data_Stream2.Close()
+        End Try
     End Sub
 End Class
