@@ -125,9 +125,9 @@ next1:
             sw.WriteLine(" <ITRScheduleFSI>")
             Do While Not rsEmp.EOF
                 sw.WriteLine("   <ScheduleFSI>")
-                sw.WriteLine("     <CountryName>" & rsEmp!name_bank & "" & "</CountryName>")
-                sw.WriteLine("     <CountryCode>" & rsEmp!add_bank1 & "" & "</CountryCode>")
-                sw.WriteLine("     <TaxIdentificationNo>" & rsEmp!add_bank2 & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape(rsEmp!name_bank & "") & "</CountryName>")
+                sw.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape(rsEmp!add_bank1 & "") & "</CountryCode>")
+                sw.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rsEmp!add_bank2 & "") & "</TaxIdentificationNo>")
                 sw.WriteLine("     <IncFromHPPartBTIA>" & Val(rsEmp!nat_payment & "") & "</IncFromHPPartBTIA>")
                 sw.WriteLine("     <IncBusinessPartBTIB>" & Val(rsEmp!fig_tot1 & "") & "</IncBusinessPartBTIB>")
                 sw.WriteLine("     <IncCapGainPartBTIC>" & Val(rsEmp!fig_tot2 & "") & "</IncCapGainPartBTIC>")
