@@ -99,7 +99,7 @@ Partial Public Class frmITR6
         swEFile.WriteLine("<IncOfCurYrUnderThatHead>" & curSHbol & "</IncOfCurYrUnderThatHead>")
         ' Specified income always gets no set-off here.
         swEFile.WriteLine("<BusLossSetoff>" & 0 & "</BusLossSetoff>")
-        swEFile.WriteLine("<IncOfCurYrAfterSetOff>" & 0 & "</IncOfCurYrAfterSetOff>")
+        swEFile.WriteLine("<IncOfCurYrAfterSetOff>" & curSHbol & "</IncOfCurYrAfterSetOff>")
         swEFile.WriteLine("</SpecifiedInc>")
 
         If Val(Mid(GlYear, 1, 4)) >= 2019 Then
