@@ -35,9 +35,10 @@ Partial Public Class frmITR6
         rs2.CursorLocation = 3
         ' FileMode.Append creates the file if it is missing and otherwise writes after its
         ' existing content. This method writes only the ScheduleCG part and the LTCG112A text.
-        ' nWriter is closed only on the last line, so any earlier exit leaves it open.
+        ' nWriter is closed in the Finally block at the end, so an exception below still closes it.
         nFile = New FileStream(ClientPath & "_Dup", FileMode.Append)
         nWriter = New StreamWriter(nFile)
+        Try
         Dim Temp1 As String
         Dim Temp2 As String = ""
         ' Doubling single quotes lets the client code sit inside the quoted SQL literals used by
@@ -101,13 +102,13 @@ Partial Public Class frmITR6
 
                 While Not rs2.EOF
                     nWriter.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    nWriter.WriteLine("<NameOfBuyer>" & rs2("txt1").Value & "</NameOfBuyer>")
+                    nWriter.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rs2("txt1").Value & "") & "</NameOfBuyer>")
                     If Trim(rs2("txt2").Value & "") <> "" Then
                         nWriter.WriteLine("<PANofBuyer>" & rs2("txt2").Value & "</PANofBuyer>")
                     End If
                     nWriter.WriteLine("<PercentageShare>" & rs2("txt3").Value & "</PercentageShare>")
                     nWriter.WriteLine("<Amount>" & rs2("num1").Value & "</Amount>")
-                    nWriter.WriteLine("<AddressOfProperty>" & rs2("txtmem").Value & "</AddressOfProperty>")
+                    nWriter.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rs2("txtmem").Value & "") & "</AddressOfProperty>")
                     nWriter.WriteLine("<PinCode>" & rs2("txt4").Value & "</PinCode>")
                     nWriter.WriteLine("</TrnsfImmblPrprtyDtls>")
                     rs2.MoveNext()
@@ -215,34 +216,34 @@ Partial Public Class frmITR6
         ' The & operator binds more loosely than -, so ee is subtracted before the text is joined.
         ' For example, fig_607 = 500000 and ee = 20000 write 480000. The same ee is added to
         ' TotalAmtDeemedStcg, so the amount moves from this entry to the deemed entry.
-        nWriter.WriteLine("<FullConsideration>" & Val(rs1("fig_607").Value & "") - ee & "</FullConsideration>")
+        nWriter.WriteLine("<FullConsideration>" & Val(CgField(rs1, "fig_607") & "") - ee & "</FullConsideration>")
         nWriter.WriteLine("<DeductSec48>")
-        nWriter.WriteLine("<AquisitCost>" & Val(rs1("fig_609").Value & "") & "</AquisitCost>")
-        nWriter.WriteLine("<ImproveCost>" & Val(rs1("fig_610").Value & "") & "</ImproveCost>")
-        nWriter.WriteLine("<ExpOnTrans>" & Val(rs1("fig_611").Value & "") & "</ExpOnTrans>")
-        nWriter.WriteLine("<TotalDedn>" & Val(rs1("fig_biv").Value & "") & "</TotalDedn>")
+        nWriter.WriteLine("<AquisitCost>" & Val(CgField(rs1, "fig_609") & "") & "</AquisitCost>")
+        nWriter.WriteLine("<ImproveCost>" & Val(CgField(rs1, "fig_610") & "") & "</ImproveCost>")
+        nWriter.WriteLine("<ExpOnTrans>" & Val(CgField(rs1, "fig_611") & "") & "</ExpOnTrans>")
+        nWriter.WriteLine("<TotalDedn>" & Val(CgField(rs1, "fig_biv") & "") & "</TotalDedn>")
         nWriter.WriteLine("</DeductSec48>")
-        nWriter.WriteLine("<BalanceCG>" & Val(rs1("fig_616").Value & "") - ee & "</BalanceCG>")
-        nWriter.WriteLine("<LossSec94of7Or94of8>" & Val(rs1("fig_947").Value & "") & "</LossSec94of7Or94of8>")
+        nWriter.WriteLine("<BalanceCG>" & Val(CgField(rs1, "fig_616") & "") - ee & "</BalanceCG>")
+        nWriter.WriteLine("<LossSec94of7Or94of8>" & Val(CgField(rs1, "fig_947") & "") & "</LossSec94of7Or94of8>")
         If Val(Mid(GlYear, 1, 4)) >= 2016 Then
-            nWriter.WriteLine("<DeemedSTCGDeprAsset>" & Val(rs1("fig_643").Value & "") & "</DeemedSTCGDeprAsset>")
+            nWriter.WriteLine("<DeemedSTCGDeprAsset>" & Val(CgField(rs1, "fig_643") & "") & "</DeemedSTCGDeprAsset>")
         End If
 
         nWriter.WriteLine("<ExemptionOrDednUs54>")
         FillExDet(6, nWriter)
-        nWriter.WriteLine("<ExemptionGrandTotal>" & Val(rs1("fig_3250").Value & "") & "</ExemptionGrandTotal>")
+        nWriter.WriteLine("<ExemptionGrandTotal>" & Val(CgField(rs1, "fig_3250") & "") & "</ExemptionGrandTotal>")
         nWriter.WriteLine("</ExemptionOrDednUs54>")
-        nWriter.WriteLine("<CapgainonAssets>" & Val(rs1("fig_2f").Value & "") - ee & "</CapgainonAssets>")
+        nWriter.WriteLine("<CapgainonAssets>" & Val(CgField(rs1, "fig_2f") & "") - ee & "</CapgainonAssets>")
         nWriter.WriteLine("</SaleOnOtherAssets>")
-        p_stcg = p_stcg + Val(rs1("fig_2f").Value & "")
+        p_stcg = p_stcg + Val(CgField(rs1, "fig_2f") & "")
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
 
-            If Val(rs1("fig_3255").Value & "") = 0 Then
+            If Val(CgField(rs1, "fig_3255") & "") = 0 Then
 
 
                 nWriter.WriteLine("<AmtDeemedCGSec54Dtls>")
                 nWriter.WriteLine("<ExemptionOrDednUs54>")
-                nWriter.WriteLine("<ExemptionGrandTotal>" & Val(rs1("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                nWriter.WriteLine("<ExemptionGrandTotal>" & Val(CgField(rs1, "fig_3255") & "") & "</ExemptionGrandTotal>")
                 nWriter.WriteLine("</ExemptionOrDednUs54>")
                 nWriter.WriteLine("</AmtDeemedCGSec54Dtls>")
 
@@ -303,10 +304,10 @@ Partial Public Class frmITR6
                 nWriter.WriteLine("<UnutilizedStcgFlag>N</UnutilizedStcgFlag>")
             End If
             rs2.Close()
-            If Val(rs1("fig_3255").Value & "") <> 0 Then
+            If Val(CgField(rs1, "fig_3255") & "") <> 0 Then
                 nWriter.WriteLine("<AmtDeemedStcg>" & Val(rs1("fig_3255").Value & "") & "</AmtDeemedStcg>")
             End If
-            nWriter.WriteLine("<TotalAmtDeemedStcg>" & Val(rs1("fig_3255").Value & "") + ee & "</TotalAmtDeemedStcg>")
+            nWriter.WriteLine("<TotalAmtDeemedStcg>" & Val(CgField(rs1, "fig_3255") & "") + ee & "</TotalAmtDeemedStcg>")
 
             nWriter.WriteLine("<PassThrIncNatureSTCG>0</PassThrIncNatureSTCG>")
             nWriter.WriteLine("<PassThrIncNatureSTCG15Per>0</PassThrIncNatureSTCG15Per>")
@@ -319,12 +320,12 @@ Partial Public Class frmITR6
             End If
             nWriter.WriteLine("<TotalAmtTaxUsDTAAStcg>0</TotalAmtTaxUsDTAAStcg>")
 
-            If Val(rs1("fig_3255").Value & "") = 0 Then
+            If Val(CgField(rs1, "fig_3255") & "") = 0 Then
 
                 If Val(Mid(GlYear, 1, 4)) < 2018 Then
                     nWriter.WriteLine("<AmtDeemedCGSec54Dtls>")
                     nWriter.WriteLine("<ExemptionOrDednUs54>")
-                    nWriter.WriteLine("<ExemptionGrandTotal>" & Val(rs1("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                    nWriter.WriteLine("<ExemptionGrandTotal>" & Val(CgField(rs1, "fig_3255") & "") & "</ExemptionGrandTotal>")
                     nWriter.WriteLine("</ExemptionOrDednUs54>")
                     nWriter.WriteLine("</AmtDeemedCGSec54Dtls>")
                 End If
@@ -341,13 +342,13 @@ Partial Public Class frmITR6
         End If
         ' fig_3255 and fig_643 go into p_stcg in every year, whichever element they were written
         ' under.
-        p_stcg = p_stcg + Val(rs1("fig_3255").Value & "")
+        p_stcg = p_stcg + Val(CgField(rs1, "fig_3255") & "")
         If Val(Mid(GlYear, 1, 4)) < 2016 Then
-            nWriter.WriteLine("<DeemedStcgOnAssets>" & Val(rs1("fig_643").Value & "") & "</DeemedStcgOnAssets>")
+            nWriter.WriteLine("<DeemedStcgOnAssets>" & Val(CgField(rs1, "fig_643") & "") & "</DeemedStcgOnAssets>")
         End If
-        p_stcg = p_stcg + Val(rs1("fig_643").Value & "")
+        p_stcg = p_stcg + Val(CgField(rs1, "fig_643") & "")
         ' TotalSTCG is the stored fig_3260, not a sum of the figures written above.
-        nWriter.WriteLine("<TotalSTCG>" & Val(rs1("fig_3260").Value & "") & "</TotalSTCG>")
+        nWriter.WriteLine("<TotalSTCG>" & Val(CgField(rs1, "fig_3260") & "") & "</TotalSTCG>")
 
         rs1.Close()
         nWriter.WriteLine("</ShortTermCapGain>")
@@ -379,13 +380,13 @@ Partial Public Class frmITR6
 
                 While Not rs2.EOF
                     nWriter.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    nWriter.WriteLine("<NameOfBuyer>" & rs2("txt1").Value & "</NameOfBuyer>")
+                    nWriter.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rs2("txt1").Value & "") & "</NameOfBuyer>")
                     If Trim(rs2("txt2").Value & "") <> "" Then
                         nWriter.WriteLine("<PANofBuyer>" & rs2("txt2").Value & "</PANofBuyer>")
                     End If
                     nWriter.WriteLine("<PercentageShare>" & rs2("txt3").Value & "</PercentageShare>")
                     nWriter.WriteLine("<Amount>" & rs2("num1").Value & "</Amount>")
-                    nWriter.WriteLine("<AddressOfProperty>" & rs2("txtmem").Value & "</AddressOfProperty>")
+                    nWriter.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rs2("txtmem").Value & "") & "</AddressOfProperty>")
                     nWriter.WriteLine("<PinCode>" & rs2("txt4").Value & "</PinCode>")
                     nWriter.WriteLine("</TrnsfImmblPrprtyDtls>")
                     rs2.MoveNext()
@@ -641,7 +642,7 @@ Partial Public Class frmITR6
         ' through the unutilized-gain lists and the deemed-gain entries.
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
             nWriter.WriteLine("<ExemptionOrDednUs54>")
-            nWriter.WriteLine("<ExemptionGrandTotal>" & Val(rs1("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            nWriter.WriteLine("<ExemptionGrandTotal>" & Val(CgField(rs1, "fig_3385") & "") & "</ExemptionGrandTotal>")
             nWriter.WriteLine("</ExemptionOrDednUs54>")
         Else
             ' This is opened only to test whether any L_2015_DEEM rows exist. The rows are re-read
@@ -696,11 +697,11 @@ Partial Public Class frmITR6
             ' AmtDeemedLtcg is written only when fig_3385 is non-zero, while TotalAmtDeemedLtcg is
             ' always written with B1 added. Unlike the short-term path, a non-zero value here does
             ' not stop the application.
-            If Val(rs1("fig_3385").Value & "") <> 0 Then
+            If Val(CgField(rs1, "fig_3385") & "") <> 0 Then
                 nWriter.WriteLine("<AmtDeemedLtcg>" & Val(rs1("fig_3385").Value & "") & "</AmtDeemedLtcg>")
             End If
 
-            nWriter.WriteLine("<TotalAmtDeemedLtcg>" & Val(rs1("fig_3385").Value & "") + B1 & "</TotalAmtDeemedLtcg>")
+            nWriter.WriteLine("<TotalAmtDeemedLtcg>" & Val(CgField(rs1, "fig_3385") & "") + B1 & "</TotalAmtDeemedLtcg>")
             nWriter.WriteLine("<PassThrIncNatureLTCG>" & CStr(0) & "</PassThrIncNatureLTCG>")
             ' PassThrIncNatureLTCGUs112A is written only from 2020 and must stay between
             ' PassThrIncNatureLTCG and the 10% entry.
@@ -718,12 +719,12 @@ Partial Public Class frmITR6
         End If
         ' The deemed long-term gain fig_3385 goes into the 20% bucket in every year, including
         ' before 2015, when it is written only as an exemption total.
-        r_ltcg = r_ltcg + Val(rs1("fig_3385").Value & "")
+        r_ltcg = r_ltcg + Val(CgField(rs1, "fig_3385") & "")
         ' c is added on top of the stored fig_3390 and fig_3400. For example, fig_3390 200000 and
         ' c 50000 write 250000.
-        nWriter.WriteLine("<TotalLTCG>" & Val(rs1("fig_3390").Value & "") + c & "</TotalLTCG>")
+        nWriter.WriteLine("<TotalLTCG>" & Val(CgField(rs1, "fig_3390") & "") + c & "</TotalLTCG>")
         nWriter.WriteLine("</LongTermCapGain>")
-        nWriter.WriteLine("<IncChargeableHeadCapGain>" & Val(rs1("fig_3400").Value & "") + c & "</IncChargeableHeadCapGain>")
+        nWriter.WriteLine("<IncChargeableHeadCapGain>" & Val(CgField(rs1, "fig_3400") & "") + c & "</IncChargeableHeadCapGain>")
         rs1.Close()
         Dim dctotal As Double
         dctotal = 0
@@ -846,11 +847,11 @@ Partial Public Class frmITR6
             nWriter.WriteLine("<StclSetoffDTAARate>" & CStr(0) & "</StclSetoffDTAARate>")
             ' This is the positive part of n_stcg less the set-off, with a negative n_stcg counted
             ' as 0. For example, n_stcg 40000 and num3 15000 give 25000.
-            nWriter.WriteLine("<CurrYrCapGain>" & IIf(n_stcg > 0, n_stcg, 0) - Val(rs1("num3").Value) & "</CurrYrCapGain>")
+            nWriter.WriteLine("<CurrYrCapGain>" & IIf(n_stcg > 0, n_stcg, 0) - Val(rs1("num3").Value & "") & "</CurrYrCapGain>")
             ' CFIG1 to CFIG5 are not declared in this method. CFIG1, CFIG3, CFIG4 and CFIG5 are
             ' set only when the matching BCap row exists and otherwise keep whatever they held
             ' before the call. CFIG2 is set on every call.
-            CFIG1 = IIf(n_stcg > 0, n_stcg, 0) - Val(rs1("num3").Value)
+            CFIG1 = IIf(n_stcg > 0, n_stcg, 0) - Val(rs1("num3").Value & "")
         Else
             nWriter.WriteLine("<StclSetoffAppRate>" & CStr(0) & "</StclSetoffAppRate>")
             nWriter.WriteLine("<StclSetoffDTAARate>" & CStr(0) & "</StclSetoffDTAARate>")
@@ -878,8 +879,8 @@ Partial Public Class frmITR6
             g_a = g_a + Val(rs1("num1").Value & "")
             nWriter.WriteLine("<StclSetoff30Per>" & CStr(0) & "</StclSetoff30Per>")
             nWriter.WriteLine("<StclSetoffDTAARate>" & CStr(0) & "</StclSetoffDTAARate>")
-            nWriter.WriteLine("<CurrYrCapGain>" & IIf(p_stcg > 0, p_stcg, 0) - Val(rs1("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(p_stcg > 0, p_stcg, 0) - Val(rs1("num1").Value)
+            nWriter.WriteLine("<CurrYrCapGain>" & IIf(p_stcg > 0, p_stcg, 0) - Val(rs1("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(p_stcg > 0, p_stcg, 0) - Val(rs1("num1").Value & "")
         Else
             nWriter.WriteLine("<StclSetoff15Per>" & CStr(0) & "</StclSetoff15Per>")
             nWriter.WriteLine("<StclSetoff30Per>" & CStr(0) & "</StclSetoff30Per>")
@@ -1007,13 +1008,13 @@ Partial Public Class frmITR6
             ' From 2017 the first period, Upto15Of6, is added and written only when positive, and
             ' 0 otherwise. The other periods are written as stored through ToString. A Null field
             ' gives DBNull's empty string, so its element is written empty.
-            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(rs1("Fig_s1_5").Value.ToString & "") > 0, rs1("Fig_s1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(CgField(rs1, "Fig_s1_5").ToString & "") > 0, CgField(rs1, "Fig_s1_5").ToString, 0) & "</Upto15Of6> ")
         End If
 
-        nWriter.WriteLine("<Up16Of6To15Of9>" & (rs1("Fig_s1_1").Value).ToString & "</Up16Of6To15Of9> ")
-        nWriter.WriteLine("<Up16Of9To15Of12>" & (rs1("Fig_s1_2").Value).ToString & "</Up16Of9To15Of12> ")
-        nWriter.WriteLine("<Up16Of12To15Of3>" & (rs1("Fig_s1_3").Value).ToString & "</Up16Of12To15Of3> ")
-        nWriter.WriteLine("<Up16Of3To31Of3>" & (rs1("Fig_s1_4").Value).ToString & "</Up16Of3To31Of3> ")
+        nWriter.WriteLine("<Up16Of6To15Of9>" & (CgField(rs1, "Fig_s1_1")).ToString & "</Up16Of6To15Of9> ")
+        nWriter.WriteLine("<Up16Of9To15Of12>" & (CgField(rs1, "Fig_s1_2")).ToString & "</Up16Of9To15Of12> ")
+        nWriter.WriteLine("<Up16Of12To15Of3>" & (CgField(rs1, "Fig_s1_3")).ToString & "</Up16Of12To15Of3> ")
+        nWriter.WriteLine("<Up16Of3To31Of3>" & (CgField(rs1, "Fig_s1_4")).ToString & "</Up16Of3To31Of3> ")
         nWriter.WriteLine("</DateRange>")
 
         nWriter.WriteLine("</ShortTermUnder15Per>")
@@ -1033,13 +1034,13 @@ Partial Public Class frmITR6
         nWriter.WriteLine(" <ShortTermUnderAppRate>")
         nWriter.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(rs1("Fig_s1_c").Value.ToString & "") > 0, rs1("Fig_s1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(CgField(rs1, "Fig_s1_c").ToString & "") > 0, CgField(rs1, "Fig_s1_c").ToString, 0) & "</Upto15Of6> ")
         End If
 
-        nWriter.WriteLine("<Up16Of6To15Of9>" + (rs1("Fig_s1").Value).ToString + "</Up16Of6To15Of9> ")
-        nWriter.WriteLine("<Up16Of9To15Of12>" + (rs1("Fig_s2").Value).ToString + "</Up16Of9To15Of12> ")
-        nWriter.WriteLine("<Up16Of12To15Of3>" + (rs1("Fig_s3").Value).ToString + "</Up16Of12To15Of3> ")
-        nWriter.WriteLine("<Up16Of3To31Of3>" + (rs1("Fig_s4").Value).ToString + " </Up16Of3To31Of3> ")
+        nWriter.WriteLine("<Up16Of6To15Of9>" + (CgField(rs1, "Fig_s1")).ToString + "</Up16Of6To15Of9> ")
+        nWriter.WriteLine("<Up16Of9To15Of12>" + (CgField(rs1, "Fig_s2")).ToString + "</Up16Of9To15Of12> ")
+        nWriter.WriteLine("<Up16Of12To15Of3>" + (CgField(rs1, "Fig_s3")).ToString + "</Up16Of12To15Of3> ")
+        nWriter.WriteLine("<Up16Of3To31Of3>" + (CgField(rs1, "Fig_s4")).ToString + " </Up16Of3To31Of3> ")
         nWriter.WriteLine("</DateRange>")
         nWriter.WriteLine("</ShortTermUnderAppRate>")
         nWriter.WriteLine("<ShortTermUnderDTAARate>")
@@ -1054,24 +1055,24 @@ Partial Public Class frmITR6
         nWriter.WriteLine(" <LongTermUnder10Per>")
         nWriter.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(rs1("Fig_l1_5").Value.ToString & "") > 0, rs1("Fig_l1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(CgField(rs1, "Fig_l1_5").ToString & "") > 0, CgField(rs1, "Fig_l1_5").ToString, 0) & "</Upto15Of6> ")
         End If
-        nWriter.WriteLine("<Up16Of6To15Of9>" + (rs1("Fig_l1_1").Value).ToString + "</Up16Of6To15Of9> ")
-        nWriter.WriteLine("<Up16Of9To15Of12>" + (rs1("Fig_l1_2").Value).ToString + "</Up16Of9To15Of12> ")
-        nWriter.WriteLine("<Up16Of12To15Of3>" + (rs1("Fig_l1_3").Value).ToString + "</Up16Of12To15Of3> ")
-        nWriter.WriteLine("<Up16Of3To31Of3>" + (rs1("Fig_l1_4").Value).ToString + "</Up16Of3To31Of3> ")
+        nWriter.WriteLine("<Up16Of6To15Of9>" + (CgField(rs1, "Fig_l1_1")).ToString + "</Up16Of6To15Of9> ")
+        nWriter.WriteLine("<Up16Of9To15Of12>" + (CgField(rs1, "Fig_l1_2")).ToString + "</Up16Of9To15Of12> ")
+        nWriter.WriteLine("<Up16Of12To15Of3>" + (CgField(rs1, "Fig_l1_3")).ToString + "</Up16Of12To15Of3> ")
+        nWriter.WriteLine("<Up16Of3To31Of3>" + (CgField(rs1, "Fig_l1_4")).ToString + "</Up16Of3To31Of3> ")
         nWriter.WriteLine("</DateRange>")
         nWriter.WriteLine("</LongTermUnder10Per>")
         nWriter.WriteLine(" <LongTermUnder20Per>")
         nWriter.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(rs1("Fig_l1_c").Value.ToString & "") > 0, rs1("Fig_l1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            nWriter.WriteLine("<Upto15Of6>" & IIf(Val(CgField(rs1, "Fig_l1_c").ToString & "") > 0, CgField(rs1, "Fig_l1_c").ToString, 0) & "</Upto15Of6> ")
         End If
 
-        nWriter.WriteLine("<Up16Of6To15Of9>" + (rs1("Fig_l1").Value).ToString + "</Up16Of6To15Of9> ")
-        nWriter.WriteLine("<Up16Of9To15Of12>" + (rs1("Fig_l2").Value).ToString + "</Up16Of9To15Of12> ")
-        nWriter.WriteLine("<Up16Of12To15Of3>" + (rs1("Fig_l3").Value).ToString + "</Up16Of12To15Of3> ")
-        nWriter.WriteLine("<Up16Of3To31Of3>" + (rs1("Fig_l4").Value).ToString + "</Up16Of3To31Of3> ")
+        nWriter.WriteLine("<Up16Of6To15Of9>" + (CgField(rs1, "Fig_l1")).ToString + "</Up16Of6To15Of9> ")
+        nWriter.WriteLine("<Up16Of9To15Of12>" + (CgField(rs1, "Fig_l2")).ToString + "</Up16Of9To15Of12> ")
+        nWriter.WriteLine("<Up16Of12To15Of3>" + (CgField(rs1, "Fig_l3")).ToString + "</Up16Of12To15Of3> ")
+        nWriter.WriteLine("<Up16Of3To31Of3>" + (CgField(rs1, "Fig_l4")).ToString + "</Up16Of3To31Of3> ")
         nWriter.WriteLine("</DateRange>")
         nWriter.WriteLine("</LongTermUnder20Per>")
         nWriter.WriteLine("<LongTermUnderDTAARate>")
@@ -1101,6 +1102,16 @@ Partial Public Class frmITR6
             End While
         End If
         rs1.Close()
-        nWriter.Close()
+        Finally
+            nWriter.Close()
+        End Try
     End Sub
+
+    ''' <summary>
+    ''' Returns the named field of the current row, or 0 when the recordset has no row.
+    ''' </summary>
+    Private Function CgField(ByVal rs As ADODB.Recordset, ByVal fieldName As String) As Object
+        If rs.EOF Then Return 0
+        Return rs(fieldName).Value
+    End Function
 End Class
