@@ -25,6 +25,7 @@ Partial Public Class frmITR6
                 Rs1.MoveNext()
             Loop
         End If
+        Rs1.Close()
         Rs1 = Nothing
     End Sub
 
