@@ -15,6 +15,7 @@ Partial Public Class frmITR6
         Dim SW As StreamWriter = New StreamWriter(FP)
         sche_str = ""
         temp_rs = New Recordset
+        Try
         ' A client-side cursor is needed so RecordCount gives the real row count rather than -1.
         temp_rs.CursorLocation = CursorLocationEnum.adUseClient
         ' val(num1) sorts rows numerically, so "10" comes after "9" instead of after "1".
@@ -27,7 +28,10 @@ Partial Public Class frmITR6
             Loop
         End If
         temp_rs.Close()
-        SW.Close()
+        Finally
+            If temp_rs.State <> ObjectStateEnum.adStateClosed Then temp_rs.Close()
+            SW.Close()
+        End Try
     End Sub
     Private Sub Fill_Ori_2019()
         Dim FP As New FileStream(ClientPath & "_Dup", FileMode.Append) 'FileName
@@ -37,11 +41,12 @@ Partial Public Class frmITR6
         Dim SW As StreamWriter = New StreamWriter(FP)
         sche_str = ""
         temp_rs = New Recordset
+        Try
         temp_rs.CursorLocation = CursorLocationEnum.adUseClient
         temp_rs.Open("select * from ret_1 where code = '" & Replace(Trim(mdMain.Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         ' When ori_rev is not "1", the receipt and filing date come from ret_1; otherwise they
         ' come from the DATE9 efile row.
-        If temp_rs!ori_rev <> "1" Then
+        If temp_rs.RecordCount > 0 AndAlso temp_rs!ori_rev & "" <> "1" Then
             If temp_rs!rev_rect & "" <> "" Then SW.WriteLine("      <ReceiptNo>" & (temp_rs!rev_rect) & "" & "</ReceiptNo>")
             If temp_rs!rev_date & "" <> "" Then SW.WriteLine("      <OrigRetFiledDate>" + JalriviaDate((temp_rs!rev_date) & "") + "</OrigRetFiledDate>")
 
@@ -58,7 +63,10 @@ Partial Public Class frmITR6
         End If
 
         temp_rs.Close()
-        SW.Close()
+        Finally
+            If temp_rs.State <> ObjectStateEnum.adStateClosed Then temp_rs.Close()
+            SW.Close()
+        End Try
     End Sub
 
     ''' <summary>
