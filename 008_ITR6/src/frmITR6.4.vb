@@ -716,7 +716,7 @@ Partial Public Class frmITR6
                 End If
 
                 fs = New FileStream(ClientPath, FileMode.Open)
-                iTaxFileStram = New FileStream(ClientPath & "_Dup", FileMode.Append)
+                iTaxFileStram = New FileStream(ClientPath & "_Dup", FileMode.Create)
                 swrite = New StreamWriter(iTaxFileStram)
                 iTaxSReader = New StreamReader(fs)
 
