@@ -14,6 +14,7 @@ Partial Public Class frmITR6
         Dim BalancePayables As Boolean = False
         Dim Bad43BPayable As Boolean = False
         Dim STDup As New System.IO.StreamWriter(FSDup)
+        Try
         Dim head1, head2, head3, head4, mid1 As String
         head1 = ""
         head2 = ""
@@ -180,7 +181,7 @@ Partial Public Class frmITR6
                                     STDup.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                                 End If
                                 rsTMP2.MoveNext()
-                                If Not IsDBNull(rsTMP2.Fields("Figure").Value) Then
+                                If Not rsTMP2.EOF AndAlso Not IsDBNull(rsTMP2.Fields("Figure").Value) Then
                                     If rsTMP2.Fields("Figure").Value = "Yes" Then
                                         STDup.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                     Else
@@ -223,8 +224,8 @@ Partial Public Class frmITR6
                             End If
 
                         ElseIf Mid(Trim(tmp), 1, Len("<OtherIncDtlsAmt>")) = "<OtherIncDtlsAmt>" Then
-                            span = 21
-                            mid2 = InStr(Trim(tmp), "</OtherIncDtls>", vbTextCompare)
+                            span = Len("<OtherIncDtlsAmt>")
+                            mid2 = InStr(Trim(tmp), "</OtherIncDtlsAmt>", vbTextCompare)
                             If mid2 > span Then
                                 If Val(Mid(Trim(tmp), span + 1, mid2 - span - 1)) <> 0 Then
                                     STDup.WriteLine(mid1 & "<OtherIncDtls>")
@@ -455,7 +456,7 @@ Partial Public Class frmITR6
                             rsTo.MoveFirst()
                             While Not rsTo.EOF
                                 STDup.WriteLine("<OtherDirectExpenses>")
-                                STDup.WriteLine("<NatureOfDirectExpense>" & rsTo.Fields("txt2").Value & "" & "</NatureOfDirectExpense>")
+                                STDup.WriteLine("<NatureOfDirectExpense>" & System.Security.SecurityElement.Escape(rsTo.Fields("txt2").Value & "") & "</NatureOfDirectExpense>")
                                 STDup.WriteLine("<Amount>" & rsTo.Fields("txt3").Value & "" & "</Amount>")
                                 STDup.WriteLine("</OtherDirectExpenses>")
                                 rsTo.MoveNext()
@@ -506,8 +507,10 @@ Partial Public Class frmITR6
             End While
         End If
         rsEFile.Close()
+        Finally
         ' Closing the writer flushes it and also closes FSDup.
         STDup.Close()
+        End Try
 
 
     End Sub
