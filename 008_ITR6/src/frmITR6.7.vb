@@ -133,7 +133,7 @@ Partial Public Class frmITR6
                 ' The binary compare renames only the exact-case name. Both the open tag and the
                 ' close tag change when they sit on the same line.
                 writeSHS.WriteLine(Replace(ReadLine, "NonComp40aiiChapXVIIBAmt", "NonComp40aiaChapXVIIBAmt", 1, -1, CompareMethod.Binary))
-            ElseIf InStr(ReadLine, "<ScheduleDOA >", CompareMethod.Text) <> 0 Then
+            ElseIf InStr(ReadLine, "<ScheduleDOA >", CompareMethod.Text) <> 0 Or InStr(ReadLine, "<ScheduleDOA>", CompareMethod.Text) <> 0 Then
                 IsAuditFnd = True
                 writeSHS.WriteLine(ReadLine)
             ElseIf InStr(ReadLine, "</ScheduleDOA>", CompareMethod.Text) <> 0 Then
