@@ -232,8 +232,8 @@ pqr:
                         End If
 
 
-                        ' And binds tighter than Or, so this means 2012 to 2014, or 2015.
-                        If Val(Mid(GlYear, 1, 4)) >= 2012 And Val(Mid(GlYear, 1, 4)) <= 2014 Or Val(Mid(GlYear, 1, 4)) = 2015 Then
+                        ' This means 2012 to 2014; for 2015 the block below writes NoticeDate.
+                        If Val(Mid(GlYear, 1, 4)) >= 2012 And Val(Mid(GlYear, 1, 4)) <= 2014 Then
                             sw.WriteLine("      <NoticeDate>" & JalriviaDate(rs("date1").Value & "") & "</NoticeDate>")
                         End If
                     End If
