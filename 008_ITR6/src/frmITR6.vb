@@ -236,6 +236,7 @@ Partial Public Class frmITR6
             txtXML.Focus()
             Exit Sub
         Else
+            ClientPath = Trim(txtXML.Text)
             Cursor = Cursors.WaitCursor
 
             LoadData()
@@ -257,6 +258,7 @@ Partial Public Class frmITR6
 
         con.ConnectionString = strConnectPath
         con.Open()
+        Try
 
         Rs = New Recordset
         Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -280,7 +282,9 @@ Partial Public Class frmITR6
             TempPass = Rs.Fields("pass").Value
         End If
         Rs.Close()
-        con.Close()
+        Finally
+            con.Close()
+        End Try
 
 
     End Sub
