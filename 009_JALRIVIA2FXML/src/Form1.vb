@@ -47,6 +47,7 @@ Public Class Form1
         If Glcode <> "" Then
             LoadData()
         Else
+            Cursor = Cursors.Default
             MsgBox("Itax File does not exist on " & GlDrive & " Drive.", MsgBoxStyle.Information, "XML Generator")
         End If
     End Sub
@@ -568,8 +569,8 @@ Public Class Form1
 
         ' bank_code holds the bank code in its first three characters and the branch code after
         ' them: "123456" gives "123" and "456".
-        R1("bankcode") = Mid(rReader("bank_code"), 1, 3)
-        R1("branchcode") = Mid(rReader("bank_code"), 4)
+        R1("bankcode") = Mid(rReader("bank_code") & "", 1, 3)
+        R1("branchcode") = Mid(rReader("bank_code") & "", 4)
         R1("accountnumber") = rReader("bank_no")
         ' accounttype is "10" only when Bank_type is "1", and "11" otherwise. ecsflag is "Y" only
         ' when Bank_ECS is 1.
