@@ -10,7 +10,7 @@ Partial Public Class frmForm2
 
     Private Sub edfun7()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim FileCopy As New FileStream(ClientPath & "_Dup", FileMode.Append)
+        Dim FileCopy As New FileStream(ClientPath & "_Dup", FileMode.Create)
         Dim Sw_copy As New StreamWriter(FileCopy)
         Dim Sr As New StreamReader(fs)
         Dim path_info As FileInfo
