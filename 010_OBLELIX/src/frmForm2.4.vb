@@ -177,10 +177,11 @@ Partial Public Class frmForm2
                         l = l + Val(rst.Fields.Item("t12").Value & "")
                         dtDepreciation_allowable.Rows.Add(drDepreciation_allowable)
                         i = i + 1
+                    Case Else
+                        i = i + 1
                 End Select
-                ' i counts only records whose GRP matched one of the four blocks. It reaches
-                ' noofrecords only on the last record, and only if every group matched. Otherwise
-                ' the totals row with Id 6 is never added.
+                ' i counts every record, whether or not its GRP matched one of the four blocks. It
+                ' reaches noofrecords on the last record, where the totals row with Id 6 is added.
                 If noofrecords = i And i > 0 Then
                     first = 0
                 End If
