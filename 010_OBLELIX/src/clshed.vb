@@ -22,9 +22,9 @@ Public Class clshed
             tblba.Rows.Add(rowba)
         End If
         rowbtnew = tblbcnew.NewRow
-        ' Appending "" turns a DBNull into an empty string. Val keeps only leading digits, so
-        ' "00123" becomes 123 and empty or non-numeric text becomes 0.
-        rowbtnew!accountnumber = Val(rst("Bank_No").Value & "")
+        ' Appending "" turns a DBNull into an empty string. The number is kept as text, so
+        ' "00123" stays "00123".
+        rowbtnew!accountnumber = Trim(rst("Bank_No").Value & "")
         ' Any other value, including empty or "SAVINGS", is stored as 11.
         If UCase(Trim(rst("Bank_Type").Value & "")) = "SAVING" Then
             rowbtnew!accounttype = 10
