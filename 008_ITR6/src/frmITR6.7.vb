@@ -516,8 +516,7 @@ Partial Public Class frmITR6
         Dim writeSHS As New StreamWriter(writeFS)
         Dim readSHS As New StreamReader(fs)
         ReadLine = readSHS.ReadLine()
-        ' This year's declaration states ISO-8859-1 encoding instead of UTF-8.
-        ReadLine = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>"
+        ReadLine = "<?xml version=""1.0"" encoding=""UTF-8""?>"
         writeSHS.WriteLine(ReadLine)
         ReadLine = "<ITRETURN:ITR xsi:schemaLocation=""http://incometaxindiaefiling.gov.in/main CorpITRMain12.xsd"" xmlns:ITRForm =""http://incometaxindiaefiling.gov.in/Corpmaster"" xmlns:ITR5FORM = ""http://incometaxindiaefiling.gov.in/ITR5"" xmlns:ITR6FORM = ""http://incometaxindiaefiling.gov.in/ITR6"" xmlns:ITR8FORM = ""http://incometaxindiaefiling.gov.in/ITR8"" xmlns:ITRETURN = ""http://incometaxindiaefiling.gov.in/main"" xmlns:xsi = ""http://www.w3.org/2001/XMLSchema-instance"">"
         writeSHS.WriteLine(ReadLine)

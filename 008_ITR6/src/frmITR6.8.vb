@@ -22,7 +22,7 @@ Partial Public Class frmITR6
         ' The input's own XML declaration is read and discarded. The second ReadLine below
         ' likewise discards the input's root line, which the fixed root replaces.
         str = sr.ReadLine
-        str = "<?xml version=""1.0"" encoding=""ISO-8859-1""?>"
+        str = "<?xml version=""1.0"" encoding=""UTF-8""?>"
         sw.WriteLine(str)
 
         str = "<ITRETURN:ITR xsi:schemaLocation=""http://incometaxindiaefiling.gov.in/main CorpITRMain13.xsd"" xmlns:ITRForm =""http://incometaxindiaefiling.gov.in/Corpmaster"" xmlns:ITR5FORM = ""http://incometaxindiaefiling.gov.in/ITR5"" xmlns:ITR6FORM = ""http://incometaxindiaefiling.gov.in/ITR6"" xmlns:ITR8FORM = ""http://incometaxindiaefiling.gov.in/ITR8"" xmlns:ITRETURN = ""http://incometaxindiaefiling.gov.in/main"" xmlns:xsi = ""http://www.w3.org/2001/XMLSchema-instance"">"
