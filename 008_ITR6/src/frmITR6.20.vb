@@ -172,8 +172,8 @@ next1:
             sw.WriteLine(" <ScheduleFSI>")
             Do While Not rsEmp.EOF
                 sw.WriteLine("   <ScheduleFSIDtls>")
-                sw.WriteLine("     <CountryCodeExcludingIndia>" & rsEmp("add_bank1").Value & "" & "</CountryCodeExcludingIndia>")
-                sw.WriteLine("     <TaxIdentificationNo>" & rsEmp("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <CountryCodeExcludingIndia>" & System.Security.SecurityElement.Escape(rsEmp("add_bank1").Value & "") & "</CountryCodeExcludingIndia>")
+                sw.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rsEmp("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 For i As Integer = 0 To 3
                     sw.WriteLine("     <" & Heads(i) & "><IncFromOutsideIndia>" & Val(rsEmp(Cols(i)).Value & "") & "</IncFromOutsideIndia></" & Heads(i) & ">")
                 Next
@@ -206,9 +206,9 @@ next1:
             sw.WriteLine(" <ITRScheduleTR>")
             Do While Not rsEmp.EOF
                 sw.WriteLine("   <ScheduleTR>")
-                sw.WriteLine("     <CountryName>" & rsEmp("name_bank").Value & "" & "</CountryName>")
-                sw.WriteLine("     <CountryCode>" & rsEmp("add_bank1").Value & "" & "</CountryCode>")
-                sw.WriteLine("     <TaxIdentificationNo>" & rsEmp("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape(rsEmp("name_bank").Value & "") & "</CountryName>")
+                sw.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape(rsEmp("add_bank1").Value & "") & "</CountryCode>")
+                sw.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rsEmp("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 sw.WriteLine("     <TaxPaidOutsideIndia>" & Val(rsEmp("bank_amt").Value & "") & "</TaxPaidOutsideIndia>")
                 sw.WriteLine("     <TaxReliefAvailable>" & Val(rsEmp("last_amt").Value & "") & "</TaxReliefAvailable>")
                 sw.WriteLine("     <ReliefClaimedUsSection>" & IIf(Val(rsEmp("PIN").Value & "") = 1, "90", "91") & "</ReliefClaimedUsSection>")

@@ -84,7 +84,7 @@ Partial Public Class frmITR6
                 ' in AddtnlBankDetails, marked UseForRefund true.
                 SFlag = True : If Val(Mid(GlYear, 1, 4)) < 2019 Then LStr = "<PriBankDetails>" Else LStr = "<AddtnlBankDetails>"
                 SW.WriteLine(LStr) : LStr = "<IFSCCode>" & Trim(Rs("Fig_1").Value & "") & "</IFSCCode>" : SW.WriteLine(LStr)
-                LStr = "<BankName>" & Rs("Fig_2").Value & "" & "</BankName>" : SW.WriteLine(LStr) : LStr = "<BankAccountNo>" & Rs("Fig_3").Value & "" & "</BankAccountNo>" : SW.WriteLine(LStr)
+                LStr = "<BankName>" & System.Security.SecurityElement.Escape(Rs("Fig_2").Value & "") & "</BankName>" : SW.WriteLine(LStr) : LStr = "<BankAccountNo>" & Rs("Fig_3").Value & "" & "</BankAccountNo>" : SW.WriteLine(LStr)
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then LStr = "<UseForRefund>true</UseForRefund>" : SW.WriteLine(LStr)
                 ' CashDeposited is written only for 2017 and only when the amount is positive.
                 If Val(Mid(GlYear, 1, 4)) = 2017 And Val(Rs("Fig_5").Value & "") > 0 Then LStr = "<CashDeposited>" & Val(Rs("Fig_5").Value & "") & "</CashDeposited>" : SW.WriteLine(LStr)
@@ -108,7 +108,7 @@ Partial Public Class frmITR6
                 If SFlag = False Then LStr = "<BankAccountDtls>" : SW.WriteLine(LStr) : If Val(Mid(GlYear, 1, 4)) >= 2017 Then SW.WriteLine("<BankDtlsFlag>Y</BankDtlsFlag>")
                 SFlag = True : LStr = "<AddtnlBankDetails>" : SW.WriteLine(LStr)
                 LStr = "<IFSCCode>" & Trim(Rs("Fig_1").Value & "") & "</IFSCCode>" : SW.WriteLine(LStr)
-                LStr = "<BankName>" & Rs("Fig_2").Value & "" & "</BankName>" : SW.WriteLine(LStr)
+                LStr = "<BankName>" & System.Security.SecurityElement.Escape(Rs("Fig_2").Value & "") & "</BankName>" : SW.WriteLine(LStr)
                 LStr = "<BankAccountNo>" & Rs("Fig_3").Value & "" & "</BankAccountNo>" : SW.WriteLine(LStr)
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then LStr = "<UseForRefund>false</UseForRefund>" : SW.WriteLine(LStr)
                 If Val(Mid(GlYear, 1, 4)) = 2017 And Val(Rs("Fig_5").Value & "") > 0 Then LStr = "<CashDeposited>" & Val(Rs("Fig_5").Value & "") & "</CashDeposited>" : SW.WriteLine(LStr)
@@ -320,10 +320,10 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
         Rs.Open(NewSqlCommand(con, "select * from ret_dep1 where code = ? and d_type = 'OWNER'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Do While Not Rs.EOF
             SW.WriteLine("<OwnershipInfo>")
-            SW.WriteLine("<Name>" & Rs("name").Value & "" & "</Name>")
+            SW.WriteLine("<Name>" & System.Security.SecurityElement.Escape(Rs("name").Value & "") & "</Name>")
             SW.WriteLine("<AddressDetailWithZipCode>")
-            SW.WriteLine("<AddrDetail>" & Rs("descr").Value & "" & "</AddrDetail>")
-            SW.WriteLine("<CityOrTownOrDistrict>" & Rs("city").Value & "" & "</CityOrTownOrDistrict>")
+            SW.WriteLine("<AddrDetail>" & System.Security.SecurityElement.Escape(Rs("descr").Value & "") & "</AddrDetail>")
+            SW.WriteLine("<CityOrTownOrDistrict>" & System.Security.SecurityElement.Escape(Rs("city").Value & "") & "</CityOrTownOrDistrict>")
             SW.WriteLine("<StateCode>" & Rs("state").Value & "" & "</StateCode>")
             SW.WriteLine("<CountryCode>91</CountryCode>")
             SW.WriteLine("<PinCode>" & Rs("pin").Value & "" & "</PinCode>")

@@ -213,7 +213,7 @@ Partial Public Class frmITR6
                                 If Val(Mid(Trim(tmp), span + 1, mid2 - span - 1)) <> 0 Then
                                     STDup.WriteLine(mid1 & "<OtherOperatingRevenueDtls>")
                                     If Trim(rsEFile.Fields("descr3").Value & "") <> "" And Trim(rsEFile.Fields("descr3").Value & "") <> "__" Then
-                                        STDup.WriteLine(mid1 & "<OperatingRevenueName>" & Trim(rsEFile.Fields("descr3").Value & "") & "</OperatingRevenueName>")
+                                        STDup.WriteLine(mid1 & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rsEFile.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
                                     Else
                                         STDup.WriteLine(mid1 & "<OperatingRevenueName>" & "Others" & "</OperatingRevenueName>")
                                     End If
@@ -246,7 +246,7 @@ Partial Public Class frmITR6
                                 If Val(Mid(Trim(tmp), span + 1, mid2 - span - 1)) <> 0 Then
                                     STDup.WriteLine(mid1 & "<OtherIncDtls>")
                                     If Trim(rsEFile.Fields("descr3").Value & "") <> "" And Trim(rsEFile.Fields("descr3").Value & "") <> "__" Then
-                                        STDup.WriteLine(mid1 & "<NatureOfIncome>" & Trim(rsEFile.Fields("descr3").Value & "") & "</NatureOfIncome>")
+                                        STDup.WriteLine(mid1 & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim(rsEFile.Fields("descr3").Value & "")) & "</NatureOfIncome>")
                                     Else
                                         STDup.WriteLine(mid1 & "<NatureOfIncome>" & "Others" & "</NatureOfIncome>")
                                     End If
@@ -264,7 +264,7 @@ Partial Public Class frmITR6
                                 If Val(Mid(Trim(tmp), span + 1, mid2 - span - 1)) <> 0 Then
                                     STDup.WriteLine(mid1 & "<OtherExpensesDtls>")
                                     If Trim(rsEFile.Fields("descr2").Value & "") <> "" And Trim(rsEFile.Fields("descr2").Value & "") <> "__" Then
-                                        STDup.WriteLine(mid1 & "<ExpenseNature>" & Trim(rsEFile.Fields("descr2").Value & "") & "</ExpenseNature>")
+                                        STDup.WriteLine(mid1 & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim(rsEFile.Fields("descr2").Value & "")) & "</ExpenseNature>")
                                     Else
                                         STDup.WriteLine(mid1 & "<ExpenseNature>" & "Other Expenses" & "</ExpenseNature>")
                                     End If

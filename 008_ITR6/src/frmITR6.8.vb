@@ -345,7 +345,7 @@ last1:
         rs.Open(NewSqlCommand(con, "select * from efile where code = ? and type = 'OTH_OTH'", Trim(Glcode)), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Do While Not rs.EOF
             sw.WriteLine("<OthersGrossDtls>")
-            sw.WriteLine("<SourceDescription>" & rs.Fields("txt1").Value & "" & "</SourceDescription>")
+            sw.WriteLine("<SourceDescription>" & System.Security.SecurityElement.Escape(rs.Fields("txt1").Value & "") & "</SourceDescription>")
             sw.WriteLine("<SourceAmount>" & Val(rs.Fields("num1").Value & "") & "</SourceAmount>")
             sw.WriteLine("</OthersGrossDtls>")
             rs.MoveNext()
@@ -441,7 +441,7 @@ last1:
         rs.Open(Sql, con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Do While Not rs.EOF
             sw.WriteLine("          " & StartStr)
-            sw.WriteLine("            <Undertaking>" & rs.Fields("descr").Value & "" & "</Undertaking>")
+            sw.WriteLine("            <Undertaking>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</Undertaking>")
             sw.WriteLine("            <AmtDeductUs" & DType & ">" & Val(rs.Fields("fig_1").Value & "") & "</AmtDeductUs" & DType & ">")
             sw.WriteLine("          " & EndStr)
             rs.MoveNext()
@@ -509,7 +509,7 @@ last1:
         rs.Open(NewSqlCommand(con, "select * from ret_dep1 where code = ? and d_type = ? and (? = '' or grp = ?) order by grp", Trim(Glcode), DType, Grp, Grp), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Do While Not rs.EOF
             sw.WriteLine("          " & StartStr)
-            sw.WriteLine("            <Undertaking>" & rs.Fields("descr").Value & "" & "</Undertaking>")
+            sw.WriteLine("            <Undertaking>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</Undertaking>")
             sw.WriteLine("            <AmtDeductUs" & DType & ">" & Val(rs.Fields("fig_1").Value & "") & "</AmtDeductUs" & DType & ">")
             sw.WriteLine("          " & EndStr)
             Tot = Tot + Val(rs.Fields("fig_1").Value & "")

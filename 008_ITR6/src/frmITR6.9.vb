@@ -359,8 +359,8 @@ pqr:
                                 Else
                                     sw.WriteLine("        <AddressDetail>")
                                 End If
-                                sw.WriteLine("            <AddrDetail>" & rs1("descr").Value & "" & "</AddrDetail>")
-                                sw.WriteLine("            <CityOrTownOrDistrict>" & rs1("city").Value & "" & "</CityOrTownOrDistrict>")
+                                sw.WriteLine("            <AddrDetail>" & System.Security.SecurityElement.Escape(rs1("descr").Value & "") & "</AddrDetail>")
+                                sw.WriteLine("            <CityOrTownOrDistrict>" & System.Security.SecurityElement.Escape(rs1("city").Value & "") & "</CityOrTownOrDistrict>")
                                 sw.WriteLine("            <StateCode>" & rs1("state").Value & "" & "</StateCode>")
                                 sw.WriteLine("            <CountryCode>91</CountryCode>")
                                 sw.WriteLine("            <PinCode>" & rs1("pin").Value & "" & "</PinCode>")
@@ -379,7 +379,7 @@ pqr:
                                         sw.WriteLine(ss)
                                         sw.WriteLine(Replace(ss, "/", ""))
                                         sw.WriteLine(BusOrdType)
-                                        sw.WriteLine("<CompName>" & rs1("name").Value & "" & "</CompName>")
+                                        sw.WriteLine("<CompName>" & System.Security.SecurityElement.Escape(rs1("name").Value & "") & "</CompName>")
                                     End If
                                 Else
                                     rs1.MoveNext()
