@@ -11,7 +11,6 @@ Public Class J3_LinkAssessee
         ClickTop("Link Assessee")
         Click(WaitWindow("Audit Manager Assessee"), 60, 84)                        ' Beta Industries
         ClickTop("Save")
-        Run("xdotool", "key --window " & WaitWindow("iTaxLink") & " Return", check:=False)   ' the company code shown
         Assert.AreEqual(0, WaitExit(p))
         Assert.AreEqual("AMLNK|2|7|0.0|", Links(d))
         Assert.AreEqual("BAL|1.0|9000" & vbLf & "BAL|3.0|9000", Stored(d))

@@ -84,7 +84,6 @@ Public Class frmAss
             If CheckLinking() = True Then
                 strQuery = "Select name1 from misc_items where Type='AMLNK' and name2='" & SqlText(Trim(Glcompany)) & "' and Am3=" & Val(SpInc)
                 tempCode = GetAM_GLCode(strQuery)
-                MsgBox(tempCode)
                 If tempCode <> "" Then
                     Call Process_PL(tempCode)
                     If flg_Cap = False Then
