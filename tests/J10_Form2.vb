@@ -18,7 +18,7 @@ Public Class J10_Form2
         "INSERT INTO Ret_Sal (code,Name,Fig_201,Fig_220) VALUES ('C010','Acme Ltd',300000,250000),('C011','Beta',1,1);" &
         "INSERT INTO Ret_CGain (code,Fig_3390,Fig_3400,Fig_607,Fig_657) VALUES ('C010',9000,15000,20000,30000);" &
         "INSERT INTO Ret_Dep (code,GRP,Rate,Fig_4,Fig_12,Fig_8650) VALUES ('C010','Buildings',10,100000,10000,90000)," &
-        "('C010','Machinery & Plant',15,20000,3000,NULL);" &
+        "('C010','Machinery & Plant',15,20000,3000,NULL),('C010','Land',0,5000,0,NULL);" &
         "INSERT INTO ret_taxes (code,D_Type,Srno,Name_Bank,Bank_Amt,Date_Dep,BSR_Bank,SNO_Chal) VALUES " &
         "('C010','ADVTAX',1,'SBI',10000,'15/09/2005','0001234','11');" &
         "INSERT INTO Ret_TaxDed (code,Rec,Add1,Fig_3,Fig_4,Fig_5,Fig_10) VALUES ('C010',1,'Acme Ltd','W1','PNEA11111A',300000,25000);"
@@ -69,7 +69,7 @@ Public Class J10_Form2
         Assert.AreEqual(2, f.SelectNodes("depreciation_Sch3/depreciation_allowable").Count)
         Assert.AreEqual("120000", v("depreciation_Sch3/total_wdv_prev_yr"))
         Assert.AreEqual("13000", v("depreciation_Sch3/total_depreciation_amt"))
-        Assert.AreEqual("123456", v("bankaccounts/bankaccount/accountnumber"))
+        Assert.AreEqual("00123456", v("bankaccounts/bankaccount/accountnumber"))
         Assert.AreEqual("2005-09-15", v("advancetax2/advancetax/advtaxdate"))
         Assert.AreEqual("25000", v("tdsdetails216/TOT_TDS_SCHD_8870"))
         Assert.AreEqual(1, f.SelectNodes("tdsdetails216").Count)

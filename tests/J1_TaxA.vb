@@ -16,7 +16,7 @@ Public Module LinkData
 INSERT INTO A3CD VALUES('1',1,'Yes'),('1',2,''),('1',3,'Cash basis'),('1',4,'X'),('2',1,'No');
 INSERT INTO M_Vertical_Form(v_id,v_type,v_name,v_TempCode,V_Descr) VALUES (1,'BAL','SOURCES OF FUNDS','',''),
  (2,'BAL','Capital','CAP','Capital Account'),(3,'BAL','Current Liabilities','CL','Current Liabilities'),(4,'BAL','CAP+CL','TOT1','Total'),
- (5,'BAL','APPLICATION OF FUNDS','',''),(6,'BAL','Current Assets','CA','Current Assets'),(6.5,'BAL','Fixed Assets','FA','Fixed Assets'),(7,'BAL','CA+FA','TOT2','Total'),
+ (5,'BAL','APPLICATION OF FUNDS','',''),(6,'BAL','Current Assets','CA','Current Assets'),(6.5,'BAL','Fixed Assets','FA',NULL),(7,'BAL','CA+FA','TOT2','Total'),
  (1,'PL','Income','INC','Revenue'),(2,'PL','Expenditure','EXP','Expenses'),(3,'PL','INC-EXP','TOT3','Net Profit');
 INSERT INTO u_Account(Id,Code,A_Id,A_Name,A_Key,A_pKey,A_Type,A_TempCode,A_Group,A_Bal,A_pBal,A_Exp,A_Order,a_deb) VALUES
  (1,'1',2,'Capital Account','1','','Liabilities','CAP',1,0,0,0,1,0),(2,'1',3,'Proprietor''s Capital','1.1','1','Liabilities','',0,12000,10000,1,1,0),

@@ -5,10 +5,11 @@ Imports NUnit.Framework
 ''' <summary>J5: the Form 1 generator (003) writes one client's Form 1 XML from Data\JALRIVIATempN.mdb.</summary>
 <TestFixture, Category("J5")>
 Public Class J5_Form1
-    ' A company client with two rows wherever the form has lists; C002 without tax audit (Ret_TaxAudit) and FBT (ret_FBT) rows.
+    ' A company client with two rows wherever the form has lists; C002 without tax audit (Ret_TaxAudit) and FBT (ret_FBT) rows,
+    ' with no company nature and a TDS row without its section.
     Const Client As String =
 "INSERT INTO ret_1 (code,Ass_name,PAN,DOB,Add1,R_Sec,Ori_Rev,Status,N_Company,Q_Rep,Q_Bus_Code1,Q_Bus_Desc1,Q_Bus_Code2,Q_Bus_Desc2,Bank_No,Bank_Type,BAnk_ECS,Bank_MICR,Bank_Add1,Bank)
- VALUES ('C001','Kaveri Mills Ltd','AAACK1234F','12/03/1990','12 Mill Road','139','1','1','1','2','0101','Spinning','0102','Weaving','123456','SAVING','1','641002003','Race Course','State Bank');
+ VALUES ('C001','Kaveri Mills Ltd','AAACK1234F','12/03/1990','12 Mill Road','139','1','1','1','2','0101','Spinning','0102','Weaving','0123456','SAVING','1','641002003','Race Course','State Bank');
 INSERT INTO ret_MD_BE VALUES ('C001','SUB','Kaveri Yarns Ltd','1 Yarn St','','','AAACY1111A','',''),('C001','SUB','Kaveri Dyes Ltd','2 Dye St','','','AAACD2222B','',''),
  ('C001','MD','R Kumar','3 Park Ave','','','ABCPK3333C','Managing Director',''),('C001','MD','S Devi','4 Lake Rd','','','ABCPD4444D','Director',''),
  ('C001','BE','P Rao','5 Hill Rd','','','ABCPR5555E','','60'),('C001','BE','M Iyer','6 Bay Rd','','','ABCPI6666F','','40');
@@ -29,7 +30,7 @@ INSERT INTO ret_taxes (code,D_Type,Srno,Date_Dep,Bank_Amt,BSR_Bank,SNO_Chal,Name
  ('C001','SELFTAX',1,'20/10/06',8000,'0510001','21','SBI','','',0),('C001','SELFTAX',2,'25/10/06',2000,'0510001','22','SBI','','',0),
  ('C001','TDS',1,'30/06/05',2000,'','','Axis Bank','CHEA12345B','194A',20000),('C001','TDS',2,'30/09/05',3000,'','','HDFC Bank','MUMH12345C','194C',150000),
  ('C001','TCS',1,'30/06/05',500,'','','Forest Dept','CHEF12345D','206C',50000),('C001','TCS',2,'30/09/05',400,'','','Mines Dept','CHEM12345E','206C',40000);
-INSERT INTO ret_1 (code,Ass_name,N_Company) VALUES ('C002','Godavari Traders Ltd','1');INSERT INTO ret_Comp (code,Fig_702) VALUES ('C002',100);
+INSERT INTO ret_1 (code,Ass_name,N_Company) VALUES ('C002','Godavari Traders Ltd',NULL);INSERT INTO ret_taxes (code,D_Type,Srno,Bank_Amt,tan) VALUES ('C002','TDS',1,700,'HYDG12345A');INSERT INTO ret_Comp (code,Fig_702) VALUES ('C002',100);
 INSERT INTO ret_BS (code,Fig_9001) VALUES ('C002',1000);INSERT INTO ret_PGBP (code,Fig_1) VALUES ('C002',200);"
 
     ''' <summary>Makes the client's database, Drive.txt and itax.net (holding code), then runs the
@@ -90,6 +91,7 @@ INSERT INTO ret_BS (code,Fig_9001) VALUES ('C002',1000);INSERT INTO ret_PGBP (co
         Assert.That(f1.Element("splrateincome").Value, [Is].EqualTo("10000"))
         Assert.That(names("FBT_details", "FBT_detail", "FBT_code"), [Is].EqualTo("8551,8552"))
         Assert.That(names("bankaccounts", "bankaccount", "bankname"), [Is].EqualTo("State Bank"))
+        Assert.That(names("bankaccounts", "bankaccount", "accountnumber"), [Is].EqualTo("0123456"))
         Assert.That(names("advancetax1", "advancetax", "advtaxdate"), [Is].EqualTo("2005-09-15,2005-12-15"))
         Assert.That(names("selfasttax1", "SATax", "selfasttaxamt"), [Is].EqualTo("8000,2000"))
         Assert.That(names("tdsdetails1", "Tdsdetail", "tan"), [Is].EqualTo("CHEA12345B,MUMH12345C"))
@@ -99,6 +101,7 @@ INSERT INTO ret_BS (code,Fig_9001) VALUES ('C002',1000);INSERT INTO ret_PGBP (co
         Dim f2 = XDocument.Load(Generate("j5-c002", "C002")).Root.Element("formno1")
         Assert.That(f2.Element("other_info"), [Is].Null)
         Assert.That(f2.Element("FBT_Payable_Refundable").Value, [Is].EqualTo("0"))
+        Assert.That(f2.Element("tdsdetails1").Element("Tdsdetail").Element("tan").Value, [Is].EqualTo("HYDG12345A"))
     End Sub
 
     <Test>

@@ -41,6 +41,11 @@ Public Class J6_Validation
             text = ReadErrors(w)
             Assert.AreEqual(2, text.Split({"-->Validation error"}, StringSplitOptions.None).Length - 1, text)
             StringAssert.Contains("failed", text)
+
+            File.WriteAllText(Path.Combine(dir, "broken.xml"), "<ITRETURN:ITR>")   ' not well-formed
+            ClickButton("Browse") : AnswerFileDialog("Open", Path.Combine(dir, "broken.xml"))
+            ClickButton("Validate")
+            StringAssert.Contains("failed", ReadErrors(w))
             ClickButton("Cancel")
             Assert.AreEqual(0, WaitExit(p))
         Finally

@@ -20,7 +20,7 @@ Public Class J7_ITR3
         "insert into ret_taxes (code,D_TYPE,Srno,BSR_Bank,Date_Dep,SNO_Chal,Bank_Amt,Name_Bank,tan,Last_Amt,Notes) values " &
         "('CL0000042','ADVTAX',1,'0510308','15/09/2010','00123',60000,'','',0,'')," &
         "('CL0000042','TDS',2,'','',''  ,1500,'State Bank of India','PNES12345A',1500,'')," &
-        "('CL0000042','NOTES',3,'','','',0,'','',0,'Figures as per Form 16');" &
+        "('CL0000042','NOTES',3,'','','',0,'','',0,'Figures as per Form 16 -- signed');" &
         "insert into Ret_TaxDed (code,Rec,Name,Fig_4,Fig_5,Fig_10) values ('CL0000042',1,'Deccan Tools Ltd','PNED11111A',590000,70000)," &
         "('CL0000042',2,'Sahyadri Traders','PNES22222B',320000,29686);"
 

@@ -17,6 +17,7 @@ Public Class J8_ITR6
         "('C1','ManfactrConcern',1,'ItemName','STEEL'),('C1','ManfactrConcern',1,'Consumption','900'),('C1','ManfactrConcern',2,'ItemName','ZINC')," &
         "('C1','FinishrByProd',1,'ItemName','WIDGET'),('C1','FinishrByProd',2,'ItemName','BOLT');" &
         "insert into ret_dep1 (code,d_type,grp,descr,fig_1) values ('C1','80IC','Sikkim','UNIT A',20000),('C1','80IC','Himachal Pradesh','UNIT B',15000);" &
+        "insert into ret_dep1 (code,d_type,descr,fig_1,fig_2,fig_3) values ('C1','NEWBA','YES','JAKA0000001','Jammu & Kashmir Bank','0001234567');" &
         "insert into ret_cgain (code,fig_s1,fig_l1) values ('C1',40000,90000);" &
         "insert into ret_cfloss (code,fig_2_1,fig_4_1) values ('C1','30/09/2018',70000);" &
         "insert into ret_pgbp (code) values ('C1'); insert into ret_misc (code) values ('C1');" &
@@ -35,7 +36,8 @@ Public Class J8_ITR6
         Dim text = Generate(Client & Taxes)
         For Each figure In {"AAACA1234B", "ACME WIDGETS PRIVATE LIMITED", "RAVI KUMAR", "ANITA RAO", "1250000", "85000", "PM CARES",
                             "CITY TRUST", ">12500<", "1240000", "0510002", "2019-09-15", "MUMA22222C", "DELC22222B",
-                            "TotalTaxPayments>250000<", "TotalSchTCS>2000<", "BFlossPrevYrUndSameHeadSetoff>70000<", "TotSchedule80_IC>35000<"}
+                            "TotalTaxPayments>250000<", "TotalSchTCS>2000<", "BFlossPrevYrUndSameHeadSetoff>70000<", "TotSchedule80_IC>35000<",
+                            "Jammu &amp; Kashmir Bank"}
             StringAssert.Contains(figure, text)
         Next
         Assert.That(text.IndexOf("<ITRForm:PartA_GEN1") < text.IndexOf("<ITRForm:ScheduleBFLA") And

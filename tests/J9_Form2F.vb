@@ -18,7 +18,7 @@ Public Class J9_Form2F
         MakeDb(Path.Combine(Bin, "Data"), "mdatemp",
             "insert into ITS2f (Code,Name,PAN,Status,DOB,Add1,Fig_21,Fig_31,Fig_32,bank_code,bank_no,Bank_type,Bank) values " &
             "('C001','Ravi Kumar','ABCDE1234F','1','15/08/1965','Pune','250000','12875','11000','123456','00012345','1','State Bank')," &
-            "('C002','Sita Devi','PQRSX9876Z','1','01/04/70','Kolkata','310000','18952','17000','654321','998877','2','Bank of India');" &
+            "('C002','Sita Devi','PQRSX9876Z','1','01/04/70','Kolkata','310000','18952','17000',NULL,'998877','2','Bank of India');" &
             "insert into ITS2f_1 (Code,Type_F,Fig_5501,Fig_3001,Fig_5030) values ('C001','TOTAL','1500','8000','45000'),('C002','TOTAL','2000','4000','65000');" &
             "insert into ITS2f_1 (Code,Type_F,Add1,Fig_307,Fig_312,Fig_313,Fig_2001) values " &
             "('C002','SAL','Govt Office','KOL W 5','CALG01234A','310000','17000'),('C001','SAL','Acme Ltd','PNE W 3','PNEA01234A','250000','11000');")
