@@ -6,7 +6,7 @@ Partial Public Class frmITR6
         'Fill DataSet
         Dim oClsMain As New clsMain
         Dim MyIni As clsIniFile
-        Dim iTaxFileStram As FileStream
+        Dim iTaxFileStream As FileStream
         Dim iTaxSReader As StreamReader
         Dim iTaxContents As String
         Dim swrite As StreamWriter
@@ -716,8 +716,8 @@ Partial Public Class frmITR6
                 End If
 
                 fs = New FileStream(ClientPath, FileMode.Open)
-                iTaxFileStram = New FileStream(ClientPath & "_Dup", FileMode.Create)
-                swrite = New StreamWriter(iTaxFileStram)
+                iTaxFileStream = New FileStream(ClientPath & "_Dup", FileMode.Create)
+                swrite = New StreamWriter(iTaxFileStream)
                 iTaxSReader = New StreamReader(fs)
 
                 ' The file is copied line by line, so the whole placeholder element must sit on

@@ -9,7 +9,7 @@ Partial Public Class frmITR6
         Dim sw6 As New StreamWriter(Fs6)
         Try
         Dim Body As String = ""
-        Dim Grossbloxkhead As String = ""
+        Dim grossblockhead As String = ""
         Dim netblockhead As String = ""
         Dim totcwdhead As String = ""
         Dim vals As Double
@@ -98,7 +98,7 @@ Partial Public Class frmITR6
                         If Trim((.Fields("descr1").Value) & "") <> "" Then
                             Body = Space(11) & "</" & Trim((.Fields("xmlhead").Value) & "") & ">"
                         ElseIf Trim((.Fields("descr2").Value) & "") <> "" Then
-                            Grossbloxkhead = Space(13) & "</" & Trim((.Fields("xmlhead").Value) & "") & ">"
+                            grossblockhead = Space(13) & "</" & Trim((.Fields("xmlhead").Value) & "") & ">"
                         ElseIf Trim((.Fields("descr3").Value) & "") <> "" Then
                             netblockhead = Space(15) & "</" & Trim((.Fields("xmlhead").Value) & "") & ">"
                         ElseIf Trim((.Fields("descr4").Value) & "") <> "" Then
@@ -259,7 +259,7 @@ Partial Public Class frmITR6
                                 sw6.WriteLine(Body)
                             End If
                         ElseIf vals = 15 Then
-                            sw6.WriteLine(Grossbloxkhead)
+                            sw6.WriteLine(grossblockhead)
                         ElseIf vals = 17 Then
                             sw6.WriteLine(netblockhead)
                         End If

@@ -8,7 +8,7 @@ Partial Public Class frmITR6
     ''' </summary>
     Private Sub edfunGeneral_IT(ByVal StartStr As String, ByVal EndStr As String)
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-        Dim Findintiminating As Boolean = False
+        Dim FoundSchedule As Boolean = False
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
         Dim NameofBankBr As String
         Dim BSRCode As String
@@ -23,7 +23,7 @@ Partial Public Class frmITR6
             ' the scan here.
             If str = "    </ScheduleIT>" Then Exit While
             If InStr(str, StartStr, CompareMethod.Text) Then
-                Findintiminating = True
+                FoundSchedule = True
                 ' The schedule tag is copied only for the first entry, since StartStr becomes
                 ' <TaxPayment> below.
                 If StartStr = "<ScheduleIT >" Then
@@ -66,7 +66,7 @@ Partial Public Class frmITR6
             End If
         End While
 
-        If Findintiminating = True Then
+        If FoundSchedule = True Then
             If Val(Mid(GlYear, 1, 4)) >= 2015 And TAXPay_2015 > 0 Then sw1.WriteLine("<TotalTaxPayments>" & TAXPay_2015 & "</TotalTaxPayments>")
             sw1.WriteLine("    </ScheduleIT>")
         End If
@@ -82,17 +82,17 @@ Partial Public Class frmITR6
         Dim BSRCode As String
         Dim DateofDep As String
         Dim SerialNo As String
-        Dim Findinterest As Boolean
+        Dim FoundSchedule As Boolean
 
         Dim sw1 As New System.IO.StreamWriter(fs1)
         Dim sr As New System.IO.StreamReader(fs)
         Dim str As String
-        Findinterest = False
+        FoundSchedule = False
         While sr.Peek() > -1
             str = sr.ReadLine
             If str = "    </ScheduleFBT>" Then Exit While
             If InStr(str, StartStr, CompareMethod.Text) Then
-                Findinterest = True
+                FoundSchedule = True
                 If StartStr = "<ScheduleFBT >" Then
                     sw1.WriteLine(str)
                     str = sr.ReadLine
@@ -124,7 +124,7 @@ Partial Public Class frmITR6
                 sw1.WriteLine(str)
             End If
         End While
-        If Findinterest Then sw1.WriteLine("    </ScheduleFBT>")
+        If FoundSchedule Then sw1.WriteLine("    </ScheduleFBT>")
         sr.Close()
         sw1.Close()
     End Sub
@@ -136,17 +136,17 @@ Partial Public Class frmITR6
         Dim BSRCode As String
         Dim DateofDep As String
         Dim SerialNo As String
-        Dim Findinterest As Boolean
+        Dim FoundSchedule As Boolean
         Dim sw1 As New System.IO.StreamWriter(fs1)
         Dim sr As New System.IO.StreamReader(fs)
         Dim str As String
-        Findinterest = False
+        FoundSchedule = False
         ' There is no closing-tag stop for DDTP, so scanning ends only at EndStr or at end of
         ' file.
         While sr.Peek() > -1
             str = sr.ReadLine
             If InStr(str, StartStr, CompareMethod.Text) Then
-                Findinterest = True
+                FoundSchedule = True
                 If StartStr = "<ScheduleDDTP >" Then
                     sw1.WriteLine(str)
                     str = sr.ReadLine
@@ -179,7 +179,7 @@ Partial Public Class frmITR6
                 sw1.WriteLine(str)
             End If
         End While
-        If Findinterest Then sw1.WriteLine("    </ScheduleDDTP>")
+        If FoundSchedule Then sw1.WriteLine("    </ScheduleDDTP>")
         sr.Close()
         sw1.Close()
     End Sub
