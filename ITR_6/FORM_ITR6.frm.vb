@@ -96,7 +96,7 @@ Partial Public Class frmITR6
             Sw.WriteLine("<NetWorthOfDivision>" & Val(RsStcg.Fields("txt18").Value & "") & "</NetWorthOfDivision>")
             Sw.WriteLine("<CapgainonAssets>" & Val(RsStcg.Fields("txt19").Value & "") & "</CapgainonAssets>")
             Sw.WriteLine("</SlumpSaleInStcg>")
-            FigAR = FigAR + Val(RsStcg.Fields("txt19").Value)
+            FigAR = FigAR + Val(RsStcg.Fields("txt19").Value & "")
         Else
             ' SlumpSaleInStcg is always emitted, with zeros when there is no CG_2014_A row, unlike
             ' the optional SaleofLandBuild block.
@@ -598,8 +598,8 @@ Partial Public Class frmITR6
             ' 7000. When no row exists, CFIG1 is not assigned here.
             Sw.WriteLine("<StclSetoffAppRate>" & RsStcg.Fields("num3").Value & "</StclSetoffAppRate>")
             FigAR_Adj = FigAR_Adj + Val(RsStcg.Fields("num3").Value & "")
-            Sw.WriteLine("<CurrYrCapGain>" & IIf(Fig15 > 0, Fig15, 0) - Val(RsStcg.Fields("num3").Value) & "</CurrYrCapGain>")
-            CFIG1 = IIf(Fig15 > 0, Fig15, 0) - Val(RsStcg.Fields("num3").Value)
+            Sw.WriteLine("<CurrYrCapGain>" & IIf(Fig15 > 0, Fig15, 0) - Val(RsStcg.Fields("num3").Value & "") & "</CurrYrCapGain>")
+            CFIG1 = IIf(Fig15 > 0, Fig15, 0) - Val(RsStcg.Fields("num3").Value & "")
         Else
             Sw.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             Sw.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
