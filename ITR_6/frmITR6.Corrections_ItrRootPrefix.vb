@@ -246,7 +246,7 @@ Partial Public Class frmITR6
                 Loop
                 writeSHS.WriteLine("<!-- NOTES ON RETURN")
 
-                writeSHS.WriteLine("Notes: " & Trim(rstrems.Fields("Notes").Value & "") & "-->")
+                writeSHS.WriteLine("Notes: " & Replace(Replace(Trim(rstrems.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 readSHS.Close()
                 writeSHS.Close()
 
