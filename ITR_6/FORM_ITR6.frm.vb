@@ -324,30 +324,18 @@ Partial Public Class frmITR6
         RsStcg.Close()
         '7B
         RsStcg.Open("select * from efile where code = '" & SqlCode & "' and type = 'CG_2014_B'", con, 3, 3)
-        ' SlumpSaleInLtcg is written whether or not a CG_2014_B row exists, with zeros when
-        ' there is none. The CapgainonAssets figure comes from the date1 column through
+        ' SlumpSaleInLtcg is written whether or not a CG_2014_B row exists: CgField gives zeros
+        ' when there is none. The CapgainonAssets figure comes from the date1 column through
         ' Val.
-        If RsStcg.RecordCount > 0 Then
-            Sw.WriteLine("<SlumpSaleInLtcg>")
-            Sw.WriteLine("<FullConsideration>" & Val(RsStcg.Fields("txt17").Value & "") & "</FullConsideration>")
-            Sw.WriteLine("<NetWorthOfDivision>" & Val(RsStcg.Fields("txt18").Value & "") & "</NetWorthOfDivision>")
-            Sw.WriteLine("<SlumpBalance>" & Val(RsStcg.Fields("txt19").Value & "") & "</SlumpBalance>")
-            Sw.WriteLine("<ExemptionOrDednUs54>")
-            Sw.WriteLine("<ExemptionGrandTotal>" & Val(RsStcg.Fields("txt20").Value & "") & "</ExemptionGrandTotal>")
-            Sw.WriteLine("</ExemptionOrDednUs54>")
-            Sw.WriteLine("<CapgainonAssets>" & Val(RsStcg.Fields("date1").Value & "") & "</CapgainonAssets>")
-            Sw.WriteLine("</SlumpSaleInLtcg>")
-        Else
-            Sw.WriteLine("<SlumpSaleInLtcg>")
-            Sw.WriteLine("<FullConsideration>" & 0 & "</FullConsideration>")
-            Sw.WriteLine("<NetWorthOfDivision>" & 0 & "</NetWorthOfDivision>")
-            Sw.WriteLine("<SlumpBalance>" & 0 & "</SlumpBalance>")
-            Sw.WriteLine("<ExemptionOrDednUs54>")
-            Sw.WriteLine("<ExemptionGrandTotal>" & 0 & "</ExemptionGrandTotal>")
-            Sw.WriteLine("</ExemptionOrDednUs54>")
-            Sw.WriteLine("<CapgainonAssets>" & 0 & "</CapgainonAssets>")
-            Sw.WriteLine("</SlumpSaleInLtcg>")
-        End If
+        Sw.WriteLine("<SlumpSaleInLtcg>")
+        Sw.WriteLine("<FullConsideration>" & Val(CgField(RsStcg, "txt17") & "") & "</FullConsideration>")
+        Sw.WriteLine("<NetWorthOfDivision>" & Val(CgField(RsStcg, "txt18") & "") & "</NetWorthOfDivision>")
+        Sw.WriteLine("<SlumpBalance>" & Val(CgField(RsStcg, "txt19") & "") & "</SlumpBalance>")
+        Sw.WriteLine("<ExemptionOrDednUs54>")
+        Sw.WriteLine("<ExemptionGrandTotal>" & Val(CgField(RsStcg, "txt20") & "") & "</ExemptionGrandTotal>")
+        Sw.WriteLine("</ExemptionOrDednUs54>")
+        Sw.WriteLine("<CapgainonAssets>" & Val(CgField(RsStcg, "date1") & "") & "</CapgainonAssets>")
+        Sw.WriteLine("</SlumpSaleInLtcg>")
         RsStcg.Close()
         '7C
         RsStcg.Open("select * from efile where code = '" & SqlCode & "' and type = 'Cap2014_3'", con, 3, 3)

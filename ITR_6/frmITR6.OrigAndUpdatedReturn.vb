@@ -27,7 +27,6 @@ Partial Public Class frmITR6
                 temp_rs.MoveNext()
             Loop
         End If
-        temp_rs.Close()
         Finally
             If temp_rs.State <> ObjectStateEnum.adStateClosed Then temp_rs.Close()
             SW.Close()
@@ -62,7 +61,6 @@ Partial Public Class frmITR6
             End If
         End If
 
-        temp_rs.Close()
         Finally
             If temp_rs.State <> ObjectStateEnum.adStateClosed Then temp_rs.Close()
             SW.Close()

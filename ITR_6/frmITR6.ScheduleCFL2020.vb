@@ -332,7 +332,7 @@ Partial Public Class frmITR6
         End If
         Finally
         ' The recordset is closed whether or not a row was found.
-        If rsVal IsNot Nothing AndAlso rsVal.State <> ADODB.ObjectStateEnum.adStateClosed Then rsVal.Close()
+        If rsVal.State <> ADODB.ObjectStateEnum.adStateClosed Then rsVal.Close()
         rsVal = Nothing
         ' Closing the writer flushes the buffered XML and also closes fsFile. Without it, the
         ' appended text may not reach the file, and the file stays open.
