@@ -512,7 +512,7 @@ Partial Public Class frmITR6
             nWriter.WriteLine("</DeductSec48>")
             nWriter.WriteLine("<BalanceCG>" & CStr(0) & "</BalanceCG>")
             If Val(Mid(GlYear, 1, 4)) < 2020 Then
-                nWriter.WriteLine("<DeductionUnderSec54>" & CStr(0) & "</DeductionUnderSec54>")
+                nWriter.WriteLine("<DeductionUs54F>" & CStr(0) & "</DeductionUs54F>")
                 nWriter.WriteLine("<CapgainonAssets>" & CStr(0) & "</CapgainonAssets>")
             End If
 

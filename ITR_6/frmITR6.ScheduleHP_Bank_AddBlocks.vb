@@ -282,7 +282,7 @@ L4:             If InStr(LStr, "</Rentdetails>", CompareMethod.Text) = 0 Then Go
         SW.WriteLine("<AmountsDebited>0</AmountsDebited>")
         SW.WriteLine("<OneFifthTransitionAmt>0</OneFifthTransitionAmt>")
         SW.WriteLine("<OthersInclResidualAdjust>0</OthersInclResidualAdjust>")
-        SW.WriteLine("<TotalAdditions>0</TotalAdditions>")
+        SW.WriteLine("<TotalDeductions>0</TotalDeductions>")
         SW.WriteLine("</DeductionsProfUs115JB>")
 
         SW.Close()

@@ -45,6 +45,7 @@ Public Class J8_ITR6
                     text.IndexOf("<ITRForm:PartB_TTI") < text.IndexOf("<ITRForm:ScheduleIT") And
                     text.IndexOf("<ITRForm:ScheduleIT") < text.IndexOf("<ITRForm:Verification"), "sections in the return's order")
         Assert.That(text, Does.Match("<ITRForm:ManfactrConcern>\s*<ITRForm:RawMaterial>\s*<ITRForm:ItemName>STEEL<[\s\S]*?YieldFinishedProducts>850<[\s\S]*?ZINC<[\s\S]*?YieldFinishedProducts>95<"), "raw materials with their yields")
+        Assert.That(text, Does.Match("<ITRForm:TotalDeductions>0</ITRForm:TotalDeductions>\s*</ITRForm:DeductionsProfUs115JB>"), "MAT deductions with their own total")
         Assert.That(text, Does.Match("<ITRForm:Digest>[A-Za-z0-9+/=]{20,}</ITRForm:Digest>"), "digest from iTAX_ITR, Ind AS too")
         Assert.AreEqual("C1|" & Xml, Query(Db, "select code, filename from table1"))
     End Sub
