@@ -207,21 +207,16 @@ Partial Public Class frmITR6
             con.Execute("delete * from ret_taxauditnew " & _
                                   "where d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (slno = 449 or slno=520)")
             If Val(Mid(GlYear, 1, 4)) < 2018 Then
-                ' Puts the rows at 274 before those at 273 for this code through the spare value
-                ' 1000274: they end at 273.5 and 274.5. Each call changes the stored data itself,
-                ' not only the return being written. Once moved, the rows no longer match 273 or
-                ' 274, so a later run leaves them alone.
+                ' Puts the rows at 274 before those at 273 for this code: they end at 273.5 and
+                ' 274.5. Each call changes the stored data itself, not only the return being
+                ' written. Once moved, the rows no longer match 273 or 274, so a later run leaves
+                ' them alone.
                 con.Execute("update ret_taxauditnew " & _
-                        "set pslno=1000274 " & _
+                        "set pslno=273.5 " & _
                         "where pslno = 274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
                 con.Execute("update ret_taxauditnew " & _
                         "set pslno=274.5 " & _
                         "where pslno = 273 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
-                ' Third step of the swap: rows parked at 1000274 (first 274) become 273.5. The three
-                ' updates have to run in this order.
-                con.Execute("update ret_taxauditnew " & _
-                    "set pslno=273.5 " & _
-                    "where pslno = 1000274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
             End If
             ' Renumbers OI_6 rows 201 to 204 as 34.1 to 34.4 in the stored data. Once moved, the
             ' rows no longer match 201 to 204, so a later run leaves them alone.

@@ -211,9 +211,8 @@ Partial Public Class frmITR6
             con.Execute("delete * from ret_taxauditnew where d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (slno = 449 or slno=520)")
             If Val(Mid(GlYear, 1, 4)) < 2018 Then
                 'b,c,d,e: the rows at 274 go before those at 273 (273.5 and 274.5), once, as the OI_6 rows below
-                con.Execute("update ret_taxauditnew set pslno=1000274 where pslno = 274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
+                con.Execute("update ret_taxauditnew set pslno=273.5 where pslno = 274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
                 con.Execute("update ret_taxauditnew set pslno=274.5 where pslno = 273 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
-                con.Execute("update ret_taxauditnew set pslno=273.5 where pslno = 1000274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
             End If
             ' The OI_6 rows 201 to 204 are renumbered 34.1 to 34.4. A second run finds no rows
             ' left at 201 to 204, so these four updates change nothing after the first run.
